@@ -1,0 +1,38 @@
+-- Tablas del marco (base del sistema): usuarios, catálogo de libros, adjuntos y el libro Aud_FielTemporal.
+CREATE TABLE Usuarios (
+    ID INT IDENTITY(1,1) PRIMARY KEY,
+    Login NVARCHAR(50) NOT NULL,
+    Password NVARCHAR(100) NOT NULL,
+    Nombre NVARCHAR(200) NULL,
+    Iniciales NVARCHAR(10) NULL
+)
+GO
+CREATE TABLE eBooks (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    Name NVARCHAR(100) NOT NULL,
+    HeaderTable NVARCHAR(128) NOT NULL,
+    DetailTable NVARCHAR(128) NULL,
+    PrimaryKey NVARCHAR(128) NULL,
+    LinkColumn NVARCHAR(128) NULL
+)
+GO
+CREATE TABLE eBook_FileAttachments (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    BookId INT NOT NULL,
+    SectionType NCHAR(1) NOT NULL,
+    RecordId INT NOT NULL,
+    FieldName NVARCHAR(128) NOT NULL,
+    FileName NVARCHAR(260) NOT NULL,
+    FileData VARBINARY(MAX) NULL
+)
+GO
+CREATE TABLE Aud_FielTemporal (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    RFC NVARCHAR(13) NOT NULL,
+    ClavePrivada NVARCHAR(100) NULL,
+    RutaCertificado NVARCHAR(260) NULL,
+    RutaKey NVARCHAR(260) NULL
+)
+GO
+INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'Aud_FielTemporal', N'Aud_FielTemporal', N'Id')
+GO
