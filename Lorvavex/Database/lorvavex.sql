@@ -1,4 +1,4 @@
--- Tablas del marco (base del sistema): usuarios, catálogo de libros, adjuntos y el libro Aud_FielTemporal.
+-- Tablas del marco (base del sistema): usuarios, catálogo de libros, adjuntos, reportes y el libro Aud_FielTemporal.
 CREATE TABLE Usuarios (
     ID INT IDENTITY(1,1) PRIMARY KEY,
     Login NVARCHAR(50) NOT NULL,
@@ -24,6 +24,21 @@ CREATE TABLE eBook_FileAttachments (
     FieldName NVARCHAR(128) NOT NULL,
     FileName NVARCHAR(260) NOT NULL,
     FileData VARBINARY(MAX) NULL
+)
+GO
+CREATE TABLE eBook_FileAttach (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    ProgramSec NVARCHAR(100) NOT NULL,
+    IdSec INT NOT NULL,
+    AttachDate DATETIME NOT NULL,
+    FileName NVARCHAR(260) NOT NULL,
+    FileData VARBINARY(MAX) NULL
+)
+GO
+CREATE TABLE eBook_Reports (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    Name NVARCHAR(100) NOT NULL,
+    SQLStatement NVARCHAR(MAX) NULL
 )
 GO
 CREATE TABLE Aud_FielTemporal (

@@ -19,6 +19,7 @@ Namespace LORVAVEX.PROCNASA.BusinessLayer
         Public Property CONN_STRING_SIST As String
         Public Property CONN_STRING_PASS As String
         Public Property CONN_STRING_BOOK As String
+        Public Property CONN_STRING_LICENSE As String
         Public Property CLAVE_SISTEMA As String
 
         Public Sub New(ByVal SystemName As String)

@@ -4,6 +4,10 @@ Namespace LORVAVEX.PROCNASA.BusinessLayer
             IO.File.WriteAllBytes(FileName, Data)
         End Sub
 
+        Public Shared Function GetFileAsByteArray(ByVal FileName As String) As Byte()
+            Return IO.File.ReadAllBytes(FileName)
+        End Function
+
         Public Shared Sub WriteTextFile(ByVal FileName As String, ByVal Text As String)
             IO.File.WriteAllText(FileName, Text)
         End Sub

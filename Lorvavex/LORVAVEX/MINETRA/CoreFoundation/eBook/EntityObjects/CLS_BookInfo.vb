@@ -5,5 +5,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
         Public Property Name As String = ""
         Public Property HeaderTable As String = ""
         Public Property DetailTable As String = ""
+        Public Property PrimaryKey As String = ""
+        Public Property LinkColumn As String = ""
     End Class
 End Namespace

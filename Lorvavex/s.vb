@@ -1,0 +1,6 @@
+''' <summary>Tabla de cadenas ocultas del ofuscador: sus textos no están en el repositorio y no se descifran.</summary>
+Public Class s
+    Public Shared Function a(ByVal Id As Integer) As String
+        Throw New NotSupportedException("Cadena oculta s.a(" & Id & ") no disponible")
+    End Function
+End Class
