@@ -4,7 +4,7 @@ Imports System.Data
 Imports System.Data.SqlTypes
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.DataLayer
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
-Imports PagoEntities = LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.Complementos
+Imports PagoEntities = LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
 Imports CFDPagos = CFDLib.Entities.Complementos.RecepcionPagos
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
 Imports eBook = LORVAVEX.MINETRA.CoreFoundation.eBook

@@ -25,7 +25,7 @@ Partial Public Class CLS_gMaestraDAL
                              ByVal ComprobanteInfo As LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.CLS_gComprobanteInfo,
                              ByVal ImpuestosTrasladados As List(Of LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.CLS_gTrasladosInfo),
                              ByVal ImpuestosRetenidos As List(Of LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.CLS_gRetencionesInfo),
-                             ByVal Pagos As List(Of LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.Complementos.CLS_Pago),
+                             ByVal Pagos As List(Of LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.CLS_Pago),
                              ByVal ComercioExterior As List(Of LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.Complementos.CLS_ComercioExteriorInfo),
                              Optional ByVal FileName As String = "",
                              Optional ByVal AddendanumOrden As CLS_AddendaNumOrden_Info = Nothing,
@@ -427,7 +427,7 @@ Partial Public Class CLS_gMaestraDAL
                             ' iterated unchecked and must not be Nothing.
                             IdPagoImpuesto += 1
                             ' ---Retenciones contenidos en Impuestos de Complemento de Pagos 1.0 ---'
-                            For Each retencion As LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.Complementos.CLS_Retencion In Impuesto.Retenciones
+                            For Each retencion As LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.CLS_Retencion In Impuesto.Retenciones
                                 Dim gRetencioncionesBrow = BooksList.Find(Function(x) x.TableName = "gRetencioncionesB").DataContent.NewRow()
                                 gRetencioncionesBrow("gRetencioncione_ID") = IdImpuestoRet
                                 gRetencioncionesBrow("gImpuesto_ID") = IdPagoImpuesto - 1
@@ -444,7 +444,7 @@ Partial Public Class CLS_gMaestraDAL
                             Next
 
                             '---Traslados contenidos en Impuestos de Complemento de Pagos 1.0 ---'
-                            For Each traslado As CLS_Traslado In Impuesto.Traslados
+                            For Each traslado As EntityObjects.CLS_Traslado In Impuesto.Traslados
                                 ' Payment-level transfers go into the same gTrasladosB table as
                                 ' the invoice-level transfers written above.
                                 Dim gTrasladosBrow = BooksList.Find(Function(x) x.TableName = "gTrasladosB").DataContent.NewRow()

@@ -9,7 +9,7 @@ Partial Public Class CLS_gMaestraDAL
     ''' loader for the issuer tax ID. Nothing here catches errors, so a missing file or bad XML
     ''' throws to the caller. A file with no payment rows gives an empty list, never Nothing.
     ''' </summary>
-    Public Function GetPagosG(ByVal FileName As String) As List(Of Complementos.CLS_Pago)
+    Public Function GetPagosG(ByVal FileName As String) As List(Of EntityObjects.CLS_Pago)
         Dim RowSP As DataRow
         Dim IsValid As Boolean
 
@@ -17,9 +17,9 @@ Partial Public Class CLS_gMaestraDAL
         Dim CompDBLL As New BusinessLayer.CLS_ComplementosPagosBAL
         Dim CB As New EntityObjects.CLS_ComprobanteInfo
 
-        Dim Pagos As New List(Of Complementos.CLS_Pago)
-        Dim DoctoRelacionado As New Complementos.CLS_DoctoRelacionado
-        Dim DoctosRelacionados As New List(Of Complementos.CLS_DoctoRelacionado)
+        Dim Pagos As New List(Of EntityObjects.CLS_Pago)
+        Dim DoctoRelacionado As New EntityObjects.CLS_DoctoRelacionado
+        Dim DoctosRelacionados As New List(Of EntityObjects.CLS_DoctoRelacionado)
         Dim XMLBll As New BusinessLayer.CLS_IoXMLBAL
         ' The file text goes into CB so the two calls below can edit it before it is parsed.
         CB.CFDXML = XMLBll.ReadTextFile(FileName, Nothing)
@@ -48,10 +48,10 @@ Partial Public Class CLS_gMaestraDAL
             If xmlDS.Tables.Contains(Global.s.a(538305480)) Then
                 If xmlDS.Tables(Global.s.a(538305480)).Rows.Count > 0 Then
                     For Each RowSP In xmlDS.Tables(Global.s.a(538305480)).Rows
-                        Dim fPago As New Complementos.CLS_Pago
+                        Dim fPago As New EntityObjects.CLS_Pago
                         ' A new list for each payment keeps one payment's related documents from
                         ' carrying into the next.
-                        DoctosRelacionados = New List(Of Complementos.CLS_DoctoRelacionado)
+                        DoctosRelacionados = New List(Of EntityObjects.CLS_DoctoRelacionado)
                         'Complementos de Pagos
                         IsValid = xmlDS.Tables(Global.s.a(538305480)).Columns.Contains(Global.s.a(538305477))
                         ' IsValid.ToString gives "True" or "False", and VB converts it back to
@@ -118,7 +118,7 @@ Partial Public Class CLS_gMaestraDAL
                                         ' row's key belong to this payment. Any other rows belong
                                         ' to other payments in the same file.
                                         If RowDocto(Global.s.a(538304786)).ToString = RowSP(Global.s.a(538304786)).ToString Then
-                                            DoctoRelacionado = New Complementos.CLS_DoctoRelacionado
+                                            DoctoRelacionado = New EntityObjects.CLS_DoctoRelacionado
 
                                             IsValid = xmlDS.Tables(Global.s.a(538305261)).Columns.Contains(Global.s.a(538304768))
                                             If IsValid.ToString Then DoctoRelacionado.IdDocumento = RowDocto(Global.s.a(538304768)).ToString
@@ -172,8 +172,8 @@ Partial Public Class CLS_gMaestraDAL
                         If xmlDS IsNot Nothing Then
                             If xmlDS.Tables.Contains(Global.s.a(538304977)) Then
                                 If xmlDS.Tables(Global.s.a(538304977)).Rows.Count > 0 Then
-                                    Dim ImpuestosTrasladados As New Complementos.CLS_Impuestos
-                                    Dim ImpuestosList = New List(Of Complementos.CLS_Impuestos)
+                                    Dim ImpuestosTrasladados As New EntityObjects.CLS_Impuestos
+                                    Dim ImpuestosList = New List(Of EntityObjects.CLS_Impuestos)
 
                                     For Each RowTrasladados As DataRow In xmlDS.Tables(Global.s.a(538304977)).Rows
                                         ' Tax rows are matched to this payment by the same shared
@@ -200,13 +200,13 @@ Partial Public Class CLS_gMaestraDAL
                                                                 If xmlDS IsNot Nothing Then
                                                                     If xmlDS.Tables.Contains(Global.s.a(538304546)) Then
                                                                         If xmlDS.Tables(Global.s.a(538304546)).Rows.Count > 0 Then
-                                                                            Dim ComplementoRetencion As New Complementos.CLS_Retencion
-                                                                            Dim ComplementosRETencion As New List(Of Complementos.CLS_Retencion)
+                                                                            Dim ComplementoRetencion As New EntityObjects.CLS_Retencion
+                                                                            Dim ComplementosRETencion As New List(Of EntityObjects.CLS_Retencion)
                                                                             For Each Row162RETIVA As DataRow In xmlDS.Tables(Global.s.a(538304546)).Rows
                                                                                 ' The detail rows are matched one level down,
                                                                                 ' through yet another shared column.
                                                                                 If Row162RETIVA(Global.s.a(538304594)).ToString = RowRETiva(Global.s.a(538304594)).ToString Then
-                                                                                    ComplementoRetencion = New Complementos.CLS_Retencion
+                                                                                    ComplementoRetencion = New EntityObjects.CLS_Retencion
                                                                                     IsValid = xmlDS.Tables(Global.s.a(538304546)).Columns.Contains(Global.s.a(538304633))
                                                                                     If IsValid.ToString Then ComplementoRetencion.Impuesto = Row162RETIVA(Global.s.a(538304633)).ToString
 
@@ -240,13 +240,13 @@ Partial Public Class CLS_gMaestraDAL
                                                                 If xmlDS IsNot Nothing Then
                                                                     If xmlDS.Tables.Contains(Global.s.a(538304660)) Then
                                                                         If xmlDS.Tables(Global.s.a(538304660)).Rows.Count > 0 Then
-                                                                            Dim ComplementoImpuesto As New Complementos.CLS_Traslado
-                                                                            Dim ComplementosImpuesto As New List(Of Complementos.CLS_Traslado)
+                                                                            Dim ComplementoImpuesto As New EntityObjects.CLS_Traslado
+                                                                            Dim ComplementosImpuesto As New List(Of EntityObjects.CLS_Traslado)
                                                                             For Each Row162T As DataRow In xmlDS.Tables(Global.s.a(538304660)).Rows
                                                                                 ' Only detail rows whose key equals this parent
                                                                                 ' row's key are copied into the transfer list.
                                                                                 If Row162T(Global.s.a(538304645)).ToString = Row162(Global.s.a(538304645)).ToString Then
-                                                                                    ComplementoImpuesto = New Complementos.CLS_Traslado
+                                                                                    ComplementoImpuesto = New EntityObjects.CLS_Traslado
                                                                                     IsValid = xmlDS.Tables(Global.s.a(538304660)).Columns.Contains(Global.s.a(538304633))
                                                                                     If IsValid.ToString Then ComplementoImpuesto.Impuesto = Row162T(Global.s.a(538304633)).ToString
 

@@ -2,7 +2,7 @@ Imports LORVAVEX.MINETRA.Satelites.Guardata.Core
 Imports System.Data.SqlClient
 Imports System.Text
 Imports System.Windows.Forms
-Imports LORVAVEX.MINETRA.Satelites.NorlaVik.EntityObjects.Complementos
+Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
 Imports LORVAVEX.MINETRA.CoreFoundation
 Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
@@ -644,9 +644,9 @@ Namespace Global.LORVAVEX.MINETRA.Satelites.NorlaVik.DataLayer.Complementos
 
         End Function
 
-        Function GetComplementoByGenericId(ByVal GenericOperationId As Integer) As CLS_RecepcionPagosInfo
+        Function GetComplementoByGenericId(ByVal GenericOperationId As Integer) As CLS_ComplementosPagosInfo
 
-            Dim RecepcionPagos As CLS_RecepcionPagosInfo = Nothing
+            Dim RecepcionPagos As CLS_ComplementosPagosInfo = Nothing
 
             Try
                 Dim tableName As String = New eBOOK.DataLayer.CLS_MAESTRA() With {.ConnectionString = Me.ConnectionString}.GetHeaderTableName(BookName)
@@ -702,9 +702,9 @@ Namespace Global.LORVAVEX.MINETRA.Satelites.NorlaVik.DataLayer.Complementos
         End Function
 
 
-        Public Function GetComplementoByOperationId(ByVal OperationBookId As Integer, ByVal OperationId As Integer) As CLS_RecepcionPagosInfo
+        Public Function GetComplementoByOperationId(ByVal OperationBookId As Integer, ByVal OperationId As Integer) As CLS_ComplementosPagosInfo
 
-            Dim RecepcionPagos As New CLS_RecepcionPagosInfo
+            Dim RecepcionPagos As New CLS_ComplementosPagosInfo
 
             Try
                 Dim tableName As String = New eBOOK.DataLayer.CLS_MAESTRA() With {.ConnectionString = Me.ConnectionString}.GetHeaderTableName(BookName)
@@ -731,10 +731,10 @@ Namespace Global.LORVAVEX.MINETRA.Satelites.NorlaVik.DataLayer.Complementos
 
         End Function
 
-        Private Function GetRecepcionPagosFromDataRow(ByVal Dr As DataRow) As CLS_RecepcionPagosInfo
-            Dim Complemento As CLS_RecepcionPagosInfo = Nothing
+        Private Function GetRecepcionPagosFromDataRow(ByVal Dr As DataRow) As CLS_ComplementosPagosInfo
+            Dim Complemento As CLS_ComplementosPagosInfo = Nothing
             If Dr IsNot Nothing Then
-                Complemento = New CLS_RecepcionPagosInfo
+                Complemento = New CLS_ComplementosPagosInfo
                 Complemento.Id = Dr.Item("ID")
                 Complemento.Version = Dr.Item("Version").ToString
                 Complemento.Pagos = New List(Of CLS_Pago)
@@ -1084,7 +1084,7 @@ Namespace Global.LORVAVEX.MINETRA.Satelites.NorlaVik.DataLayer.Complementos
             End Try
         End Function
 
-        Public Function Insert(ByVal RecepcionPagos As CLS_RecepcionPagosInfo) As Integer
+        Public Function Insert(ByVal RecepcionPagos As CLS_ComplementosPagosInfo) As Integer
             Try
                 Dim values As New List(Of CLS_FieldValues)
                 With RecepcionPagos
@@ -1098,7 +1098,7 @@ Namespace Global.LORVAVEX.MINETRA.Satelites.NorlaVik.DataLayer.Complementos
             End Try
         End Function
 
-        Public Function Update(ByVal RecepcionPagos As CLS_RecepcionPagosInfo) As Integer
+        Public Function Update(ByVal RecepcionPagos As CLS_ComplementosPagosInfo) As Integer
             Try
                 Dim values As New List(Of CLS_FieldValues)
                 With RecepcionPagos

@@ -1,0 +1,12 @@
+Namespace EntityObjects.Complementos
+    Public Class CLS_Emisor
+
+#Region "Propiedades"
+
+        Public Property Curp As String = String.Empty
+        Public Property Domicilio As New CLS_DomicilioInfo
+
+#End Region
+
+    End Class
+End Namespace

@@ -1,0 +1,32 @@
+Imports System.Xml.Serialization
+
+Namespace EntityObjects.cfdRetencionV1
+    <Serializable(), XmlType(Namespace:="http://www.sat.gob.mx/esquemas/retencionpago/1/catalogos")>
+    Public Enum c_Retenciones
+        <XmlEnum("01")> Item01
+        <XmlEnum("02")> Item02
+        <XmlEnum("03")> Item03
+        <XmlEnum("04")> Item04
+        <XmlEnum("05")> Item05
+        <XmlEnum("06")> Item06
+        <XmlEnum("07")> Item07
+        <XmlEnum("08")> Item08
+        <XmlEnum("09")> Item09
+        <XmlEnum("10")> Item10
+        <XmlEnum("11")> Item11
+        <XmlEnum("12")> Item12
+        <XmlEnum("13")> Item13
+        <XmlEnum("14")> Item14
+        <XmlEnum("15")> Item15
+        <XmlEnum("16")> Item16
+        <XmlEnum("17")> Item17
+        <XmlEnum("18")> Item18
+        <XmlEnum("19")> Item19
+        <XmlEnum("20")> Item20
+        <XmlEnum("21")> Item21
+        <XmlEnum("22")> Item22
+        <XmlEnum("23")> Item23
+        <XmlEnum("24")> Item24
+        <XmlEnum("25")> Item25
+    End Enum
+End Namespace

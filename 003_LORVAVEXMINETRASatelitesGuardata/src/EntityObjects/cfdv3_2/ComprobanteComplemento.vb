@@ -1,0 +1,12 @@
+Imports System.Xml
+Imports System.Xml.Serialization
+
+Namespace EntityObjects.cfdv3_2
+    <Serializable(), XmlType(AnonymousType:=True, Namespace:="http://www.sat.gob.mx/cfd/3")>
+    Public Class ComprobanteComplemento
+
+        <XmlAnyElement()>
+        Public Property Any As List(Of XmlElement)
+
+    End Class
+End Namespace

@@ -1,0 +1,15 @@
+Imports System.Xml.Serialization
+
+Namespace EntityObjects.cfdv3_2
+    <Serializable(), XmlType(AnonymousType:=True, Namespace:="http://www.sat.gob.mx/cfd/3")>
+    Public Class ComprobanteImpuestos
+
+        <XmlArrayItem("Retencion", IsNullable:=False)>
+        Public Property Retenciones As List(Of ComprobanteRetencion)
+        <XmlArrayItem("Traslado", IsNullable:=False)>
+        Public Property Traslados As List(Of ComprobanteTraslado)
+        <XmlAttribute()>
+        Public Property totalImpuestosRetenidos As Decimal
+
+    End Class
+End Namespace

@@ -1,0 +1,29 @@
+Imports System.Xml.Serialization
+
+Namespace EntityObjects.cfdv3_2
+    <Serializable(), XmlType(Namespace:="http://www.sat.gob.mx/cfd/3")>
+    Public Class t_Ubicacion
+
+        <XmlAttribute()>
+        Public Property calle As String
+        <XmlAttribute()>
+        Public Property noExterior As String
+        <XmlAttribute()>
+        Public Property noInterior As String
+        <XmlAttribute()>
+        Public Property colonia As String
+        <XmlAttribute()>
+        Public Property localidad As String
+        <XmlAttribute()>
+        Public Property referencia As String
+        <XmlAttribute()>
+        Public Property municipio As String
+        <XmlAttribute()>
+        Public Property estado As String
+        <XmlAttribute()>
+        Public Property pais As String
+        <XmlAttribute()>
+        Public Property codigoPostal As String
+
+    End Class
+End Namespace

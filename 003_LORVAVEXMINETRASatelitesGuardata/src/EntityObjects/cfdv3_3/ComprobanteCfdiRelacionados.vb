@@ -1,0 +1,13 @@
+Imports System.Xml.Serialization
+
+Namespace EntityObjects.cfdv3_3
+    <Serializable(), XmlType(AnonymousType:=True, Namespace:="http://www.sat.gob.mx/cfd/3")>
+    Public Class ComprobanteCfdiRelacionados
+
+        <XmlElement("CfdiRelacionado")>
+        Public Property CfdiRelacionado As List(Of ComprobanteCfdiRelacionadosCfdiRelacionado)
+        <XmlAttribute()>
+        Public Property TipoRelacion As String
+
+    End Class
+End Namespace

@@ -1,0 +1,13 @@
+Imports System.Xml.Serialization
+
+Namespace EntityObjects.cfdv3_3
+    <Serializable(), XmlType(AnonymousType:=True, Namespace:="http://www.sat.gob.mx/cfd/3")>
+    Public Class ComprobanteImpuestosRetencion
+
+        <XmlAttribute()>
+        Public Property Impuesto As String
+        <XmlAttribute()>
+        Public Property Importe As Decimal
+
+    End Class
+End Namespace
