@@ -25,6 +25,7 @@ Public Class DownloadKeysTests
             oTimer.Start()
             CType(oForm.Controls("OKButton"), Button).PerformClick()
         End Using
+        Application.DoEvents()
         Return sCaption
     End Function
 
