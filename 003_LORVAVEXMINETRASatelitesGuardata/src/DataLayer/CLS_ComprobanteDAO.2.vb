@@ -12,7 +12,7 @@ Namespace DataLayer
         ''' record's id. On success it also sets Id and ComprobanteBookId on ComprobanteInfo. CFDXML
         ''' must not be Nothing, or IndexOf throws before anything is stored.
         ''' </summary>
-        Public Overloads Function Insert(ComprobanteInfo As CLS_ComprobanteInfo, Book_Name As String, Transaction As CLS_SqlCommandWithTransaction) As Integer
+        Public Function Insert(ComprobanteInfo As CLS_ComprobanteInfo, Book_Name As String, Transaction As CLS_SqlCommandWithTransaction) As Integer
 
             Try
 

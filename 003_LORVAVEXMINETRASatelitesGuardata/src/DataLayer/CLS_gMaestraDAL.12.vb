@@ -16,10 +16,6 @@ Namespace DataLayer
 
         Private _conexionBase As Integer
 
-        ''' <summary>
-        ''' Cadena de conexión a la base de datos
-        ''' </summary>
-        Public Property ConnectionString As String
 
 #End Region
 

@@ -9,7 +9,7 @@ Partial Public Class CLS_gMaestraDAL
     Private hm As String
     Private ho As String
 
-    Private s As Integer
+    Private s_ As Integer
 #End Region
 
 #Region "Funciones GET"
