@@ -1,4 +1,4 @@
--- Tablas del marco (base del sistema): usuarios, catálogo de libros, adjuntos, reportes y el libro Aud_FielTemporal.
+-- Tablas del marco (base del sistema): usuarios, catálogo de libros, bloques de folios, adjuntos, reportes y el libro Aud_FielTemporal.
 CREATE TABLE Usuarios (
     ID INT IDENTITY(1,1) PRIMARY KEY,
     Login NVARCHAR(50) NOT NULL,
@@ -14,6 +14,12 @@ CREATE TABLE eBooks (
     DetailTable NVARCHAR(128) NULL,
     PrimaryKey NVARCHAR(128) NULL,
     LinkColumn NVARCHAR(128) NULL
+)
+GO
+CREATE TABLE eBook_Conf_Bloq (
+    BookId INT NOT NULL PRIMARY KEY,
+    UltimoFolio INT NOT NULL,
+    Bloqueado BIT NOT NULL
 )
 GO
 CREATE TABLE eBook_FileAttachments (

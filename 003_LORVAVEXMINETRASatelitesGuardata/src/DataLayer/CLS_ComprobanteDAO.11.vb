@@ -2,7 +2,7 @@ Option Strict Off
 Imports System.Text
 Imports LORVAVEX.PROCNASA.DataAccess
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
-Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.DataLayer.Complementos
+Imports LORVAVEX.MINETRA.Satelites.NorlaVik.DataLayer.Complementos
 Imports LORVAVEX.MINETRA.CoreFoundation
 Imports Ionic.Zip
 Imports ThoughtWorks.QRCode.Codec

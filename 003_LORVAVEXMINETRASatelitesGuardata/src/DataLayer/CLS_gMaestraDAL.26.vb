@@ -5,7 +5,7 @@ Partial Public Class CLS_gMaestraDAL
     ''' Value type: unassigned fields stay Nothing or zero.
     ''' </summary>
     Public Structure GuardataBooks
-        Public BookName As String
+        Public TableName As String
         ''' <summary>
         ''' Copies of the structure share this one DataTable.
         ''' </summary>

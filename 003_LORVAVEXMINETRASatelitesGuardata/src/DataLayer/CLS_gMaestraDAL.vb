@@ -17,7 +17,7 @@ Partial Public Class CLS_gMaestraDAL
     ''' Maps a row using the caller's FieldNames instance, so the column names come from that
     ''' mapping rather than from fixed names.
     ''' </summary>
-    Public Function GetEntityObjects2(ByVal Row As DataRow, ByVal fieldName As CLS_gMaestraInfo.FieldNames) As CLS_gMaestraInfo
+    Public Function GetEntityObjects(ByVal Row As DataRow, ByVal fieldName As CLS_gMaestraInfo.FieldNames) As CLS_gMaestraInfo
         Try
             Dim Info As New CLS_gMaestraInfo
             With Info

@@ -5,5 +5,7 @@ Namespace LORVAVEX.PROCNASA
     Public Module [GLOBAL]
         Public CONFIG As CLS_Config99
         Public gUsuario As CLS_USUARIO
+        ''' <summary>Licencia (CONFIG.CONN_STRING_LICENSE) del complemento de vales de despensa.</summary>
+        Public Const CONN_STRING_COMP_ADD_VAL_DESP As String = "COMP_ADD_VAL_DESP"
     End Module
 End Namespace
