@@ -7,7 +7,7 @@ Imports LORVAVEX.PROCNASA.DataAccess
 Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.DataLayer
     ''' <summary>
     ''' Escritura de registros de libro. Book es el nombre (String) o el Id del libro; el encabezado va a su HeaderTable
-    ''' y cada fila de Details a su DetailTable con LinkColumn = Id del encabezado. Los campos FieldType.Key no se escriben.
+    ''' y cada fila de Details a su DetailTable con LinkColumn = Id del encabezado. Los campos FieldType.Key (y, al actualizar, la llave del libro) no se escriben.
     ''' </summary>
     Public Module Functions
         Public Function GetHeaderTableName(ByVal BookName As String, Optional ByVal ConnectionString As String = "") As String
@@ -49,7 +49,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.DataLayer
             Dim oBook As CLS_BookInfo = GetBook(Book, Transaction)
             Dim lParameters As New List(Of SqlParameter) From {New SqlParameter("@Id", Id)}
             Dim lSet As New List(Of String)
-            For Each oField As CLS_FieldValues In Values.Where(Function(f) f.FieldType <> ModEnums.FieldType.Key)
+            For Each oField As CLS_FieldValues In Values.Where(Function(f) f.FieldType <> ModEnums.FieldType.Key AndAlso Not String.Equals(f.FieldName, KeyColumn(oBook), StringComparison.OrdinalIgnoreCase))
                 lParameters.Add(New SqlParameter("@p" & lParameters.Count, oField.GetSqlValue()))
                 lSet.Add(String.Format("[{0}] = @p{1}", oField.FieldName, lParameters.Count - 1))
             Next
