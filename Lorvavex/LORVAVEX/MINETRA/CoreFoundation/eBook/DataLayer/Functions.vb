@@ -37,7 +37,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.DataLayer
         End Function
 
         ''' <summary>Actualiza el registro Id; si Details no es Nothing, sus filas sustituyen a los detalles del registro. Devuelve las filas de encabezado afectadas.</summary>
-        Public Function UpdateinBook(ByVal Book As Object, ByVal Values As List(Of CLS_FieldValues), ByVal Details As List(Of List(Of CLS_FieldValues)), ByVal Id As Long, Optional ByVal ConnectionString As String = "") As Integer
+        Public Function UpdateinBook(ByVal Book As Object, ByVal Values As List(Of CLS_FieldValues), Optional ByVal Details As List(Of List(Of CLS_FieldValues)) = Nothing, Optional ByVal Id As Long = 0, Optional ByVal ConnectionString As String = "") As Integer
             Using Transaction As New CLS_SqlCommandWithTransaction(Connection(ConnectionString))
                 Dim Rows As Integer = UpdateinBook(Book, Values, Details, Id, Transaction)
                 Transaction.CommitTransaction()
