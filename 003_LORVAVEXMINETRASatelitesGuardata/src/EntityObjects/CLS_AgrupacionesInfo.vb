@@ -17,7 +17,7 @@ Namespace EntityObjects
 #Region "Constantes"
 
         Public Class FieldNames
-            Public Const Id As String = "NUM_DOC"
+            Public Const Id As String = "Id"
             Public Const Nombre As String = "Nombre"
             Public Const Descripcion As String = "Descripcion"
             Public Const ParentId As String = "ParentId"
