@@ -7,7 +7,7 @@ Imports LORVAVEX.PROCNASA.DataAccess
 Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.DataLayer
     ''' <summary>
     ''' Escritura de registros de libro. Book es el nombre (String) o el Id del libro; el encabezado va a su HeaderTable
-    ''' y cada fila de Details a su DetailTable con LinkColumn = Id del encabezado. Los campos FieldType.Key no se escriben.
+    ''' y cada fila de Details a su DetailTable con LinkColumn = Id del encabezado. Los campos FieldType.Key (y, al actualizar, la llave del libro) no se escriben.
     ''' </summary>
     Public Module Functions
         Public Function GetHeaderTableName(ByVal BookName As String, Optional ByVal ConnectionString As String = "") As String
@@ -37,7 +37,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.DataLayer
         End Function
 
         ''' <summary>Actualiza el registro Id; si Details no es Nothing, sus filas sustituyen a los detalles del registro. Devuelve las filas de encabezado afectadas.</summary>
-        Public Function UpdateinBook(ByVal Book As Object, ByVal Values As List(Of CLS_FieldValues), ByVal Details As List(Of List(Of CLS_FieldValues)), ByVal Id As Long, Optional ByVal ConnectionString As String = "") As Integer
+        Public Function UpdateinBook(ByVal Book As Object, ByVal Values As List(Of CLS_FieldValues), Optional ByVal Details As List(Of List(Of CLS_FieldValues)) = Nothing, Optional ByVal Id As Long = 0, Optional ByVal ConnectionString As String = "") As Integer
             Using Transaction As New CLS_SqlCommandWithTransaction(Connection(ConnectionString))
                 Dim Rows As Integer = UpdateinBook(Book, Values, Details, Id, Transaction)
                 Transaction.CommitTransaction()
@@ -49,7 +49,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.DataLayer
             Dim oBook As CLS_BookInfo = GetBook(Book, Transaction)
             Dim lParameters As New List(Of SqlParameter) From {New SqlParameter("@Id", Id)}
             Dim lSet As New List(Of String)
-            For Each oField As CLS_FieldValues In Values.Where(Function(f) f.FieldType <> ModEnums.FieldType.Key)
+            For Each oField As CLS_FieldValues In Values.Where(Function(f) f.FieldType <> ModEnums.FieldType.Key AndAlso Not String.Equals(f.FieldName, KeyColumn(oBook), StringComparison.OrdinalIgnoreCase))
                 lParameters.Add(New SqlParameter("@p" & lParameters.Count, oField.GetSqlValue()))
                 lSet.Add(String.Format("[{0}] = @p{1}", oField.FieldName, lParameters.Count - 1))
             Next
