@@ -140,7 +140,7 @@ CREATE TABLE gBitacora (
     Evento NVARCHAR(100) NULL,
     FechaDeEvento DATETIME NULL,
     SolicitudId INT NULL,
-    Bloqueado BIT NULL
+    Bloqueado BIT NOT NULL DEFAULT 0
 )
 GO
 -- CLS_AgrupacionesDAL filtra y borra por Id (su SQL); CLS_AgrupacionesInfo.FieldNames.Id dice NUM_DOC.

@@ -1,0 +1,49 @@
+Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.DataLayer
+Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
+
+''' <summary>Groupings of the gAgrupaciones book through CLS_AgrupacionesDAL.</summary>
+Public Class CLS_AgrupacionesDALTests
+    Implements IClassFixture(Of SqlServerFixture)
+
+    Public Sub New(ByVal Db As SqlServerFixture)
+    End Sub
+
+    <Fact>
+    Public Sub Insert_WritesOnlyAfterALookup_ReadsBack_UpdateChangesIt()
+        Dim oGrupo As New CLS_AgrupacionesInfo With {.Nombre = "Gastos Sin Clasificar", .Descripcion = "Pendientes", .ParentId = 4, .PrintFormaName = "F1",
+                                                     .Origen = "PRO", .TipoComprobante = "I", .IsDefault = True}
+        Assert.Equal(0, New CLS_AgrupacionesDAL().Insert(oGrupo))
+
+        Dim oDal As New CLS_AgrupacionesDAL
+        oDal.GetEntityObjects()
+        oGrupo.Id = oDal.Insert(oGrupo)
+        Dim oRead As CLS_AgrupacionesInfo = oDal.GetEntityObjects(oGrupo.Id)
+        Assert.Equal({"Gastos Sin Clasificar", "Pendientes", "F1", "PRO", "I"}, {oRead.Nombre, oRead.Descripcion, oRead.PrintFormaName, oRead.Origen, oRead.TipoComprobante})
+        Assert.Equal(4, oRead.ParentId)
+        Assert.True(oRead.IsDefault)
+
+        oGrupo.Descripcion = "Revisados"
+        oGrupo.IsDefault = False
+        Assert.Equal(1, oDal.Update(oGrupo))
+        oRead = oDal.GetEntityObjects(oGrupo.Id)
+        Assert.Equal("Revisados", oRead.Descripcion)
+        Assert.False(oRead.IsDefault)
+        Assert.Contains(oGrupo.Id, oDal.GetEntityObjects().Select(Function(a) a.Id))
+    End Sub
+
+    <Fact>
+    Public Sub Lookups_SinClasificarBySuffix_DefaultByExactValues_DefaultsAndProveedores()
+        Dim oDal As New CLS_AgrupacionesDAL
+        oDal.GetEntityObjects()
+        Dim iSin As Integer = oDal.Insert(New CLS_AgrupacionesInfo With {.Nombre = "Ingresos Sin Clasificar", .Origen = "CLI", .TipoComprobante = "E", .IsDefault = True})
+        Dim iOtro As Integer = oDal.Insert(New CLS_AgrupacionesInfo With {.Nombre = "Compras", .Origen = "PRO", .TipoComprobante = "E"})
+
+        Assert.Equal(iSin, oDal.GetAgrupacionSinClasificar("CLI", "E").Id)
+        Assert.Null(oDal.GetAgrupacionSinClasificar("PRO", "E"))
+        Assert.Equal(iOtro, oDal.VerificaAgrupacionDefault("PRO", "E", "Compras"))
+        Assert.Equal(0, oDal.VerificaAgrupacionDefault("PRO", "E", "Sin Clasificar"))
+        Assert.Contains(iSin, oDal.GetAgreupacionesDefault().Select(Function(a) a.Id))
+        Assert.DoesNotContain(iOtro, oDal.GetAgreupacionesDefault().Select(Function(a) a.Id))
+        Assert.Contains(iOtro, oDal.GetAgrupacionesProveedores().Rows.Cast(Of DataRow).Select(Function(r) CInt(r("Id"))))
+    End Sub
+End Class
