@@ -18,6 +18,7 @@ static class TSql
         (@"\b0x([0-9A-F]*)\b", "X'$1'"),
         (@"\(\s*MAX\s*\)", ""),
         (@"\bSCOPE_IDENTITY\s*\(\s*\)|@@IDENTITY", "last_insert_rowid()"),
+        (@"@@ROWCOUNT\b", "changes()"),
         (@"\b(BIG)?INT\s+(NOT\s+NULL\s+)?IDENTITY\s*(\(\s*\d+\s*,\s*\d+\s*\))?\s*(NOT\s+NULL\s+)?PRIMARY\s+KEY(\s+CLUSTERED)?", "INTEGER PRIMARY KEY AUTOINCREMENT"),
     };
 
