@@ -110,6 +110,11 @@ Namespace DataLayer
         End Structure
 #End Region
 
+        ''' <summary>La cadena de conexión es la del sistema mientras el llamador no fije otra (la clase de negocio crea la DAL sin fijarla).</summary>
+        Public Sub New()
+            ConnectionString = LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString
+        End Sub
+
         Public Function GetEntityObjects(ByVal Row As DataRow) As CLS_gMaestraInfo
             Return GetEntityObjects(Row, Me.FieldName)
         End Function

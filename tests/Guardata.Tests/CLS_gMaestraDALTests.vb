@@ -1,0 +1,53 @@
+Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.DataLayer
+Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
+
+''' <summary>The master ledger of invoices (gMaestra): a row written by Insert reads back by its UUID, and Update rewrites it.</summary>
+Public Class CLS_gMaestraDALTests
+    Implements IClassFixture(Of SqlServerFixture)
+
+    Public Sub New(ByVal Db As SqlServerFixture)
+    End Sub
+
+    Private Shared Function Factura(ByVal UUID As String) As CLS_gMaestraInfo
+        Return New CLS_gMaestraInfo With {.uuid = UUID, .Serie = "A", .Folio = "101", .Origen = "Clientes", .TipoComprobante = "I", .RFCEmisor = "AAA010101AAA",
+            .RazonSocialReceptor = "Cliente Uno", .FechaTimbrado = New Date(2023, 3, 5, 10, 30, 0), .Año = 2023, .Mes = "Marzo", .Subtotal = 100, .Iva = 16, .Total = 116, .Cancelado = True}
+    End Function
+
+    <Fact>
+    Public Sub Insert_RowReadsBackByUUID_UnknownUUIDGivesNothing()
+        Dim oDal As New CLS_gMaestraDAL
+        Dim iId As Integer = oDal.Insert(Factura("11111111-AAAA-4000-8000-000000000001"), oDal.FieldName)
+        Assert.True(iId > 0)
+
+        Dim oRead As CLS_gMaestraInfo = oDal.GetEntityObjectsByUUID("11111111-AAAA-4000-8000-000000000001", oDal.FieldName)
+        Assert.Equal(iId, oRead.ID)
+        Assert.Equal("A101", oRead.Serie & oRead.Folio)
+        Assert.Equal("Cliente Uno", oRead.RazonSocialReceptor)
+        Assert.Equal(New Date(2023, 3, 5, 10, 30, 0), oRead.FechaTimbrado)
+        Assert.Equal(2023, oRead.Año)
+        Assert.Equal(116.0, oRead.Total)
+        Assert.True(oRead.Cancelado)
+        Assert.False(oRead.IsValid)
+        Assert.Equal(Date.MinValue, oRead.FechaPago)
+        Assert.Null(oDal.GetEntityObjectsByUUID("11111111-AAAA-4000-8000-00000000FFFF", oDal.FieldName))
+    End Sub
+
+    <Fact>
+    Public Sub Update_RewritesTheRowOfItsID_UnsetStampDateKeepsTheStoredOne()
+        Dim oDal As New CLS_gMaestraDAL
+        Dim oInfo As CLS_gMaestraInfo = Factura("11111111-AAAA-4000-8000-000000000002")
+        oInfo.ID = oDal.Insert(oInfo, oDal.FieldName)
+        oInfo.Total = 232.5
+        oInfo.Cancelado = False
+        oInfo.FechaTimbrado = Nothing
+        oInfo.FechaPago = New Date(2023, 4, 1)
+
+        Assert.Equal(1, oDal.Update(oInfo, oDal.FieldName))
+        Dim oRead As CLS_gMaestraInfo = oDal.GetEntityObjectsByUUID("11111111-AAAA-4000-8000-000000000002", oDal.FieldName)
+        Assert.Equal(232.5, oRead.Total)
+        Assert.False(oRead.Cancelado)
+        Assert.Equal(New Date(2023, 4, 1), oRead.FechaPago)
+        Assert.Equal(New Date(2023, 3, 5, 10, 30, 0), oRead.FechaTimbrado)
+        Assert.Equal("Marzo", oRead.Mes)
+    End Sub
+End Class
