@@ -1,0 +1,52 @@
+Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
+Imports LORVAVEX.MINETRA.Satelites.NorlaVik.DataLayer.Complementos
+
+''' <summary>NorlaVik's received payments: the payments of a complement (IDENC = the complement) with the related documents of each payment.</summary>
+Public Class CLS_RecepcionPagosDAOTests
+    Implements IClassFixture(Of SqlServerFixture)
+
+    Public Sub New(ByVal Db As SqlServerFixture)
+    End Sub
+
+    Private Shared Function Pago(ByVal Complemento As Integer) As CLS_Pago
+        Return New CLS_Pago With {.OperacionId = Complemento, .CuentaPago = "1020-001", .FechaPago = "2023-05-10", .FormaDePagoP = "03", .MonedaP = "MXN", .TipoCambioP = "1",
+            .Monto = "1160.00", .NumOperacion = "OP-1", .RFC = "XAXX010101000", .NoDeControl = "NC-1"}
+    End Function
+
+    <Fact>
+    Public Sub Insert2_PaymentAndItsDocumentReadBackByComplement()
+        Dim oDao As New CLS_RecepcionPagosDAO
+        Dim iPago As Integer = oDao.Insert2(Pago(71))
+        oDao.Insert3(New CLS_DoctoRelacionado With {.OperacionId = iPago, .IdDocumento = "33333333-CCCC-4000-8000-000000000001", .Serie = "A", .Folio = "15", .MonedaDR = "MXN",
+            .MetodoDePagoDR = "PPD", .NumParcialidad = "1", .ImpSaldoAnt = "1160.00", .ImpPagado = "1160.00", .ImpSaldoInsoluto = "0.00"})
+
+        Dim oLeido As CLS_Pago = Assert.Single(oDao.GetComplementoByOperationId2(71))
+        Assert.Equal(iPago, oLeido.Id)
+        Assert.Equal("1020-001", oLeido.CuentaPago)
+        Assert.Equal(New Date(2023, 5, 10), CDate(oLeido.FechaPago))
+        Assert.Equal("1160.00", oLeido.Monto)
+        Assert.Equal("NC-1", oLeido.NoDeControl)
+        Dim oDocto As CLS_DoctoRelacionado = Assert.Single(oLeido.Documentos)
+        Assert.Equal("33333333-CCCC-4000-8000-000000000001", oDocto.IdDocumento)
+        Assert.Equal("0.00", oDocto.ImpSaldoInsoluto)
+        Assert.Empty(oLeido.Impuestos)
+        Assert.Empty(oDao.GetComplementoByOperationId2(72))
+    End Sub
+
+    <Fact>
+    Public Sub Update2_RewritesThePaymentButNotItsComplementNorControlNumber()
+        Dim oDao As New CLS_RecepcionPagosDAO
+        Dim oPago As CLS_Pago = Pago(81)
+        oPago.Id = oDao.Insert2(oPago)
+        oPago.Monto = "500.00"
+        oPago.CuentaPago = "1020-002"
+        oPago.OperacionId = 82
+        oPago.NoDeControl = "NC-2"
+
+        Assert.Equal(oPago.Id, oDao.Update2(oPago))
+        Dim oLeido As CLS_Pago = Assert.Single(oDao.GetComplementoByOperationId2(81))
+        Assert.Equal("500.00", oLeido.Monto)
+        Assert.Equal("1020-002", oLeido.CuentaPago)
+        Assert.Equal("NC-1", oLeido.NoDeControl)
+    End Sub
+End Class
