@@ -1,5 +1,6 @@
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.DataLayer
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
+Imports LORVAVEX.PROCNASA.DataAccess
 
 ''' <summary>The master ledger of invoices (gMaestra): a row written by Insert reads back by its UUID, and Update rewrites it.</summary>
 Public Class CLS_gMaestraDALTests
@@ -49,5 +50,27 @@ Public Class CLS_gMaestraDALTests
         Assert.Equal(New Date(2023, 4, 1), oRead.FechaPago)
         Assert.Equal(New Date(2023, 3, 5, 10, 30, 0), oRead.FechaTimbrado)
         Assert.Equal("Marzo", oRead.Mes)
+    End Sub
+    <Fact>
+    Public Sub InsertAndUpdateInTransaction_WriteOnCommitOnly()
+        Dim oDal As New CLS_gMaestraDAL
+        Dim oInfo As CLS_gMaestraInfo = Factura("11111111-AAAA-4000-8000-000000000003")
+        Using oTransaction As New CLS_SqlCommandWithTransaction(oDal.ConnectionString)
+            oInfo.ID = oDal.Insert(oInfo, oTransaction)
+            oInfo.PolizaGenerada = True
+            oInfo.FechaGeneracionPoliza = New Date(2023, 7, 1)
+            Assert.Equal(1, oDal.Update(oInfo, oTransaction))
+            Assert.Equal(oInfo.ID, oDal.GetEntityObjectsByUUID("11111111-AAAA-4000-8000-000000000003", oTransaction).ID)
+        End Using
+        Assert.Null(oDal.GetEntityObjectsByUUID("11111111-AAAA-4000-8000-000000000003", oDal.FieldName))
+
+        Using oTransaction As New CLS_SqlCommandWithTransaction(oDal.ConnectionString)
+            oInfo.ID = oDal.Insert(oInfo, oTransaction)
+            oTransaction.CommitTransaction()
+        End Using
+        Dim oRead As CLS_gMaestraInfo = oDal.GetEntityObjectsByUUID("11111111-AAAA-4000-8000-000000000003", oDal.FieldName)
+        Assert.True(oRead.PolizaGenerada)
+        Assert.Equal(New Date(2023, 7, 1), oRead.FechaGeneracionPoliza)
+        Assert.Equal(116.0, oRead.Total)
     End Sub
 End Class
