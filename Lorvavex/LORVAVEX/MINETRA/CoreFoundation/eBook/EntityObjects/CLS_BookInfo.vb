@@ -7,5 +7,8 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
         Public Property DetailTable As String = ""
         Public Property PrimaryKey As String = ""
         Public Property LinkColumn As String = ""
+        Public Property Description As String = ""
+        ''' <summary>El libro lleva detalle (renglones) además del encabezado.</summary>
+        Public Property IsForModule As Boolean
     End Class
 End Namespace
