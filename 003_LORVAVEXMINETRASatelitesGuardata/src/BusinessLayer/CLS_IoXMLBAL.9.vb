@@ -24,7 +24,7 @@ Namespace BusinessLayer
         ''' gComprobanteInfo is filled in place, and fields not reached below keep their earlier
         ''' values.
         ''' </summary>
-        Public Function CreategComprobanteObject3_3(ByVal gComprobanteInfo As CLS_gComprobanteInfo _
+        Public Overloads Function CreategComprobanteObject3_3(ByVal gComprobanteInfo As CLS_gComprobanteInfo _
                                             , ByVal Comprobante As cfdv3_3.Comprobante _
                                             , ByVal FullFileName As String) As CLS_gComprobanteInfo
             Try

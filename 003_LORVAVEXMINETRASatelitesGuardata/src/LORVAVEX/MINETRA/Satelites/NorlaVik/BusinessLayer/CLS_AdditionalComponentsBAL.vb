@@ -7,7 +7,7 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.InternalBooks
 Imports LORVAVEX.MINETRA.Satelites.NorlaVik.EntityObjects
 Imports LORVAVEX.PROCNASA.DataAccess
 
-Namespace Global.LORVAVEX.MINETRA.Satelites.NorlaVik.BusinessLayer
+Namespace BusinessLayer
 
 Partial Public Class CLS_AdditionalComponentsBAL
 

@@ -6,7 +6,7 @@ Imports LORVAVEX.MINETRA.Satelites.NorlaVik.EntityObjects
 Imports LORVAVEX.PROCNASA.DataAccess
 Imports LORVAVEX.MINETRA.Satelites.NorlaVik.BusinessLayer
 
-Namespace Global.LORVAVEX.MINETRA.Satelites.NorlaVik.BusinessLayer
+Namespace BusinessLayer
     Partial Public Class CLS_IoXMLBAL
 
         Partial Public Class CLS_Interface2NorlaVik

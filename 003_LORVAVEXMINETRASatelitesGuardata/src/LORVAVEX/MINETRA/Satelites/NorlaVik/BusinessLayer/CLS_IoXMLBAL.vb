@@ -11,7 +11,7 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.DefaultBooks
 Imports LORVAVEX.MINETRA.Satelites.NorlaVik.BusinessLayer
 Imports System.Xml.XPath
 
-Namespace Global.LORVAVEX.MINETRA.Satelites.NorlaVik.BusinessLayer
+Namespace BusinessLayer
 
 
     ''' <summary>
