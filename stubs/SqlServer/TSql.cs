@@ -17,6 +17,7 @@ static class TSql
         (@"\bN'", "'"),
         (@"\b0x([0-9A-F]*)\b", "X'$1'"),
         (@"\(\s*MAX\s*\)", ""),
+        (@"@@ROWCOUNT\b", "changes()"),
         (@"\bSCOPE_IDENTITY\s*\(\s*\)|@@IDENTITY", "last_insert_rowid()"),
         (@"\b(BIG)?INT\s+(NOT\s+NULL\s+)?IDENTITY\s*(\(\s*\d+\s*,\s*\d+\s*\))?\s*(NOT\s+NULL\s+)?PRIMARY\s+KEY(\s+CLUSTERED)?", "INTEGER PRIMARY KEY AUTOINCREMENT"),
     };
