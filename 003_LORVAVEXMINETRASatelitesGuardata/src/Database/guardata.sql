@@ -239,6 +239,19 @@ CREATE TABLE gMaestraObservaciones (
     Estatus NVARCHAR(50) NULL
 )
 GO
+-- Series y sucursales asignadas a cada usuario (CatUserSerie, CatUserSucursal).
+CREATE TABLE Aud_UserSerie (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    AsignadoAUsuario NVARCHAR(50) NULL,
+    Serie NVARCHAR(15) NULL
+)
+GO
+CREATE TABLE Aud_UserSucursal (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    AsignadoAUsuario NVARCHAR(50) NULL,
+    Sucursal NVARCHAR(100) NULL
+)
+GO
 -- Columnas con los nombres de AddendasBook.Tags que usa CLS_AddendaDAO.
 CREATE TABLE eFact_Addendas (
     Id INT IDENTITY(1,1) PRIMARY KEY,
@@ -375,6 +388,8 @@ INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gRetenciones', N'gR
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gTraslados', N'gTraslados', N'Id')
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gCFDIRelacionado', N'gCFDIRelacionado', N'num_doc')
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gMaestraObservaciones', N'gMaestraObservaciones', N'Id')
+INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'Aud_UserSerie', N'Aud_UserSerie', N'Id')
+INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'Aud_UserSucursal', N'Aud_UserSucursal', N'Id')
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'eFact_Addendas', N'eFact_Addendas', N'Id')
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'eFact_OperType', N'eFact_OperType', N'ID')
 INSERT INTO eBooks (Name, HeaderTable, DetailTable, PrimaryKey, LinkColumn) VALUES (N'eduBOOK_COS_SERIES', N'eduBOOK_COS_SERIES', N'eduBOOK_COS_SERIES_DET', N'Id', N'Id_Master')
