@@ -252,6 +252,19 @@ CREATE TABLE Aud_UserSucursal (
     Sucursal NVARCHAR(100) NULL
 )
 GO
+-- Encabezados de facturas DIOT y archivos XML que lee y borra CLS_DIOT_DAL.
+CREATE TABLE ELE_HEADER_INVOICE_DIOT (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    BookCode NVARCHAR(50) NULL,
+    Row NVARCHAR(50) NULL
+)
+GO
+CREATE TABLE ELE_ARCHIVES (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    ArchiveName NVARCHAR(260) NULL,
+    ArchiveContent NVARCHAR(MAX) NULL
+)
+GO
 -- Columnas con los nombres de AddendasBook.Tags que usa CLS_AddendaDAO.
 CREATE TABLE eFact_Addendas (
     Id INT IDENTITY(1,1) PRIMARY KEY,
