@@ -18,6 +18,7 @@ static class TSql
         (@"\b0x([0-9A-F]*)\b", "X'$1'"),
         (@"\(\s*MAX\s*\)", ""),
         (@"@@ROWCOUNT\b", "changes()"),
+        (@"\binformation_schema\.Columns\b", "(SELECT m.name AS TABLE_NAME, c.name AS COLUMN_NAME FROM sqlite_master m JOIN pragma_table_info(m.name) c WHERE m.type = 'table')"),
         (@"\bSCOPE_IDENTITY\s*\(\s*\)|@@IDENTITY", "last_insert_rowid()"),
         (@"\b(BIG)?INT\s+(NOT\s+NULL\s+)?IDENTITY\s*(\(\s*\d+\s*,\s*\d+\s*\))?\s*(NOT\s+NULL\s+)?PRIMARY\s+KEY(\s+CLUSTERED)?", "INTEGER PRIMARY KEY AUTOINCREMENT"),
     };

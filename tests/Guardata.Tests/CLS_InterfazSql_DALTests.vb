@@ -1,0 +1,41 @@
+Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.DataLayer
+
+''' <summary>An outside table of CFDI to import, read, paged, marked and cleaned through CLS_InterfazSql_DAL.</summary>
+Public Class CLS_InterfazSql_DALTests
+    Implements IClassFixture(Of SqlServerFixture)
+
+    Private ReadOnly oDb As SqlServerFixture
+
+    Public Sub New(ByVal Db As SqlServerFixture)
+        oDb = Db
+    End Sub
+
+    <Fact>
+    Public Sub ImportTable_ReadMarkCountPageAndDeleteProcessed()
+        oDb.Execute("CREATE TABLE ExtCFDI (UUID NVARCHAR(60) NULL, Total DECIMAL(18,2) NULL, Estatus NVARCHAR(10) NULL)")
+        oDb.Execute("INSERT INTO ExtCFDI (UUID, Total) VALUES ('UUID-0001', 10); INSERT INTO ExtCFDI (UUID, Total) VALUES ('UUID-0002', 20); INSERT INTO ExtCFDI (UUID, Total) VALUES ('12345', 30)")
+        Dim oDal As New CLS_InterfazSql_DAL
+        Dim dt As DataTable = oDal.GetComprobantes("ExtCFDI", "UUID, Total", "MW_HById.Total > 15")
+        Assert.Equal("ExtCFDI", dt.TableName)
+        Assert.Equal({"12345", "UUID-0002"}, dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("UUID"))).OrderBy(Function(s) s))
+
+        Assert.Equal(1, oDal.UpdateExternalImportationStatus("ExtCFDI", "UUID", "UUID-0001", "Estatus", "OK"))
+        Assert.Equal(0, oDal.UpdateExternalImportationStatus("ExtCFDI", "UUID", "12345", "Estatus", "OK"))
+        Assert.Contains("UUID/Folio unico del CFDI a actualizar es requerido", Assert.Throws(Of Exception)(Function() oDal.UpdateExternalImportationStatus("ExtCFDI", "UUID", " ", "Estatus", "OK")).Message)
+        Assert.Equal(1, oDal.GetTotalCFDI("ExtCFDI", "Estatus = 'OK'"))
+        Assert.Equal(3, oDal.GetTotalCFDI("ExtCFDI", ""))
+
+        Assert.Equal({"UUID-0001", "UUID-0002"}, oDal.GetCFDIByRange("ExtCFDI", 1, 2, "", "UUID").Rows.Cast(Of DataRow).Select(Function(r) CStr(r("UUID"))).OrderBy(Function(s) s))
+
+        Assert.Equal(1, oDal.DeleteProcessed("ExtCFDI", "Estatus"))
+        Assert.Equal(2, oDal.GetTotalCFDI("ExtCFDI", ""))
+    End Sub
+
+    <Fact>
+    Public Sub GetTableColumns_NamesTheTableColumns_UnknownTableGivesNothing()
+        oDb.Execute("CREATE TABLE ExtColumnas (UUID NVARCHAR(60) NULL, Total DECIMAL(18,2) NULL, Estatus NVARCHAR(10) NULL)")
+        Dim oDal As New CLS_InterfazSql_DAL
+        Assert.Equal({"UUID", "Total", "Estatus"}, oDal.GetTableColumns("ExtColumnas"))
+        Assert.Null(oDal.GetTableColumns("NoExiste"))
+    End Sub
+End Class
