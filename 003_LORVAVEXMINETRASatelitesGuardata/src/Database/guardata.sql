@@ -239,6 +239,32 @@ CREATE TABLE gMaestraObservaciones (
     Estatus NVARCHAR(50) NULL
 )
 GO
+-- Series y sucursales asignadas a cada usuario (CatUserSerie, CatUserSucursal).
+CREATE TABLE Aud_UserSerie (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    AsignadoAUsuario NVARCHAR(50) NULL,
+    Serie NVARCHAR(15) NULL
+)
+GO
+CREATE TABLE Aud_UserSucursal (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    AsignadoAUsuario NVARCHAR(50) NULL,
+    Sucursal NVARCHAR(100) NULL
+)
+GO
+-- Encabezados de facturas DIOT y archivos XML que lee y borra CLS_DIOT_DAL.
+CREATE TABLE ELE_HEADER_INVOICE_DIOT (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    BookCode NVARCHAR(50) NULL,
+    Row NVARCHAR(50) NULL
+)
+GO
+CREATE TABLE ELE_ARCHIVES (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    ArchiveName NVARCHAR(260) NULL,
+    ArchiveContent NVARCHAR(MAX) NULL
+)
+GO
 -- Columnas con los nombres de AddendasBook.Tags que usa CLS_AddendaDAO.
 CREATE TABLE eFact_Addendas (
     Id INT IDENTITY(1,1) PRIMARY KEY,
@@ -375,6 +401,8 @@ INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gRetenciones', N'gR
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gTraslados', N'gTraslados', N'Id')
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gCFDIRelacionado', N'gCFDIRelacionado', N'num_doc')
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gMaestraObservaciones', N'gMaestraObservaciones', N'Id')
+INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'Aud_UserSerie', N'Aud_UserSerie', N'Id')
+INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'Aud_UserSucursal', N'Aud_UserSucursal', N'Id')
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'eFact_Addendas', N'eFact_Addendas', N'Id')
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'eFact_OperType', N'eFact_OperType', N'ID')
 INSERT INTO eBooks (Name, HeaderTable, DetailTable, PrimaryKey, LinkColumn) VALUES (N'eduBOOK_COS_SERIES', N'eduBOOK_COS_SERIES', N'eduBOOK_COS_SERIES_DET', N'Id', N'Id_Master')
