@@ -44,7 +44,22 @@ GO
 CREATE TABLE eBook_Reports (
     Id INT IDENTITY(1,1) PRIMARY KEY,
     Name NVARCHAR(100) NOT NULL,
-    SQLStatement NVARCHAR(MAX) NULL
+    SQLStatement NVARCHAR(MAX) NULL,
+    Description NVARCHAR(MAX) NULL,
+    ReportType INT NOT NULL DEFAULT 0,
+    ActualizarPorChk BIT NOT NULL DEFAULT 1
+)
+GO
+CREATE TABLE eBook_ReportQuestions (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    ReportId INT NOT NULL,
+    FilterName NVARCHAR(100) NOT NULL,
+    FilterPrompt NVARCHAR(MAX) NULL,
+    FieldType NVARCHAR(50) NULL,
+    CompareOperator NVARCHAR(50) NULL,
+    Obligatorio BIT NOT NULL DEFAULT 0,
+    DefaultValue NVARCHAR(MAX) NULL,
+    HelpId INT NOT NULL DEFAULT 0
 )
 GO
 CREATE TABLE Aud_FielTemporal (

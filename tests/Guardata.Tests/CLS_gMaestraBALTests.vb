@@ -1,0 +1,84 @@
+Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer
+Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
+Imports LORVAVEX.PROCNASA.BackgroundTask
+
+''' <summary>CLS_gMaestraBAL's look-ups of the master ledger (XML, acuse, by month, paged, by day) and the report catalog's Save.</summary>
+Public Class CLS_gMaestraBALTests
+    Implements IClassFixture(Of SqlServerFixture)
+
+    Private ReadOnly oDb As SqlServerFixture
+
+    Public Sub New(ByVal Db As SqlServerFixture)
+        oDb = Db
+    End Sub
+
+    Private Shared Function Alta(ByVal oBal As CLS_gMaestraBAL, ByVal UUID As String, ByVal Origen As String, ByVal Cancelado As Boolean, ByVal Dia As Integer) As Integer
+        Dim oInfo As New CLS_gMaestraInfo With {.uuid = UUID, .Origen = Origen, .RFCEmisor = "EMI010101AAA", .RFCReceptor = "REC010101AAA", .Mes = "Julio", .Año = 2031,
+            .FechaTimbrado = New Date(2031, 7, Dia, 9, 0, 0), .XML = "<cfdi " & UUID & "/>", .AcuseCancelado = "acuse " & UUID, .Cancelado = Cancelado, .Total = 10}
+        Return oBal.gMaestraDAL.Insert(oInfo, oBal.gMaestraDAL.FieldName)
+    End Function
+
+    <Fact>
+    Public Sub LookUps_ReadTheRowsOfTheirMonthOriginDayAndPage()
+        Dim oBal As New CLS_gMaestraBAL
+        Dim iId1 As Integer = Alta(oBal, "B1B1B1B1-0000-4000-8000-000000000001", "Clientes", False, 3)
+        Dim iId2 As Integer = Alta(oBal, "B1B1B1B1-0000-4000-8000-000000000002", "Proveedores", True, 3)
+        Dim iId3 As Integer = Alta(oBal, "B1B1B1B1-0000-4000-8000-000000000003", "Clientes", False, 4)
+
+        Assert.Equal("<cfdi B1B1B1B1-0000-4000-8000-000000000001/>", oBal.GetXML(iId1))
+        Assert.Equal("<cfdi B1B1B1B1-0000-4000-8000-000000000002/>", oBal.GetXML("B1B1B1B1-0000-4000-8000-000000000002"))
+        Assert.Equal("B1B1B1B1-0000-4000-8000-000000000003", oBal.GetUUIDLByID(CStr(iId3)))
+        Assert.Equal("acuse B1B1B1B1-0000-4000-8000-000000000002", oBal.GetAcuseCancelado(iId2))
+        Assert.Equal("", oBal.GetAcuseCancelado("FFFFFFFF-0000-4000-8000-000000000009"))
+
+        Dim lMes As List(Of CLS_gMaestraInfo) = oBal.GetEntityObjectsbyMesAño("Julio", 2031, False, "'Clientes'")
+        Assert.Equal({iId1, iId3}, lMes.Select(Function(i) i.ID).ToArray)
+        Assert.Equal("", lMes(0).XML)
+        lMes = oBal.GetEntityObjectsbyMesAño("Julio", 2031, True, oBal.gMaestraDAL.FieldName, "Clientes, Proveedores")
+        Assert.Equal(3, lMes.Count)
+        Assert.Equal("<cfdi B1B1B1B1-0000-4000-8000-000000000003/>", lMes(2).XML)
+
+        Dim oAviso As New CLS_BackgroundCallBack
+        Dim iAvisados As Integer = -1
+        AddHandler oAviso.Fired, Sub(r) iAvisados = r.IntValue
+        Dim lPagina As List(Of CLS_gMaestraInfo) = oBal.GetEntityObjectsbyMesAñoNewSP("Julio", 2031, False, "ana", Nothing, Nothing, False, 2, 1, "Clientes,Proveedores", New List(Of Integer), False, oAviso, "", "", "")
+        Assert.Equal({iId3}, lPagina.Select(Function(i) i.ID).ToArray)
+        Assert.Equal(1, iAvisados)
+        lPagina = oBal.GetEntityObjectsbyMesAñoNewSP("", 0, False, "ana", New Date(2031, 7, 3), New Date(2031, 7, 3), True, 1, 10, "Clientes,Proveedores", Nothing, True, Nothing, "REC010101AAA", "", "")
+        Assert.Equal({iId1, iId2}, lPagina.Select(Function(i) i.ID).ToArray)
+
+        Dim dtDia As DataTable = oBal.GetComprobantesSAT(New Date(2031, 7, 4), "Clientes", "XXX010101XXX,EMI010101AAA")
+        Assert.Equal({CLng(iId3)}, dtDia.Rows.Cast(Of DataRow).Select(Function(r) CLng(r("ID"))).ToArray)
+        Assert.Equal(0, oBal.GetComprobantesSAT(New Date(2031, 7, 4), "Clientes", "XXX010101XXX").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub ReportSave_InsertsThenUpdatesTheReportAndReplacesItsQuestions()
+        Dim oReportBAL As New CLS_ReportBAL
+        Dim oReport As New CLS_ReportInfo With {.Name = "B1_Reporte", .Description = "Prueba", .ReportType = CLS_ReportInfo.eReportType.CrossTab, .SQLStatement = "SELECT 1"}
+        Dim lQuestions As New List(Of CLS_ReportQuestionInfo) From {
+            New CLS_ReportQuestionInfo With {.FilterName = "Anio", .FieldType = CLS_ReportQuestionInfo.eFieldType.NumberInteger, .CompareOperator = CLS_ReportQuestionInfo.eCompareOperator.Igual_A, .Obligatorio = True, .HelpId = 7},
+            New CLS_ReportQuestionInfo With {.FilterName = "Fecha", .FieldType = "Varchar", .CompareOperator = "-", .DefaultValue = "2031-07-01"}}
+        Dim iId As Integer = oReportBAL.Save(oReport, lQuestions)
+        Assert.True(iId > 0)
+        Assert.Equal(iId, oReport.Id)
+
+        Dim oRead As CLS_ReportInfo = oReportBAL.GetReport("B1_Reporte")
+        Assert.Equal({"Prueba", "SELECT 1"}, {oRead.Description, oRead.SQLStatement})
+        Assert.Equal(CLS_ReportInfo.eReportType.CrossTab, oRead.ReportType)
+        Assert.True(oRead.ActualizarPorChk)
+        Dim sWhere As String = " FROM eBook_ReportQuestions WHERE ReportId = " & iId & " AND FilterName = "
+        Assert.Equal({"NumberInteger", "Igual_A", "7"}, {CStr(oDb.Execute("SELECT FieldType" & sWhere & "'Anio'")), CStr(oDb.Execute("SELECT CompareOperator" & sWhere & "'Anio'")), CStr(oDb.Execute("SELECT HelpId" & sWhere & "'Anio'"))})
+        Assert.Equal({"Varchar", "-", "2031-07-01"}, {CStr(oDb.Execute("SELECT FieldType" & sWhere & "'Fecha'")), CStr(oDb.Execute("SELECT CompareOperator" & sWhere & "'Fecha'")), CStr(oDb.Execute("SELECT DefaultValue" & sWhere & "'Fecha'"))})
+
+        oRead.ActualizarPorChk = False
+        oRead.SQLStatement = "SELECT 2"
+        Assert.Equal(iId, oReportBAL.Save(oRead, lQuestions.Take(1).ToList))
+        oRead = oReportBAL.GetReport("B1_Reporte")
+        Assert.Equal("SELECT 2", oRead.SQLStatement)
+        Assert.False(oRead.ActualizarPorChk)
+        Assert.Equal(1, CInt(oDb.Execute("SELECT COUNT(*) FROM eBook_ReportQuestions WHERE ReportId = " & iId)))
+    End Sub
+End Class
