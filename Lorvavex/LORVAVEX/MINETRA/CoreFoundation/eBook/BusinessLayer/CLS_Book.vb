@@ -1,6 +1,5 @@
-Imports System.Data.SqlClient
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.DataLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
-Imports LORVAVEX.PROCNASA.DataAccess
 
 Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
     Public Class CLS_Book
@@ -8,10 +7,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
 
         ''' <summary>Busca el libro por nombre en el catálogo; un libro desconocido da un CLS_BookInfo vacío.</summary>
         Public Function GetBook(ByVal BookName As String) As CLS_BookInfo
-            Dim dt As DataTable = SqlHelper.ExecuteDatatable("SELECT Id, Name, HeaderTable, DetailTable FROM eBooks WHERE Name = @Name", ConnectionString, New SqlParameter("@Name", BookName))
-            If dt.Rows.Count = 0 Then Return New CLS_BookInfo
-            Dim dr As DataRow = dt.Rows(0)
-            Return New CLS_BookInfo With {.Id = CInt(dr("Id")), .Name = dr("Name").ToString, .HeaderTable = dr("HeaderTable").ToString, .DetailTable = dr("DetailTable").ToString}
+            Return New CLS_MAESTRA With {.ConnectionString = ConnectionString}.GetBook(BookName)
         End Function
     End Class
 End Namespace
