@@ -1,5 +1,5 @@
 Namespace EntityObjects
-    Public Class CLS_OperacionInfo
+    Partial Public Class CLS_OperacionInfo
 
 #Region "Propiedades"
 

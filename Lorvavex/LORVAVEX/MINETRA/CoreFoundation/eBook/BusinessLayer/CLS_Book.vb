@@ -13,5 +13,10 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
             Dim dr As DataRow = dt.Rows(0)
             Return New CLS_BookInfo With {.Id = CInt(dr("Id")), .Name = dr("Name").ToString, .HeaderTable = dr("HeaderTable").ToString, .DetailTable = dr("DetailTable").ToString}
         End Function
+
+        ''' <summary>Nombre del libro con ese Id; vacío si no está en el catálogo.</summary>
+        Public Function GetBookName(ByVal BookId As Integer) As String
+            Return New DataLayer.CLS_MAESTRA With {.ConnectionString = ConnectionString}.GetBook(BookId).Name
+        End Function
     End Class
 End Namespace
