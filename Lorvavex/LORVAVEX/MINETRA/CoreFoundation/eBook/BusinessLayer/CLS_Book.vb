@@ -9,5 +9,10 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
         Public Function GetBook(ByVal BookName As String) As CLS_BookInfo
             Return New CLS_MAESTRA With {.ConnectionString = ConnectionString}.GetBook(BookName)
         End Function
+
+        ''' <summary>Nombre del libro con ese Id; vacío si no está en el catálogo.</summary>
+        Public Function GetBookName(ByVal BookId As Integer) As String
+            Return New DataLayer.CLS_MAESTRA With {.ConnectionString = ConnectionString}.GetBook(BookId).Name
+        End Function
     End Class
 End Namespace
