@@ -7,7 +7,7 @@ Namespace DataLayer
     Partial Public Class CLS_gMaestraDAL
         Private headerTableName As String
         Private connectionStringValue As String
-        Private BooksList As List(Of GuardataBooks)
+        Public BooksList As List(Of GuardataBooks)
         Private _wsid As Integer
         Private _mid As Integer
 
