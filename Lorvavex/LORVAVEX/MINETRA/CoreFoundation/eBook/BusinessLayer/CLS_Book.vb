@@ -14,5 +14,15 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
         Public Function GetBookName(ByVal BookId As Integer) As String
             Return New DataLayer.CLS_MAESTRA With {.ConnectionString = ConnectionString}.GetBook(BookId).Name
         End Function
+
+        ''' <summary>Id del libro con ese nombre; 0 si no está en el catálogo.</summary>
+        Public Function GetId(ByVal BookName As String) As Integer
+            Return GetBook(BookName).Id
+        End Function
+
+        ''' <summary>Corre la consulta dada (SQL que busca el libro): True si da algún renglón.</summary>
+        Public Function ChkifBookExists(ByVal Query As String) As Boolean
+            Return LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(Query, ConnectionString).Rows.Count > 0
+        End Function
     End Class
 End Namespace

@@ -10,5 +10,17 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
         Public Property Description As String = ""
         ''' <summary>El libro lleva detalle (renglones) además del encabezado.</summary>
         Public Property IsForModule As Boolean
+        Public Property ActualFolio As Integer
+        Public Property InitialFolio As Integer
+        Public Property LastUser As String = ""
+        Public Property Status As eStatus
+        ''' <summary>Libro interno del sistema (no del usuario).</summary>
+        Public Property IsInternalBook As Boolean
+
+        Public Enum eStatus
+            Open
+            Completo
+            Temporal
+        End Enum
     End Class
 End Namespace
