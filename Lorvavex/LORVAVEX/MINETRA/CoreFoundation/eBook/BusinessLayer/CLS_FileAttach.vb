@@ -17,16 +17,17 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
                                                 .FileName = dr("FileName").ToString, .FileData = If(WithData AndAlso Not IsDBNull(dr("FileData")), DirectCast(dr("FileData"), Byte()), Nothing)}
         End Function
 
-        ''' <summary>Guarda el adjunto: sustituye al del mismo programa y registro o lo agrega.</summary>
-        Public Sub Save(ByVal Info As CLS_FileAttachInfo)
+        ''' <summary>Guarda el adjunto: sustituye al del mismo programa y registro o lo agrega; devuelve su Id.</summary>
+        Public Function Save(ByVal Info As CLS_FileAttachInfo) As Integer
             Dim Parameters() As SqlParameter = {New SqlParameter("@ProgramSec", Info.ProgramSec), New SqlParameter("@IdSec", Info.IdSec), New SqlParameter("@AttachDate", Info.AttachDate),
                                                 New SqlParameter("@FileName", Info.FileName), New SqlParameter("@FileData", SqlDbType.VarBinary, -1) With {.Value = If(Info.FileData, DBNull.Value)}}
             Using Transaction As New CLS_SqlCommandWithTransaction(ConnectionString)
                 If Transaction.ExecuteNonQuery("UPDATE eBook_FileAttach SET AttachDate = @AttachDate, FileName = @FileName, FileData = @FileData WHERE ProgramSec = @ProgramSec AND IdSec = @IdSec", Parameters) = 0 Then
                     Transaction.ExecuteNonQuery("INSERT INTO eBook_FileAttach (ProgramSec, IdSec, AttachDate, FileName, FileData) VALUES (@ProgramSec, @IdSec, @AttachDate, @FileName, @FileData)", Parameters)
                 End If
+                Save = CInt(Transaction.ExecuteScalar("SELECT Id FROM eBook_FileAttach WHERE ProgramSec = @ProgramSec AND IdSec = @IdSec", Parameters))
                 Transaction.CommitTransaction()
             End Using
-        End Sub
+        End Function
     End Class
 End Namespace

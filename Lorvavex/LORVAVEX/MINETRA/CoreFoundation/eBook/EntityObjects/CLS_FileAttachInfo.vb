@@ -7,5 +7,6 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
         Public Property AttachDate As Date
         Public Property FileName As String = ""
         Public Property FileData As Byte()
+        Public Property ContentType As String = ""
     End Class
 End Namespace
