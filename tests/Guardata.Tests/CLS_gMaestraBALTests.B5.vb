@@ -46,4 +46,17 @@ Partial Public Class CLS_gMaestraBALTests
         Assert.Equal(1, oBal.Delete(iId1))
         Assert.Equal({0, 1}, {CInt(oDb.Execute("SELECT COUNT(*) FROM gMaestra WHERE ID = " & iId1)), CInt(oDb.Execute("SELECT COUNT(*) FROM gMaestra WHERE ID = " & iId2))})
     End Sub
+
+    <Fact>
+    Public Sub AltergMaestra_AddsTheColumnsTheBookLacks()
+        oDb.Execute("ALTER TABLE gMaestra DROP COLUMN numOrden")
+        Dim sColumnas As String = "SELECT COUNT(*) FROM information_schema.Columns WHERE TABLE_NAME = 'gMaestra'"
+        Dim iAntes As Integer = CInt(oDb.Execute(sColumnas))
+        Dim oBal As New CLS_gMaestraBAL
+        oBal.AltergMaestra()
+        Assert.Equal(iAntes + 1, CInt(oDb.Execute(sColumnas)))
+        Assert.Equal(1, CInt(oDb.Execute(sColumnas & " AND COLUMN_NAME = 'numOrden'")))
+        oBal.AltergMaestra()
+        Assert.Equal(iAntes + 1, CInt(oDb.Execute(sColumnas)))
+    End Sub
 End Class
