@@ -85,3 +85,19 @@ CREATE TABLE Aud_FielTemporal (
 GO
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'Aud_FielTemporal', N'Aud_FielTemporal', N'Id')
 GO
+CREATE TABLE CompanyInfo (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    Calle NVARCHAR(200) NULL,
+    noExterior NVARCHAR(50) NULL,
+    noInterior NVARCHAR(50) NULL,
+    Colonia NVARCHAR(200) NULL,
+    Localidad NVARCHAR(200) NULL,
+    Referencia NVARCHAR(200) NULL,
+    Municipio NVARCHAR(200) NULL,
+    Estado NVARCHAR(100) NULL,
+    Pais NVARCHAR(100) NULL,
+    CodigoPostal NVARCHAR(10) NULL
+)
+GO
+INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'CompanyInfo', N'CompanyInfo', N'Id')
+GO

@@ -24,5 +24,10 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
         Public Function ChkifBookExists(ByVal Query As String) As Boolean
             Return LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(Query, ConnectionString).Rows.Count > 0
         End Function
+
+        ''' <summary>Busca el libro por Id en el catálogo; un libro desconocido da un CLS_BookInfo vacío.</summary>
+        Public Function GetBook(ByVal BookId As Integer) As CLS_BookInfo
+            Return New CLS_MAESTRA With {.ConnectionString = ConnectionString}.GetBook(BookId)
+        End Function
     End Class
 End Namespace

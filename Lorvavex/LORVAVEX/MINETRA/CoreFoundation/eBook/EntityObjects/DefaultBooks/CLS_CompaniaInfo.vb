@@ -1,0 +1,6 @@
+Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.DefaultBooks
+    ''' <summary>Datos de la empresa (libro CompanyInfo).</summary>
+    Public Class CLS_CompaniaInfo
+        Public Property DomicilioFical As New CLS_DomicilioInfo
+    End Class
+End Namespace

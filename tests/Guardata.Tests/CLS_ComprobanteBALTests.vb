@@ -1,0 +1,70 @@
+Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.DefaultBooks
+
+''' <summary>CLS_ComprobanteBAL's operation look-up and XML check, and the book classes it uses (CLS_Book_Document, CLS_CompaniaBAL, CLS_Book.GetBook by Id).</summary>
+Public Class CLS_ComprobanteBALTests
+    Implements IClassFixture(Of SqlServerFixture)
+
+    Private ReadOnly oDb As SqlServerFixture
+
+    Public Sub New(ByVal Db As SqlServerFixture)
+        oDb = Db
+    End Sub
+
+    Private Function LibroFacturacion() As Integer
+        If CInt(oDb.Execute("SELECT COUNT(*) FROM eBooks WHERE Name = N'Facturacion'")) = 0 Then
+            oDb.Execute("CREATE TABLE Facturacion (Id INT IDENTITY(1,1) PRIMARY KEY, CtdoTipoComprobante NVARCHAR(5), CtdoFolio INT, Pedimento NVARCHAR(100))")
+            oDb.Execute("CREATE TABLE FacturacionDet (Id INT IDENTITY(1,1) PRIMARY KEY, FacturaId INT, Concepto NVARCHAR(50))")
+            oDb.Execute("INSERT INTO eBooks (Name, HeaderTable, DetailTable, PrimaryKey, LinkColumn) VALUES (N'Facturacion', N'Facturacion', N'FacturacionDet', N'Id', N'FacturaId')")
+        End If
+        Return CInt(oDb.Execute("SELECT Id FROM eBooks WHERE Name = N'Facturacion'"))
+    End Function
+
+    <Fact>
+    Public Sub GetOperationDataTable_ReadsTheTTHeaderWithThatFolio()
+        Dim iBook As Integer = LibroFacturacion()
+        oDb.Execute("INSERT INTO Facturacion (CtdoTipoComprobante, CtdoFolio, Pedimento) VALUES (N'TT', 71, N'A'), (N'FA', 72, N'B')")
+        Dim oBal As New CLS_ComprobanteBAL
+        Dim dt As DataTable = oBal.GetOperationDataTable(iBook, 71)
+        Assert.Equal("OperacionTable", dt.TableName)
+        Assert.Equal("A", dt.Rows.Cast(Of DataRow).Single()("Pedimento"))
+        Assert.Null(oBal.GetOperationDataTable(iBook, 72))
+        Assert.Equal("Facturacion", New CLS_Book().GetBook(iBook).Name)
+    End Sub
+
+    <Fact>
+    Public Sub BookDocument_SavesTheImportedOperationAndItsLinesAsANewOne()
+        Dim iBook As Integer = LibroFacturacion()
+        Dim iId As Integer = CInt(oDb.Execute("INSERT INTO Facturacion (CtdoTipoComprobante, CtdoFolio) VALUES (N'FA', 81); SELECT CAST(SCOPE_IDENTITY() AS INT)"))
+        oDb.Execute("INSERT INTO FacturacionDet (FacturaId, Concepto) VALUES (@Id, N'uno'), (@Id, N'dos')", New SqlClient.SqlParameter("@Id", iId))
+        Dim oDoc As New CLS_Book_Document(New CLS_Book().GetBook(iBook))
+        oDoc.ImportDocument(iBook, iId)
+        oDoc.dtEnc.Rows(0)("CtdoFolio") = 82
+        Dim iNuevo As Integer = oDoc.Save()
+        Assert.NotEqual(iId, iNuevo)
+        Assert.Equal(82, CInt(oDb.Execute("SELECT CtdoFolio FROM Facturacion WHERE Id = @Id", New SqlClient.SqlParameter("@Id", iNuevo))))
+        Assert.Equal(2, CInt(oDb.Execute("SELECT COUNT(*) FROM FacturacionDet WHERE FacturaId = @Id AND Concepto IN (N'uno', N'dos')", New SqlClient.SqlParameter("@Id", iNuevo))))
+    End Sub
+
+    <Fact>
+    Public Sub GetCompaniaInfo_NothingWithoutARecord_ThenTheAddress()
+        Assert.Null(New CLS_CompaniaBAL().GetCompaniaInfo())
+        oDb.Execute("INSERT INTO CompanyInfo (Calle, noExterior, Municipio, CodigoPostal) VALUES (N'Reforma', N'10', N'Cuauhtémoc', N'06600')")
+        Dim oInfo = New CLS_CompaniaBAL().GetCompaniaInfo()
+        Assert.Equal("Reforma", oInfo.DomicilioFical.Calle)
+        Assert.Equal("06600", oInfo.DomicilioFical.CodigoPostal)
+        Assert.Equal("", oInfo.DomicilioFical.noInterior)
+        oDb.Execute("DELETE FROM CompanyInfo")
+    End Sub
+
+    <Fact>
+    Public Sub IsCFDXmlValid_CollectsTheSchemaProblems()
+        Dim sXsd As String = "<xs:schema xmlns:xs=""http://www.w3.org/2001/XMLSchema""><xs:element name=""a""><xs:complexType><xs:attribute name=""n"" type=""xs:int"" use=""required""/></xs:complexType></xs:element></xs:schema>"
+        Dim sMensaje As String = Nothing
+        Assert.True(New CLS_ComprobanteBAL().IsCFDXmlValid(sXsd, "<a n=""1""/>", sMensaje))
+        Assert.Equal("", sMensaje)
+        Assert.False(New CLS_ComprobanteBAL().IsCFDXmlValid(sXsd, "<a n=""x""/>", sMensaje))
+        Assert.NotEqual("", sMensaje)
+    End Sub
+End Class
