@@ -13,7 +13,8 @@ CREATE TABLE eBooks (
     HeaderTable NVARCHAR(128) NOT NULL,
     DetailTable NVARCHAR(128) NULL,
     PrimaryKey NVARCHAR(128) NULL,
-    LinkColumn NVARCHAR(128) NULL
+    LinkColumn NVARCHAR(128) NULL,
+    TemplateId INT NULL
 )
 GO
 CREATE TABLE eBook_Conf_Bloq (
@@ -100,4 +101,34 @@ CREATE TABLE CompanyInfo (
 )
 GO
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'CompanyInfo', N'CompanyInfo', N'Id')
+GO
+CREATE TABLE eBook_Templates (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    Description NVARCHAR(200) NULL,
+    Version NVARCHAR(50) NULL
+)
+GO
+CREATE TABLE eBook_TemplateFields (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    TemplateId INT NOT NULL,
+    FieldName NVARCHAR(128) NOT NULL,
+    FieldType NVARCHAR(50) NULL,
+    Description NVARCHAR(200) NULL,
+    Documentation NVARCHAR(MAX) NULL,
+    Letter NVARCHAR(10) NULL,
+    DefaultValue NVARCHAR(MAX) NULL,
+    SectionType NCHAR(1) NOT NULL,
+    Coord_X INT NOT NULL DEFAULT 0,
+    Coord_Y INT NOT NULL DEFAULT 0,
+    Width INT NOT NULL DEFAULT 0,
+    Length INT NOT NULL DEFAULT 0,
+    TabIndex INT NOT NULL DEFAULT 0,
+    BaseField INT NOT NULL DEFAULT 0,
+    isMandatory BIT NOT NULL DEFAULT 0,
+    Read_Only BIT NOT NULL DEFAULT 0,
+    Hide BIT NOT NULL DEFAULT 0,
+    MultiLine BIT NOT NULL DEFAULT 0,
+    ActualizaChecka BIT NOT NULL DEFAULT 0,
+    HelpId INT NOT NULL DEFAULT 0
+)
 GO

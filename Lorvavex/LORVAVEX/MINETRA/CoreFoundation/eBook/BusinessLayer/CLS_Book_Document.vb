@@ -42,5 +42,20 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
         Private Function KeyColumn() As String
             Return If(m_Book.PrimaryKey = "", "Id", m_Book.PrimaryKey)
         End Function
+
+        Private m_NumDocto As Integer
+
+        ''' <summary>Fija el documento (valor de la llave del encabezado) con el que trabaja Delete.</summary>
+        Public Sub SetNumDocto(ByVal NumDocto As Integer)
+            m_NumDocto = NumDocto
+        End Sub
+
+        ''' <summary>Borra el documento fijado con SetNumDocto: sus renglones, si el libro los lleva, y su encabezado.</summary>
+        Public Sub Delete()
+            If m_Book.DetailTable <> "" AndAlso m_Book.LinkColumn <> "" Then
+                SqlHelper.ExecuteNonQuery(String.Format("DELETE FROM [{0}] WHERE [{1}] = @Id", m_Book.DetailTable, m_Book.LinkColumn), ConnectionString, New SqlParameter("@Id", m_NumDocto))
+            End If
+            SqlHelper.ExecuteNonQuery(String.Format("DELETE FROM [{0}] WHERE [{1}] = @Id", m_Book.HeaderTable, KeyColumn()), ConnectionString, New SqlParameter("@Id", m_NumDocto))
+        End Sub
     End Class
 End Namespace

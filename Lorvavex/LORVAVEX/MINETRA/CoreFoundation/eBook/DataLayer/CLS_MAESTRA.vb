@@ -57,13 +57,13 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.DataLayer
 
         ''' <summary>Libro por nombre (String) o por Id; uno desconocido da un CLS_BookInfo vacío.</summary>
         Public Function GetBook(ByVal Book As Object, Optional ByVal Transaction As CLS_SqlCommandWithTransaction = Nothing) As CLS_BookInfo
-            Dim sQuery As String = "SELECT Id, Name, HeaderTable, DetailTable, PrimaryKey, LinkColumn FROM eBooks WHERE " & If(TypeOf Book Is String, "Name", "Id") & " = @Book"
+            Dim sQuery As String = "SELECT Id, Name, HeaderTable, DetailTable, PrimaryKey, LinkColumn, TemplateId FROM eBooks WHERE " & If(TypeOf Book Is String, "Name", "Id") & " = @Book"
             Dim oParameter As New SqlParameter("@Book", If(Book, DBNull.Value))
             Dim dt As DataTable = If(Transaction Is Nothing, SqlHelper.ExecuteDatatable(sQuery, ConnectionString, oParameter), Transaction.ExecuteDatable(sQuery, oParameter))
             If dt.Rows.Count = 0 Then Return New CLS_BookInfo
             Dim dr As DataRow = dt.Rows(0)
             Return New CLS_BookInfo With {.Id = CInt(dr("Id")), .Name = dr("Name").ToString, .HeaderTable = dr("HeaderTable").ToString, .DetailTable = dr("DetailTable").ToString,
-                                          .PrimaryKey = dr("PrimaryKey").ToString, .LinkColumn = dr("LinkColumn").ToString}
+                                          .PrimaryKey = dr("PrimaryKey").ToString, .LinkColumn = dr("LinkColumn").ToString, .TemplateId = If(IsDBNull(dr("TemplateId")), 0, CInt(dr("TemplateId")))}
         End Function
     End Class
 End Namespace

@@ -16,6 +16,8 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
         Public Property Status As eStatus
         ''' <summary>Libro interno del sistema (no del usuario).</summary>
         Public Property IsInternalBook As Boolean
+        ''' <summary>Plantilla del libro (eBook_Templates); 0 si no tiene.</summary>
+        Public Property TemplateId As Integer
 
         Public Enum eStatus
             Open
