@@ -4,7 +4,9 @@ CREATE TABLE Usuarios (
     Login NVARCHAR(50) NOT NULL,
     Password NVARCHAR(100) NOT NULL,
     Nombre NVARCHAR(200) NULL,
-    Iniciales NVARCHAR(10) NULL
+    Iniciales NVARCHAR(10) NULL,
+    Puesto NVARCHAR(100) NULL,
+    GroupId INT NULL
 )
 GO
 CREATE TABLE eBooks (
@@ -100,4 +102,29 @@ CREATE TABLE CompanyInfo (
 )
 GO
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'CompanyInfo', N'CompanyInfo', N'Id')
+GO
+-- Permisos (ABCP): sistemas, los permisos que declara cada uno y los otorgados a un usuario, puesto o grupo.
+CREATE TABLE ABCP_Sistemas (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    Code NVARCHAR(20) NOT NULL,
+    Description NVARCHAR(200) NULL
+)
+GO
+CREATE TABLE ABCP_Permisos (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    SystemId INT NOT NULL,
+    Numero INT NOT NULL,
+    Descripcion NVARCHAR(200) NULL,
+    Defecto BIT NOT NULL DEFAULT 0
+)
+GO
+CREATE TABLE ABCP_PermisosOtorgados (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    SystemId INT NOT NULL,
+    Numero INT NOT NULL,
+    UserId INT NULL,
+    Puesto NVARCHAR(100) NULL,
+    GroupId INT NULL,
+    Permitido BIT NOT NULL
+)
 GO

@@ -8,6 +8,8 @@ Namespace LORVAVEX.PROCNASA.BusinessLayer
         Public Property Login As String = ""
         Public Property Nombre As String = ""
         Public Property Iniciales As String = ""
+        Public Property Puesto As String = ""
+        Public Property GroupId As Integer
 
         Public Shared Function ExistUsuario_(ByVal Login As String, ByVal Password As String) As Boolean
             Return CInt(SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM Usuarios WHERE Login = @Login AND Password = @Password", [GLOBAL].CONFIG.SystemConnectionString,
@@ -15,10 +17,10 @@ Namespace LORVAVEX.PROCNASA.BusinessLayer
         End Function
 
         Public Shared Function GetUsuaurioByLogin_(ByVal Login As String) As CLS_USUARIO
-            Dim dt As DataTable = SqlHelper.ExecuteDatatable("SELECT ID, Login, Nombre, Iniciales FROM Usuarios WHERE Login = @Login", [GLOBAL].CONFIG.SystemConnectionString, New SqlParameter("@Login", Login))
+            Dim dt As DataTable = SqlHelper.ExecuteDatatable("SELECT ID, Login, Nombre, Iniciales, Puesto, GroupId FROM Usuarios WHERE Login = @Login", [GLOBAL].CONFIG.SystemConnectionString, New SqlParameter("@Login", Login))
             If dt.Rows.Count = 0 Then Return Nothing
             Dim dr As DataRow = dt.Rows(0)
-            Return New CLS_USUARIO With {.ID = CInt(dr("ID")), .Login = dr("Login").ToString, .Nombre = dr("Nombre").ToString, .Iniciales = dr("Iniciales").ToString}
+            Return New CLS_USUARIO With {.ID = CInt(dr("ID")), .Login = dr("Login").ToString, .Nombre = dr("Nombre").ToString, .Iniciales = dr("Iniciales").ToString, .Puesto = dr("Puesto").ToString, .GroupId = If(IsDBNull(dr("GroupId")), 0, CInt(dr("GroupId")))}
         End Function
     End Class
 End Namespace
