@@ -128,3 +128,18 @@ CREATE TABLE ABCP_PermisosOtorgados (
     Permitido BIT NOT NULL
 )
 GO
+-- Configuración del cliente (Estuder): correo del administrador, servidor SMTP y proxy de red.
+CREATE TABLE Est_ClientConfiguration (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    AdministratorEmail NVARCHAR(200) NULL,
+    SmtpServer NVARCHAR(200) NULL,
+    SmtpPort INT NOT NULL DEFAULT 0,
+    SmtpLogin NVARCHAR(200) NULL,
+    SmtpPass NVARCHAR(200) NULL,
+    SmtpSSL BIT NOT NULL DEFAULT 0,
+    IsProxy BIT NOT NULL DEFAULT 0,
+    ProxyServer NVARCHAR(200) NULL,
+    ProxyLogin NVARCHAR(200) NULL,
+    ProxyPass NVARCHAR(200) NULL
+)
+GO
