@@ -204,6 +204,14 @@ CREATE TABLE gGruposComprobantes (
     Monto DECIMAL(18,6) NULL
 )
 GO
+CREATE TABLE gGruposNombres (
+    NUM_DOC INT IDENTITY(1,1) PRIMARY KEY,
+    Nombre NVARCHAR(200) NULL,
+    Descripcion NVARCHAR(500) NULL,
+    MesGrupo INT NULL,
+    AnioGrupo INT NULL
+)
+GO
 CREATE TABLE gRetenciones (
     Id INT IDENTITY(1,1) PRIMARY KEY,
     IdComprobante INT NULL,
@@ -397,6 +405,7 @@ INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gAgrupaciones', N'g
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gFilesAttached', N'gFilesAttached', N'Id')
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gGeneralConfig', N'gGeneralConfig', N'Id')
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gGruposComprobantes', N'gGruposComprobantes', N'NUM_DOC')
+INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gGruposNombres', N'gGruposNombres', N'NUM_DOC')
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gRetenciones', N'gRetenciones', N'Id')
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gTraslados', N'gTraslados', N'Id')
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gCFDIRelacionado', N'gCFDIRelacionado', N'num_doc')
