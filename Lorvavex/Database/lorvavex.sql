@@ -4,7 +4,9 @@ CREATE TABLE Usuarios (
     Login NVARCHAR(50) NOT NULL,
     Password NVARCHAR(100) NOT NULL,
     Nombre NVARCHAR(200) NULL,
-    Iniciales NVARCHAR(10) NULL
+    Iniciales NVARCHAR(10) NULL,
+    Puesto NVARCHAR(100) NULL,
+    GroupId INT NULL
 )
 GO
 CREATE TABLE eBooks (
@@ -130,5 +132,45 @@ CREATE TABLE eBook_TemplateFields (
     MultiLine BIT NOT NULL DEFAULT 0,
     ActualizaChecka BIT NOT NULL DEFAULT 0,
     HelpId INT NOT NULL DEFAULT 0
+)
+GO
+-- Permisos (ABCP): sistemas, los permisos que declara cada uno y los otorgados a un usuario, puesto o grupo.
+CREATE TABLE ABCP_Sistemas (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    Code NVARCHAR(20) NOT NULL,
+    Description NVARCHAR(200) NULL
+)
+GO
+CREATE TABLE ABCP_Permisos (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    SystemId INT NOT NULL,
+    Numero INT NOT NULL,
+    Descripcion NVARCHAR(200) NULL,
+    Defecto BIT NOT NULL DEFAULT 0
+)
+GO
+CREATE TABLE ABCP_PermisosOtorgados (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    SystemId INT NOT NULL,
+    Numero INT NOT NULL,
+    UserId INT NULL,
+    Puesto NVARCHAR(100) NULL,
+    GroupId INT NULL,
+    Permitido BIT NOT NULL
+)
+GO
+-- Configuración del cliente (Estuder): correo del administrador, servidor SMTP y proxy de red.
+CREATE TABLE Est_ClientConfiguration (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    AdministratorEmail NVARCHAR(200) NULL,
+    SmtpServer NVARCHAR(200) NULL,
+    SmtpPort INT NOT NULL DEFAULT 0,
+    SmtpLogin NVARCHAR(200) NULL,
+    SmtpPass NVARCHAR(200) NULL,
+    SmtpSSL BIT NOT NULL DEFAULT 0,
+    IsProxy BIT NOT NULL DEFAULT 0,
+    ProxyServer NVARCHAR(200) NULL,
+    ProxyLogin NVARCHAR(200) NULL,
+    ProxyPass NVARCHAR(200) NULL
 )
 GO
