@@ -101,3 +101,9 @@ CREATE TABLE CompanyInfo (
 GO
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'CompanyInfo', N'CompanyInfo', N'Id')
 GO
+CREATE TABLE eBook_Anios (
+    Anio INT PRIMARY KEY
+)
+GO
+INSERT INTO eBook_Anios (Anio) VALUES (2010), (2011), (2012), (2013), (2014), (2015), (2016), (2017), (2018), (2019), (2020), (2021), (2022), (2023), (2024), (2025), (2026), (2027), (2028), (2029), (2030)
+GO
