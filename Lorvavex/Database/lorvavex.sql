@@ -107,3 +107,10 @@ CREATE TABLE eBook_Anios (
 GO
 INSERT INTO eBook_Anios (Anio) VALUES (2010), (2011), (2012), (2013), (2014), (2015), (2016), (2017), (2018), (2019), (2020), (2021), (2022), (2023), (2024), (2025), (2026), (2027), (2028), (2029), (2030)
 GO
+CREATE TABLE eBook_Meses (
+    Mes INT PRIMARY KEY,
+    Nombre NVARCHAR(20) NOT NULL
+)
+GO
+INSERT INTO eBook_Meses (Mes, Nombre) VALUES (1, N'Enero'), (2, N'Febrero'), (3, N'Marzo'), (4, N'Abril'), (5, N'Mayo'), (6, N'Junio'), (7, N'Julio'), (8, N'Agosto'), (9, N'Septiembre'), (10, N'Octubre'), (11, N'Noviembre'), (12, N'Diciembre')
+GO

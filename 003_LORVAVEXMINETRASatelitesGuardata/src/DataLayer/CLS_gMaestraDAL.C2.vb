@@ -19,6 +19,42 @@ Namespace DataLayer
             End Try
         End Function
 
+        ''' <summary>Guarda el cambio de estatus del comprobante (por ID): Cancelado, Informacion, IsValid y la fecha del cambio.</summary>
+        Public Function ActualizarFechaCambioEstatus(ByVal gMaestraInfo As CLS_gMaestraInfo) As Boolean
+            Try
+                Return SqlHelper.ExecuteNonQuery(String.Format("UPDATE [{0}] SET [{1}] = @Cancelado, [{2}] = @Informacion, [{3}] = @IsValid, [{4}] = GETDATE() WHERE [{5}] = @ID", TablaMaestra(),
+                                                               CLS_gMaestraInfo.FieldNames.Cancelado, CLS_gMaestraInfo.FieldNames.Informacion, CLS_gMaestraInfo.FieldNames.IsValid, CLS_gMaestraInfo.FieldNames.FechaCambioEstatus, CLS_gMaestraInfo.FieldNames.ID),
+                                                 ConnectionString, New SqlParameter("@Cancelado", gMaestraInfo.Cancelado), New SqlParameter("@Informacion", gMaestraInfo.Informacion),
+                                                 New SqlParameter("@IsValid", gMaestraInfo.IsValid), New SqlParameter("@ID", gMaestraInfo.ID)) > 0
+            Catch ex As Exception
+                Throw New Exception(ex.Message)
+            End Try
+        End Function
+
+        ''' <summary>Tabla vacía con las columnas del libro: las del detalle si tipo es "D", si no las del encabezado.</summary>
+        Public Function GetTableSchemaG(ByVal Book As String, ByVal tipo As String) As DataTable
+            Try
+                Dim oBook As New CLS_MAESTRA With {.ConnectionString = ConnectionString}
+                Dim sTabla As String = If(tipo = "D", oBook.GetDetailTableName(Book), oBook.GetHeaderTableName(Book))
+                If String.IsNullOrEmpty(sTabla) Then Throw New Exception(String.Format("El libro {0} no está en el catálogo", Book))
+                Return SqlHelper.ExecuteDatatable(String.Format("SELECT TOP 0 * FROM [{0}]", sTabla), ConnectionString)
+            Catch ex As Exception
+                Throw New Exception(ex.Message)
+            End Try
+        End Function
+
+        ''' <summary>Una página (Numero_pagina desde 1, TamañoPagina filas) de los comprobantes del origen timbrados entre las fechas, por ID.</summary>
+        Public Function Comprobantes_Sat_Paginado(ByVal Numero_pagina As String, ByVal TamañoPagina As String, ByVal Count As Integer, ByVal Fecha_inicial As Date, ByVal fecha_final As Date, ByVal origen As String) As DataTable
+            Try
+                Return SqlHelper.ExecuteDatatable(String.Format("SELECT * FROM (SELECT *, ROW_NUMBER() OVER (ORDER BY [{0}]) AS NumFila FROM [{1}] WHERE [{2}] >= @From AND [{2}] < @To AND [{3}] = @Origen) Pagina WHERE NumFila BETWEEN @Desde AND @Hasta ORDER BY NumFila",
+                                                                CLS_gMaestraInfo.FieldNames.ID, TablaMaestra(), CLS_gMaestraInfo.FieldNames.FechaTimbrado, CLS_gMaestraInfo.FieldNames.Origen), ConnectionString,
+                                                  New SqlParameter("@From", Fecha_inicial.Date), New SqlParameter("@To", fecha_final.Date.AddDays(1)), New SqlParameter("@Origen", origen),
+                                                  New SqlParameter("@Desde", (CInt(Numero_pagina) - 1) * CInt(TamañoPagina) + 1), New SqlParameter("@Hasta", CInt(Numero_pagina) * CInt(TamañoPagina)))
+            Catch ex As Exception
+                Throw New Exception(ex.Message)
+            End Try
+        End Function
+
 #Region "Índices"
         Private Function CrearIndice(ByVal Sql As String) As Boolean
             Try
@@ -113,6 +149,20 @@ Namespace DataLayer
 
         Public Function GetReporteGetVentasProducto_100(ByVal Satellite As Integer, ByVal FieldsMaestra As CLS_gMaestraInfo.FieldNames) As String
             Return Top100PorProducto("Clientes")
+        End Function
+        ''' <summary>SQL del reporte de recibos de nómina duplicados. El texto no está en el repositorio y queda vacío (el README lo lista).</summary>
+        Public Function GetRecibosDuplicados(ByVal Satellite As Integer, ByVal FieldsMaestra As CLS_gMaestraInfo.FieldNames, ByVal FieldsComprobante As CLS_gComprobanteInfo.FieldNames, ByVal FieldsRecibo As CLS_ReciboInfo.FieldNames) As String
+            Return String.Empty
+        End Function
+
+        ''' <summary>SQL del reporte de nómina de los trabajadores para Excel. El texto no está en el repositorio y queda vacío (el README lo lista).</summary>
+        Public Function GetNominaExcel(ByVal Satellite As Integer, ByVal FieldsMaestra As CLS_gMaestraInfo.FieldNames, ByVal FieldsComprobante As CLS_gComprobanteInfo.FieldNames, ByVal FieldsRecibo As CLS_ReciboInfo.FieldNames) As String
+            Return String.Empty
+        End Function
+
+        ''' <summary>SQL del listado de pagos de clientes o proveedores (por comprobante o por complemento de pago). El texto no está en el repositorio y queda vacío (el README lo lista).</summary>
+        Public Function GetPagosProveedoresClientes(ByVal Satellite As Integer, ByVal Origen As String, ByVal FieldsMaestra As CLS_gMaestraInfo.FieldNames, ByVal FieldsPagosPago As CLS_Pago.FieldNames, ByVal FieldsDocumenRel As CLS_DoctoRelacionado.FieldNames) As String
+            Return String.Empty
         End Function
 #End Region
 
