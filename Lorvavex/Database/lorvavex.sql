@@ -114,3 +114,32 @@ CREATE TABLE eBook_Meses (
 GO
 INSERT INTO eBook_Meses (Mes, Nombre) VALUES (1, N'Enero'), (2, N'Febrero'), (3, N'Marzo'), (4, N'Abril'), (5, N'Mayo'), (6, N'Junio'), (7, N'Julio'), (8, N'Agosto'), (9, N'Septiembre'), (10, N'Octubre'), (11, N'Noviembre'), (12, N'Diciembre')
 GO
+CREATE TABLE eBook_Dashboards (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    Name NVARCHAR(100) NOT NULL,
+    Description NVARCHAR(MAX) NULL,
+    XMLName NVARCHAR(260) NULL,
+    XMLContent NVARCHAR(MAX) NULL,
+    DashboardType INT NOT NULL DEFAULT 0,
+    UpdateByChk BIT NOT NULL DEFAULT 1
+)
+GO
+CREATE TABLE eBook_DashboardQuestions (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    DashboardId INT NOT NULL,
+    FilterName NVARCHAR(100) NOT NULL,
+    FilterPrompt NVARCHAR(MAX) NULL,
+    FieldType NVARCHAR(50) NULL,
+    CompareOperator NVARCHAR(50) NULL,
+    Obligatorio BIT NOT NULL DEFAULT 0
+)
+GO
+CREATE TABLE eBook_OLAPCubes (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    Name NVARCHAR(100) NOT NULL,
+    Description NVARCHAR(MAX) NULL,
+    ReportSourceId INT NOT NULL DEFAULT 0,
+    AllowExportExcel BIT NOT NULL DEFAULT 0,
+    AllowPrintPreview BIT NOT NULL DEFAULT 0
+)
+GO

@@ -29,5 +29,10 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
         Public Function GetBook(ByVal BookId As Integer) As CLS_BookInfo
             Return New CLS_MAESTRA With {.ConnectionString = ConnectionString}.GetBook(BookId)
         End Function
+
+        ''' <summary>Id del libro con ese nombre; 0 si no está en el catálogo.</summary>
+        Public Function GetBookId(ByVal BookName As String) As Integer
+            Return GetId(BookName)
+        End Function
     End Class
 End Namespace

@@ -65,5 +65,11 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.DataLayer
             Return New CLS_BookInfo With {.Id = CInt(dr("Id")), .Name = dr("Name").ToString, .HeaderTable = dr("HeaderTable").ToString, .DetailTable = dr("DetailTable").ToString,
                                           .PrimaryKey = dr("PrimaryKey").ToString, .LinkColumn = dr("LinkColumn").ToString}
         End Function
+
+        ''' <summary>Columna llave del libro cuya tabla de encabezado es TableName; vacía si ningún libro la usa.</summary>
+        Public Function GetBookIdbyTableName(ByVal TableName As String) As String
+            Dim o As Object = SqlHelper.ExecuteScalar("SELECT PrimaryKey FROM eBooks WHERE HeaderTable = @TableName", ConnectionString, New SqlParameter("@TableName", TableName))
+            Return If(o Is Nothing OrElse IsDBNull(o), "", o.ToString)
+        End Function
     End Class
 End Namespace

@@ -22,5 +22,12 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
             Completo
             Temporal
         End Enum
+
+        ''' <summary>Tabla de encabezado del libro.</summary>
+        Public ReadOnly Property HeaderTableName As String
+            Get
+                Return HeaderTable
+            End Get
+        End Property
     End Class
 End Namespace
