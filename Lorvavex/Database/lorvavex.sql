@@ -107,7 +107,9 @@ GO
 CREATE TABLE eBook_Templates (
     Id INT IDENTITY(1,1) PRIMARY KEY,
     Description NVARCHAR(200) NULL,
-    Version NVARCHAR(50) NULL
+    Version NVARCHAR(50) NULL,
+    TemplateType INT NOT NULL DEFAULT 0,
+    PnlHeight INT NOT NULL DEFAULT 0
 )
 GO
 CREATE TABLE eBook_TemplateFields (
@@ -214,5 +216,12 @@ CREATE TABLE eBook_OLAPCubes (
     ReportSourceId INT NOT NULL DEFAULT 0,
     AllowExportExcel BIT NOT NULL DEFAULT 0,
     AllowPrintPreview BIT NOT NULL DEFAULT 0
+)
+GO
+-- Programas satélite (Chk_Net): un código de programa y si está activo.
+CREATE TABLE Chk_Satellites (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    ProgramCode NVARCHAR(50) NOT NULL,
+    IsActive BIT NOT NULL DEFAULT 1
 )
 GO

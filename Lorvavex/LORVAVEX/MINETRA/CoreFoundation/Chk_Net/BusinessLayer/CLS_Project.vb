@@ -22,5 +22,11 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.Chk_Net.BusinessLayer
             Return New CLS_Config99(LORVAVEX.PROCNASA.GLOBAL.gPs) With {
                 .CONN_STRING_BOOK = SqlHelper.BuildSQLConnectionString(Project.EbookServer, Project.EbookUser, Project.EbookPassword, Project.EbookDatabase)}
         End Function
+
+        ''' <summary>El proyecto de ese Id en el archivo de proyectos del sistema, o Nothing.</summary>
+        Public Function GetProjectFromSys(ByVal ProjectId As Integer) As CLS_ProjectInfo
+            Dim lProjects As List(Of CLS_ProjectInfo) = DeserializeProjects()
+            Return If(lProjects Is Nothing, Nothing, lProjects.FirstOrDefault(Function(p) p.Id = ProjectId))
+        End Function
     End Class
 End Namespace

@@ -1,3 +1,5 @@
+Imports System.Data.SqlClient
+Imports LORVAVEX.PROCNASA.DataAccess
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.DataLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
 
@@ -33,6 +35,59 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
         ''' <summary>Id del libro con ese nombre; 0 si no está en el catálogo.</summary>
         Public Function GetBookId(ByVal BookName As String) As Integer
             Return GetId(BookName)
+        End Function
+
+        ''' <summary>
+        ''' Registra el libro en el catálogo eBooks y devuelve su Id. Su tabla de encabezado lleva el nombre del libro
+        ''' (con "_Det" la de detalle si IsForModule), con llave Id y liga IdEnc.
+        ''' </summary>
+        Public Function Save(ByVal Book As CLS_BookInfo) As Integer
+            With Book
+                If .HeaderTable = "" Then .HeaderTable = .Name
+                .PrimaryKey = "Id"
+                If .IsForModule Then .DetailTable = .HeaderTable & "_Det" : .LinkColumn = "IdEnc"
+                .Id = CInt(SqlHelper.ExecuteScalar("INSERT INTO eBooks (Name, HeaderTable, DetailTable, PrimaryKey, LinkColumn, TemplateId) VALUES (@Name, @HeaderTable, @DetailTable, @PrimaryKey, @LinkColumn, @TemplateId); SELECT CAST(SCOPE_IDENTITY() AS INT)",
+                                                   ConnectionString, New SqlParameter("@Name", .Name), New SqlParameter("@HeaderTable", .HeaderTable), New SqlParameter("@DetailTable", If(.DetailTable = "", DBNull.Value, CObj(.DetailTable))),
+                                                   New SqlParameter("@PrimaryKey", .PrimaryKey), New SqlParameter("@LinkColumn", If(.LinkColumn = "", DBNull.Value, CObj(.LinkColumn))), New SqlParameter("@TemplateId", .TemplateId)))
+                Return .Id
+            End With
+        End Function
+
+        ''' <summary>Crea las tablas del libro con sus campos fijos y los de su plantilla (sección E encabezado, D detalle); devuelve cuántas creó.</summary>
+        Public Function CreateNormalBookTables(ByVal Book As CLS_BookInfo) As Integer
+            Return CreateTables(Book, CLS_Template_Fields.Load("TemplateId = @TemplateId", New SqlParameter("@TemplateId", Book.TemplateId)))
+        End Function
+
+        ''' <summary>Crea las tablas del libro registrado sólo con los campos fijos.</summary>
+        Public Function CreateBookTablesOnlyFixedFields(ByVal BookId As Integer) As Boolean
+            Dim oBook As CLS_BookInfo = GetBook(BookId)
+            Return oBook.Id > 0 AndAlso CreateTables(oBook, New CLS_Template_Field_Collection) > 0
+        End Function
+
+        Private Function CreateTables(ByVal Book As CLS_BookInfo, ByVal Fields As CLS_Template_Field_Collection) As Integer
+            Dim nTables As Integer = CreateTable(Book.HeaderTable, "[Id] INT IDENTITY(1,1) PRIMARY KEY", Fields.Where(Function(f) f.SectionType = "E"c))
+            If Book.DetailTable <> "" Then nTables += CreateTable(Book.DetailTable, "[Id] INT IDENTITY(1,1) PRIMARY KEY, " & Nombre(Book.LinkColumn) & " INT NOT NULL", Fields.Where(Function(f) f.SectionType = "D"c))
+            Return nTables
+        End Function
+
+        Private Function CreateTable(ByVal Table As String, ByVal FixedColumns As String, ByVal Fields As IEnumerable(Of CLS_Template_Fields)) As Integer
+            Dim lColumns As New List(Of String) From {FixedColumns}
+            lColumns.AddRange(Fields.Select(Function(f) Nombre(f.FieldName) & " " & TipoSql(f)))
+            SqlHelper.ExecuteNonQuery(String.Format("CREATE TABLE {0} ({1})", Nombre(Table), String.Join(", ", lColumns)), ConnectionString)
+            Return 1
+        End Function
+
+        Private Shared Function Nombre(ByVal Identifier As String) As String
+            Return "[" & Identifier.Replace("]", "]]") & "]"
+        End Function
+
+        Private Shared Function TipoSql(ByVal Field As CLS_Template_Fields) As String
+            Select Case Field.FieldType
+                Case "Fecha" : Return "DATETIME NULL"
+                Case "Logico" : Return "BIT NULL"
+                Case "Numerico" : Return "DECIMAL(18, 6) NULL"
+                Case Else : Return "NVARCHAR(" & If(Field.Length > 0, Field.Length.ToString, "MAX") & ") NULL"
+            End Select
         End Function
     End Class
 End Namespace

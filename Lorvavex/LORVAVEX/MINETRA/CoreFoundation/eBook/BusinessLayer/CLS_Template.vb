@@ -21,5 +21,16 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
             Version = dt.Rows(0)("Version").ToString
             Fields = CLS_Template_Fields.Load("TemplateId = @TemplateId", New SqlParameter("@TemplateId", Id))
         End Sub
+
+        Public Property TemplateType As EntityObjects.CLS_TemplateInfo.eType
+        Public Property PnlHeight As Short
+
+        ''' <summary>Guarda la plantilla nueva y devuelve su Id.</summary>
+        Public Function Save() As Integer
+            Id = CInt(SqlHelper.ExecuteScalar("INSERT INTO eBook_Templates (Description, Version, TemplateType, PnlHeight) VALUES (@Description, @Version, @TemplateType, @PnlHeight); SELECT CAST(SCOPE_IDENTITY() AS INT)",
+                                              LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString, New SqlParameter("@Description", Description), New SqlParameter("@Version", Version),
+                                              New SqlParameter("@TemplateType", CInt(TemplateType)), New SqlParameter("@PnlHeight", PnlHeight)))
+            Return Id
+        End Function
     End Class
 End Namespace

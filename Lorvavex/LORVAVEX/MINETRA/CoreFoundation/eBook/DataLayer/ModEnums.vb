@@ -31,8 +31,10 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.DataLayer
             TypeDate = 1
             Logico = 2
             [Boolean] = 2
+            SINO = 2
             Numerico = 3
             Numeric = 3
+            Numero = 3
             Int = 3
             Entero = 3
             NumericoEntero = 3
@@ -55,6 +57,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.DataLayer
             None = 4
             LookUp = 4
             Key = 5
+            Clave = 5
         End Enum
 
         Public Enum DocumentType

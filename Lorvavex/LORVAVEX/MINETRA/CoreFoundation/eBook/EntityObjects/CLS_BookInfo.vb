@@ -31,5 +31,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
                 Return HeaderTable
             End Get
         End Property
+
+        Public Property isMonthlyBook As Boolean
     End Class
 End Namespace
