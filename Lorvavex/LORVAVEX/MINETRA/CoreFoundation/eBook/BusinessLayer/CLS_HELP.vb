@@ -14,6 +14,13 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
                                                                                  .Field1 = dr("Field1").ToString, .Field2 = dr("Field2").ToString, .Header1 = dr("Header1").ToString, .Header2 = dr("Header2").ToString}).ToList
         End Function
 
+        ''' <summary>Id de la primera ayuda con la descripción de TabEst; si no hay ninguna, guarda TabEst.</summary>
+        Public Function GetOrCreate(ByVal TabEst As CLS_TabEstInfo) As Integer
+            Dim Found As List(Of CLS_TabEstInfo) = FindBy(TabEst)
+            If Found.Count > 0 Then Return Found(0).Id
+            Return Insert(TabEst)
+        End Function
+
         ''' <summary>Guarda una ayuda nueva; devuelve su Id.</summary>
         Public Function Insert(ByVal TabEst As CLS_TabEstInfo) As Integer
             With TabEst

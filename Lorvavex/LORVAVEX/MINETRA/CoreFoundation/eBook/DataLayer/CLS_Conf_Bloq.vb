@@ -4,18 +4,7 @@ Imports LORVAVEX.PROCNASA.DataAccess
 Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.DataLayer
     ''' <summary>Libros y bloques de folios (tabla eBook_Conf_Bloq): el último folio dado de cada libro y si una carga lo tiene bloqueado.</summary>
     Public Class CLS_Conf_Bloq
-        Private m_ConnectionString As String
-
-        ''' <summary>Sin asignar (o vacía) es la cadena de conexión del sistema.</summary>
-        Public Property ConnectionString As String
-            Get
-                If String.IsNullOrEmpty(m_ConnectionString) Then Return LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString
-                Return m_ConnectionString
-            End Get
-            Set(ByVal value As String)
-                m_ConnectionString = value
-            End Set
-        End Property
+        Inherits CLS_BaseDataObject
 
         ''' <summary>Id del libro en el catálogo; 0 si no existe.</summary>
         Public Function GetBookId(ByVal BookName As String) As Integer

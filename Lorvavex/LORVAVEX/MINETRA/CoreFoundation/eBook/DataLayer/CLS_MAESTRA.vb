@@ -5,18 +5,7 @@ Imports LORVAVEX.PROCNASA.DataAccess
 Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.DataLayer
     ''' <summary>Catálogo de libros (tabla eBooks). Un libro desconocido da nombres de tabla vacíos.</summary>
     Public Class CLS_MAESTRA
-        Private m_ConnectionString As String
-
-        ''' <summary>Sin asignar (o vacía) es la cadena de conexión del sistema.</summary>
-        Public Property ConnectionString As String
-            Get
-                If String.IsNullOrEmpty(m_ConnectionString) Then Return LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString
-                Return m_ConnectionString
-            End Get
-            Set(ByVal value As String)
-                m_ConnectionString = value
-            End Set
-        End Property
+        Inherits CLS_BaseDataObject
 
         ''' <summary>RFC de la empresa en sesión (lo fija el programa).</summary>
         Public Shared Property sCurrentRFC As String = ""

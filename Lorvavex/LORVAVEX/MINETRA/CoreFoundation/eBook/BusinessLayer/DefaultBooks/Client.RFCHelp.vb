@@ -8,15 +8,8 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.DefaultBooks
         Public Shared Function GetOrCreateRFCHelp() As Integer
             Dim TableName As String = New CLS_MAESTRA().GetHeaderTableName(ENUM_RecordType.egR_CLIENTES)
             If TableName = "" Then Return 0
-            Dim Help As New CLS_HELP
-            Dim Tab As New CLS_TabEstInfo With {.Description = "RFC DE CLIENTES"}
-            Dim lHelps As List(Of CLS_TabEstInfo) = Help.FindBy(Tab)
-            If lHelps.Count > 0 Then Return lHelps(0).Id
-            Tab.Code = String.Format("SELECT * FROM [{0}] ORDER BY RFC", TableName)
-            Tab.TableName = TableName
-            Tab.Field1 = "RFC"
-            Tab.Header1 = "RFC"
-            Return Help.Insert(Tab)
+            Return New CLS_HELP().GetOrCreate(New CLS_TabEstInfo With {.Description = "RFC DE CLIENTES", .Code = String.Format("SELECT * FROM [{0}] ORDER BY RFC", TableName),
+                                                                       .TableName = TableName, .Field1 = "RFC", .Header1 = "RFC"})
         End Function
     End Class
 End Namespace

@@ -5,15 +5,8 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.InternalBooks
     Public Class CLS_AniosBAL
         ''' <summary>Id de la ayuda de años en TAB_EST; la crea si no existe.</summary>
         Public Shared Function GetHelp_Anios() As Integer
-            Dim Help As New CLS_HELP
-            Dim TabEst As New CLS_TabEstInfo With {.Description = "Años"}
-            Dim Found As List(Of CLS_TabEstInfo) = Help.FindBy(TabEst)
-            If Found.Count > 0 Then Return Found(0).Id
-            TabEst.Code = "SELECT a.Anio AS CODIGO, a.Anio AS DESCRIPCION"
-            TabEst.TableName = "eBook_Anios"
-            TabEst.Field1 = "Anio"
-            TabEst.Header1 = "Año"
-            Return Help.Insert(TabEst)
+            Return New CLS_HELP().GetOrCreate(New CLS_TabEstInfo With {.Description = "Años", .Code = "SELECT a.Anio AS CODIGO, a.Anio AS DESCRIPCION",
+                                                                       .TableName = "eBook_Anios", .Field1 = "Anio", .Header1 = "Año"})
         End Function
     End Class
 End Namespace
