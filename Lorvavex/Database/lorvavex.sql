@@ -90,6 +90,7 @@ INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'Aud_FielTemporal', 
 GO
 CREATE TABLE CompanyInfo (
     Id INT IDENTITY(1,1) PRIMARY KEY,
+    Rfc NVARCHAR(13) NULL,
     Calle NVARCHAR(200) NULL,
     noExterior NVARCHAR(50) NULL,
     noInterior NVARCHAR(50) NULL,

@@ -1,4 +1,4 @@
-Imports LORVAVEX.MINETRA.Satelites.Guardata.Core
+Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
 Imports System.IO
 Imports System.Text
 Imports System.Xml
@@ -7,7 +7,7 @@ Imports System.Windows.Forms
 Imports System.Data.OleDb
 Imports LORVAVEX.MINETRA.Satelites.NorlaVik
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.DefaultBooks
-Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.DefaultBooks
+Imports CLS_CompaniaInfo = LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.DefaultBooks.CLS_CompaniaInfo
 Imports LORVAVEX.MINETRA.Satelites.NorlaVik.BusinessLayer
 Imports System.Xml.XPath
 

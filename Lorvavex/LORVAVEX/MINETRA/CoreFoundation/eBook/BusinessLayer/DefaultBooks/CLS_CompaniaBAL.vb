@@ -14,7 +14,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.DefaultBooks
             If sTable = "" Then Return Nothing
             Dim dt As DataTable = SqlHelper.ExecuteDatatable(String.Format("SELECT TOP 1 * FROM [{0}]", sTable), ConnectionString)
             If dt.Rows.Count = 0 Then Return Nothing
-            Dim oInfo As New CLS_CompaniaInfo
+            Dim oInfo As New CLS_CompaniaInfo With {.Id = CInt(dt.Rows(0)("Id")), .Rfc = dt.Rows(0)("Rfc").ToString}
             For Each oProperty In GetType(CLS_DomicilioInfo).GetProperties()
                 oProperty.SetValue(oInfo.DomicilioFical, dt.Rows(0)(oProperty.Name).ToString)
             Next
