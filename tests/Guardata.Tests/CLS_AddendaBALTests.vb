@@ -1,0 +1,37 @@
+Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer
+Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
+
+''' <summary>CLS_AddendaBAL taking the addenda out of a voucher's XML.</summary>
+Public Class CLS_AddendaBALTests
+
+    Private Const Cfdi As String = "<?xml version=""1.0""?><cfdi:Comprobante xmlns:cfdi=""http://www.sat.gob.mx/cfd/3"" Total=""116.00"">" &
+        "<cfdi:Emisor Rfc=""AAA010101AAA"" /><cfdi:Addenda><Pedido Numero=""77"" /></cfdi:Addenda></cfdi:Comprobante>"
+
+    <Fact>
+    Public Sub RemoveAddendaNode_TakesTheAddendaOutAndKeepsTheRest()
+        Dim oInfo As New CLS_ComprobanteInfo With {.CFDXML = Cfdi}
+        Dim oBal As New CLS_AddendaBAL()
+
+        Assert.True(oBal.CFDXMLAlreadyHasAddenda(oInfo.CFDXML))
+        Assert.True(oBal.RemoveAddendaNode(oInfo))
+        Assert.DoesNotContain("Addenda", oInfo.CFDXML)
+        Assert.DoesNotContain("Pedido", oInfo.CFDXML)
+        Assert.Contains("Rfc=""AAA010101AAA""", oInfo.CFDXML)
+        Assert.False(oBal.CFDXMLAlreadyHasAddenda(oInfo.CFDXML))
+    End Sub
+
+    <Fact>
+    Public Sub RemoveAddendaNode_NoAddendaGivesFalse_EmptyAddendaCountsAsNone_BlankXmlFails()
+        Dim oBal As New CLS_AddendaBAL()
+        Dim sEmpty As String = Cfdi.Replace("<Pedido Numero=""77"" />", "")
+        Dim oInfo As New CLS_ComprobanteInfo With {.CFDXML = sEmpty}
+
+        Assert.False(oBal.RemoveAddendaNode(oInfo))
+        Assert.Equal(sEmpty, oInfo.CFDXML)
+        Dim ex As Exception = Assert.ThrowsAny(Of Exception)(Function() oBal.RemoveAddendaNode(New CLS_ComprobanteInfo With {.CFDXML = ""}))
+        Assert.Equal("Error al quitar el nodo Addenda. El XML del comprobante está en blanco.", ex.Message)
+        ex = Assert.ThrowsAny(Of Exception)(Function() oBal.CFDXMLAlreadyHasAddenda("<Comprobante/>"))
+        Assert.Contains("El nodo raíz del XML no tiene nodos hijos.", ex.Message)
+    End Sub
+
+End Class
