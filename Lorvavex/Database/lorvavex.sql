@@ -226,3 +226,13 @@ CREATE TABLE Chk_Satellites (
     IsActive BIT NOT NULL DEFAULT 1
 )
 GO
+-- Variables de los programas (CLS_ProjectVariableBAL).
+CREATE TABLE eBook_ProjectVariables (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    ProgramName NVARCHAR(100) NOT NULL,
+    SectionName NVARCHAR(100) NOT NULL,
+    VariableName NVARCHAR(100) NOT NULL,
+    ValueType NVARCHAR(50) NULL,
+    FechaValue DATETIME NULL
+)
+GO

@@ -422,3 +422,27 @@ INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'ComplementosPagosIm
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'ComplementosPagosRetencion', N'ComplementosPagosRetencion', N'NUM_DOC')
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'ComplementosPagosTraslado', N'ComplementosPagosTraslado', N'NUM_DOC')
 GO
+-- Certificados de sello de la compañía (CLS_CertificadoDAO): los campos de su plantilla y Active; el .cer va en eBook_FileAttachments (campo CertName).
+CREATE TABLE eFact_Certificados (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    CertName NVARCHAR(50) NULL,
+    SerialNumber NVARCHAR(50) NULL,
+    ValidFrom DATETIME NULL,
+    ValidTo DATETIME NULL,
+    Auxiliaries NVARCHAR(4000) NULL,
+    VigenciaSAT NVARCHAR(50) NULL,
+    Active BIT NOT NULL DEFAULT 1
+)
+GO
+-- Lista de certificados del SAT por RFC; las vigencias como texto yyyy-MM-dd HH:mm:ss (CLS_CertificadoBAL las compara así).
+CREATE TABLE eFact_CertificadosSAT (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    RFC NVARCHAR(13) NOT NULL,
+    Certificado_No NVARCHAR(20) NOT NULL,
+    VigenciaDel NVARCHAR(19) NULL,
+    VigenciaAl NVARCHAR(19) NULL,
+    Sta INT NOT NULL DEFAULT 0
+)
+GO
+INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'eFact_Certificados', N'eFact_Certificados', N'Id')
+GO
