@@ -15,5 +15,35 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
             If oBook.HeaderTable = "" Then Return
             HeaderTable = SqlHelper.ExecuteDatatable(String.Format("SELECT * FROM [{0}] WHERE {1}", oBook.HeaderTable, Filter), ConnectionString)
         End Sub
+
+        ''' <summary>Renglones nuevos para el libro BookName: HeaderTable vacía con las columnas de su tabla de encabezado (Nothing si el libro no está en el catálogo). Title es el título con que se muestra.</summary>
+        Public Sub New(ByVal BookName As String, ByVal Title As String, Optional ByVal Transaction As CLS_SqlCommandWithTransaction = Nothing, Optional ByVal ConnectionString As String = Nothing)
+            If ConnectionString IsNot Nothing Then Me.ConnectionString = ConnectionString
+            Me.Transaction = Transaction
+            TableName = New CLS_MAESTRA With {.ConnectionString = Me.ConnectionString}.GetBook(BookName, Transaction).HeaderTable
+            If TableName = "" Then Return
+            Dim sQuery As String = String.Format("SELECT * FROM [{0}] WHERE 1 = 0", TableName)
+            HeaderTable = If(Transaction Is Nothing, SqlHelper.ExecuteDatatable(sQuery, Me.ConnectionString), Transaction.ExecuteDatable(sQuery))
+        End Sub
+
+        Private TableName As String = ""
+        Private Transaction As CLS_SqlCommandWithTransaction
+
+        ''' <summary>Inserta en la tabla del libro los renglones agregados a HeaderTable (sólo las columnas con valor).</summary>
+        Public Sub Update()
+            Update(Transaction)
+        End Sub
+
+        Public Sub Update(ByVal Transaction As CLS_SqlCommandWithTransaction)
+            For Each dr As DataRow In HeaderTable.Rows
+                If dr.RowState <> DataRowState.Added Then Continue For
+                Dim lColumns As List(Of DataColumn) = (From c As DataColumn In HeaderTable.Columns Where Not IsDBNull(dr(c))).ToList
+                Dim sQuery As String = String.Format("INSERT INTO [{0}] ({1}) VALUES ({2})", TableName, String.Join(", ", lColumns.Select(Function(c) "[" & c.ColumnName & "]")),
+                                                     String.Join(", ", lColumns.Select(Function(c, i) "@p" & i)))
+                Dim lParameters As SqlParameter() = lColumns.Select(Function(c, i) New SqlParameter("@p" & i, dr(c))).ToArray
+                If Transaction Is Nothing Then SqlHelper.ExecuteNonQuery(sQuery, ConnectionString, lParameters) Else Transaction.ExecuteNonQuery(sQuery, lParameters)
+            Next
+            HeaderTable.AcceptChanges()
+        End Sub
     End Class
 End Namespace

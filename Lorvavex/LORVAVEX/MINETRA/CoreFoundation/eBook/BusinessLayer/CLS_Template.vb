@@ -22,6 +22,11 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
             Fields = CLS_Template_Fields.Load("TemplateId = @TemplateId", New SqlParameter("@TemplateId", Id))
         End Sub
 
+        ''' <summary>Carga la plantilla guardada con esa descripción (nombre); una desconocida queda con Id 0.</summary>
+        Public Sub New(ByVal Name As String)
+            Me.New(CInt(If(SqlHelper.ExecuteScalar("SELECT ISNULL(MIN(Id), 0) FROM eBook_Templates WHERE Description = @Description", LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString, New SqlParameter("@Description", If(Name, ""))), 0)))
+        End Sub
+
         Public Property TemplateType As EntityObjects.CLS_TemplateInfo.eType
         Public Property PnlHeight As Short
 
