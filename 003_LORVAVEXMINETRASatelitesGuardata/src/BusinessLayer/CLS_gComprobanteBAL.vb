@@ -3,7 +3,7 @@ Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
 
 Namespace BusinessLayer
     ''' <summary>Comprobantes del libro gComprobante a través de CLS_gComprobanteDAL.</summary>
-    Public Class CLS_gComprobanteBAL
+    Partial Public Class CLS_gComprobanteBAL
         Private _gComprobanteDAL As New CLS_gComprobanteDAL
 
         ''' <summary>Las partidas del comprobante.</summary>

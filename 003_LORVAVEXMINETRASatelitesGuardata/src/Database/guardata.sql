@@ -422,3 +422,37 @@ INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'ComplementosPagosIm
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'ComplementosPagosRetencion', N'ComplementosPagosRetencion', N'NUM_DOC')
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'ComplementosPagosTraslado', N'ComplementosPagosTraslado', N'NUM_DOC')
 GO
+-- Recibos de nómina (CLS_ReciboBAL): el complemento nomina/nomina12 de cada CFDI; gMaestra.ClaveNomina guarda su Id.
+CREATE TABLE gRecibo (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    IdComprobante INT NULL,
+    UUID NVARCHAR(50) NULL,
+    Version NVARCHAR(10) NULL,
+    TipoNomina NVARCHAR(10) NULL,
+    FechaPago NVARCHAR(30) NULL,
+    FechaInicialPago NVARCHAR(30) NULL,
+    FechaFinalPago NVARCHAR(30) NULL,
+    NumDiasPagados NVARCHAR(20) NULL,
+    PeriodicidadPago NVARCHAR(50) NULL,
+    RFCEmisor NVARCHAR(20) NULL,
+    RegistroPatronal NVARCHAR(50) NULL,
+    RFCReceptor NVARCHAR(20) NULL,
+    Curp NVARCHAR(20) NULL,
+    NumEmpleado NVARCHAR(50) NULL,
+    TotalPercepciones NVARCHAR(30) NULL,
+    TotalDeducciones NVARCHAR(30) NULL,
+    FechaAceptado DATETIME NULL
+)
+GO
+-- Formatos de impresión (CLS_PrintTemplateInfo.FieldName).
+CREATE TABLE gFormatosImpresion (
+    NUM_DOC INT IDENTITY(1,1) PRIMARY KEY,
+    TemplateName NVARCHAR(200) NULL,
+    ReportName NVARCHAR(200) NULL,
+    ReportType NVARCHAR(50) NULL,
+    Report NVARCHAR(MAX) NULL
+)
+GO
+INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gRecibo', N'gRecibo', N'Id')
+INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gFormatosImpresion', N'gFormatosImpresion', N'NUM_DOC')
+GO

@@ -48,5 +48,11 @@ Namespace LORVAVEX.PROCNASA.DataAccess
             m_Transaction = Nothing
             m_Connection.Dispose()
         End Sub
+
+        ''' <summary>Revierte lo no confirmado; tras CommitTransaction o un RollBackTransaction anterior no hace nada.</summary>
+        Public Sub RollBackTransaction()
+            If m_Transaction IsNot Nothing AndAlso m_Transaction.Connection IsNot Nothing Then m_Transaction.Rollback()
+            m_Transaction = Nothing
+        End Sub
     End Class
 End Namespace

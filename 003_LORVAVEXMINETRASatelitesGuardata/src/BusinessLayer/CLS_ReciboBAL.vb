@@ -1,0 +1,212 @@
+Imports System.Data.SqlClient
+Imports System.Globalization
+Imports System.Xml
+Imports CFDLib.Entities
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.DataLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
+Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
+Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.Resources
+Imports LORVAVEX.PROCNASA.DataAccess
+
+Namespace BusinessLayer
+    ''' <summary>
+    ''' Recibos de nómina: el complemento nomina (1.1) o nomina12 del CFDI leído como NominaEntity y
+    ''' guardado en el libro gRecibo; gMaestra guarda el Id del recibo como ClaveNomina.
+    ''' </summary>
+    Public Class CLS_ReciboBAL
+        Public Const BookName As String = "gRecibo"
+        Private Const TemplateVersion As String = "1.0"
+        Private Const NombreSP As String = "GetRecibosNomina_SP"
+        Private Const TablaFormatos As String = "gFormatosImpresion"
+
+        ''' <summary>Columnas del libro gRecibo (además de Id), en el orden de su plantilla.</summary>
+        Private Shared ReadOnly Campos() As String = {"IdComprobante", "UUID", "Version", "TipoNomina", "FechaPago", "FechaInicialPago", "FechaFinalPago", "NumDiasPagados",
+                                                      "PeriodicidadPago", "RFCEmisor", "RegistroPatronal", "RFCReceptor", "Curp", "NumEmpleado", "TotalPercepciones",
+                                                      "TotalDeducciones", gReciboResources.Recibo_FechaAceptado_Field}
+
+        Public Property ConnectionString As String = PROCNASA.GLOBAL.CONFIG.SystemConnectionString
+
+        Public Function GetBookStructure(ByVal AssemblyName As String) As CLS_BookStructure
+            Try
+                Dim BookInfo As New CLS_BookInfo With {.Name = BookName, .Description = "Recibos de nómina", .Status = CLS_BookInfo.eStatus.Completo}
+                Dim BookTemplate As New CLS_Template With {.Description = BookName, .Version = TemplateVersion}
+                For i As Integer = 0 To Campos.Length - 1
+                    BookTemplate.Fields.Add(New CLS_Template_Fields With {.FieldName = Campos(i), .Description = Campos(i), .Documentation = Campos(i),
+                                                                          .FieldType = If(i = 0, "System.Int32", "System.String"), .SectionType = "E"c, .Length = 50,
+                                                                          .TabIndex = 4 * i, .Coord_X = 5, .Coord_Y = 5 + 26 * i, .Width = 112})
+                Next
+                Return New CLS_BookStructure(AssemblyName, BookInfo, BookName, BookTemplate)
+            Catch ex As Exception
+                Throw New Exception(ex.Message)
+            End Try
+        End Function
+
+        ''' <summary>El formato de impresión de los recibos (por su nombre); si no existe lo crea con el diseño del recurso. Devuelve su Id.</summary>
+        Public Function GetOrCreateDefaultFormatPrint() As Integer
+            Try
+                Dim Nombre As New SqlParameter("@" & CLS_PrintTemplateInfo.FieldName.Descripcion, gReciboResources.Recibo_FormatoImpresion_Name)
+                Dim Id As Object = SqlHelper.ExecuteScalar(String.Format("SELECT {0} FROM {1} WHERE {2} = @{2}", CLS_PrintTemplateInfo.FieldName.Id, TablaFormatos, CLS_PrintTemplateInfo.FieldName.Descripcion), ConnectionString, Nombre)
+                If Id IsNot Nothing AndAlso Not IsDBNull(Id) Then Return CInt(Id)
+                Return CInt(SqlHelper.ExecuteScalar(String.Format("INSERT INTO {0} ({1}, {2}, {3}) VALUES (@{1}, @{2}, @{3}); SELECT CAST(SCOPE_IDENTITY() AS INT)", TablaFormatos,
+                                                                  CLS_PrintTemplateInfo.FieldName.Descripcion, CLS_PrintTemplateInfo.FieldName.ReportName, CLS_PrintTemplateInfo.FieldName.Report), ConnectionString,
+                                                    New SqlParameter("@" & CLS_PrintTemplateInfo.FieldName.Descripcion, gReciboResources.Recibo_FormatoImpresion_Name),
+                                                    New SqlParameter("@" & CLS_PrintTemplateInfo.FieldName.ReportName, BookName),
+                                                    New SqlParameter("@" & CLS_PrintTemplateInfo.FieldName.Report, gReciboResources.Recibo_FormatoImpresion_Report)))
+            Catch ex As Exception
+                Throw New Exception(ex.Message)
+            End Try
+        End Function
+
+        ''' <summary>Crea el procedimiento GetRecibosNomina_SP si no está instalado.</summary>
+        Public Sub VerifyDefaultStored()
+            If Not SqlHelper.StoreProcedureExists(NombreSP) Then SqlHelper.ExecuteNonQuery(gReciboResources.GetRecibosNomina_SP, ConnectionString)
+        End Sub
+
+        ''' <summary>Ejecuta el script de las funciones de base de datos de los recibos.</summary>
+        Public Sub VerifyDefaultFunctions()
+            SqlHelper.ExecuteNonQuery(gReciboResources.Recibo_Funciones_SQL, ConnectionString)
+        End Sub
+
+        ''' <summary>Índice de gRecibo por IdComprobante.</summary>
+        Public Sub CreateIdComprobanteIndex()
+            CrearIndice(TablaRecibo(), "IdComprobante")
+        End Sub
+
+        ''' <summary>Índice de gMaestra por ClaveNomina, la liga de cada comprobante con su recibo.</summary>
+        Public Sub CreateClaveNominaIndex()
+            CrearIndice(New CLS_MAESTRA With {.ConnectionString = ConnectionString}.GetHeaderTableName("gMaestra"), CLS_gMaestraInfo.FieldNames.ClaveNomina)
+        End Sub
+
+        Private Sub CrearIndice(ByVal Tabla As String, ByVal Campo As String)
+            SqlHelper.ExecuteNonQuery(String.Format("DROP INDEX IF EXISTS {0}.idx_{1}; CREATE INDEX idx_{1} ON {0}({1} ASC);", Tabla, Campo), ConnectionString, 15 * 60)
+        End Sub
+
+        Private Function TablaRecibo() As String
+            Dim Tabla As String = New CLS_MAESTRA With {.ConnectionString = ConnectionString}.GetHeaderTableName(BookName)
+            If String.IsNullOrEmpty(Tabla) Then Throw New Exception(String.Format("El libro {0} no está en el catálogo", BookName))
+            Return Tabla
+        End Function
+
+        ''' <summary>
+        ''' Guarda en gRecibo el recibo del CFDI del archivo Path (Comprobante es el mismo archivo ya leído) con
+        ''' su UUID; deja en Fecha la fecha de pago y devuelve la clave del recibo (su Id).
+        ''' </summary>
+        Public Function Save(ByVal Path As String, ByVal Comprobante As cfdv3_2.Comprobante, ByRef Fecha As String, ByVal UUID As String) As String
+            Try
+                Dim Nomina As NominaEntity = GetNominaObject(Path)
+                Fecha = Nomina.FechaPago
+                Dim Valores As New Dictionary(Of String, Object) From {
+                    {"UUID", UUID}, {"Version", Nomina.Version}, {"TipoNomina", Nomina.TipoNomina}, {"FechaPago", Nomina.FechaPago},
+                    {"FechaInicialPago", Nomina.FechaInicialPago}, {"FechaFinalPago", Nomina.FechaFinalPago}, {"NumDiasPagados", Nomina.NumDiasPagados},
+                    {"PeriodicidadPago", Nomina.Receptor.PeriodicidadPago}, {"RFCEmisor", Comprobante.Emisor.rfc}, {"RegistroPatronal", Nomina.Emisor.RegistroPatronal},
+                    {"RFCReceptor", Comprobante.Receptor.rfc}, {"Curp", Nomina.Receptor.Curp}, {"NumEmpleado", Nomina.Receptor.NumEmpleado},
+                    {"TotalPercepciones", Nomina.TotalPercepciones}, {"TotalDeducciones", Nomina.TotalDeducciones}}
+                Dim Sql As String = String.Format("INSERT INTO [{0}] ({1}) VALUES ({2}); SELECT CAST(SCOPE_IDENTITY() AS INT)", TablaRecibo(),
+                                                  String.Join(", ", Valores.Keys), String.Join(", ", Valores.Keys.Select(Function(k) "@" & k)))
+                Return CStr(SqlHelper.ExecuteScalar(Sql, ConnectionString, Valores.Select(Function(v) New SqlParameter("@" & v.Key, If(v.Value, ""))).ToArray))
+            Catch ex As Exception
+                Throw New Exception(ex.Message)
+            End Try
+        End Function
+
+        ''' <summary>Pasa al comprobante el tipo de nómina, la periodicidad y la fecha de pago del recibo del archivo.</summary>
+        Public Sub FillgMaestraObjectWithRecibo(ByVal gMaestraInfo As CLS_gMaestraInfo, ByVal Path As String)
+            Dim Nomina As NominaEntity = GetNominaObject(Path)
+            gMaestraInfo.TipoNomina = Nomina.TipoNomina
+            gMaestraInfo.PeriodicidadPago = Nomina.Receptor.PeriodicidadPago
+            Dim FechaPago As Date
+            If Date.TryParse(Nomina.FechaPago, CultureInfo.InvariantCulture, DateTimeStyles.None, FechaPago) Then gMaestraInfo.FechaPago = FechaPago
+        End Sub
+
+        ''' <summary>Como FillgMaestraObjectWithRecibo: el mismo lector toma el complemento 1.1 o nomina12.</summary>
+        Public Sub FillgMaestraObjectWithRecibo12(ByVal gMaestraInfo As CLS_gMaestraInfo, ByVal Path As String)
+            FillgMaestraObjectWithRecibo(gMaestraInfo, Path)
+        End Sub
+
+        ''' <summary>El complemento de nómina del CFDI guardado en XmlPath; sin complemento, un NominaEntity vacío.</summary>
+        Public Function GetNominaObject(ByVal XmlPath As String) As NominaEntity
+            Dim Documento As New XmlDocument
+            Documento.Load(XmlPath)
+            Dim Nomina As New Global.CFDLib.Entities.Complementos.Nomina12.NominaEntity
+            LeerNomina(Documento.DocumentElement, Nomina)
+            Return Nomina
+        End Function
+
+        ''' <summary>El complemento de nómina entre los nodos de Complemento.Any del CFDI.</summary>
+        Public Function CreateReceptorNominaObject(ByVal Nodos As List(Of XmlElement)) As Global.CFDLib.Entities.Complementos.Nomina12.NominaEntity
+            Dim Nomina As New Global.CFDLib.Entities.Complementos.Nomina12.NominaEntity
+            For Each Nodo As XmlElement In Nodos
+                If LeerNomina(Nodo, Nomina) Then Exit For
+            Next
+            Return Nomina
+        End Function
+
+        ''' <summary>Llena Nomina con el primer nodo Nomina (espacio http://www.sat.gob.mx/nomina o .../nomina12) de Raiz o sus descendientes; False si no hay.</summary>
+        Private Function LeerNomina(ByVal Raiz As XmlNode, ByVal Nomina As NominaEntity) As Boolean
+            Dim Nodo As XmlElement = Raiz.SelectSingleNode("descendant-or-self::*[local-name()='Nomina' and starts-with(namespace-uri(), 'http://www.sat.gob.mx/nomina')]")
+            If Nodo Is Nothing Then Return False
+            ' En nomina 1.1 los datos del trabajador y el registro patronal son atributos del propio nodo Nomina.
+            Dim Receptor As XmlElement = If(Hijo(Nodo, "Receptor"), Nodo)
+            Dim Emisor As XmlElement = If(Hijo(Nodo, "Emisor"), Nodo)
+            With Nomina
+                .Version = Nodo.GetAttribute("Version")
+                .TipoNomina = Nodo.GetAttribute("TipoNomina")
+                .FechaPago = Nodo.GetAttribute("FechaPago")
+                .FechaInicialPago = Nodo.GetAttribute("FechaInicialPago")
+                .FechaFinalPago = Nodo.GetAttribute("FechaFinalPago")
+                .NumDiasPagados = Nodo.GetAttribute("NumDiasPagados")
+                .TotalPercepciones = Nodo.GetAttribute("TotalPercepciones")
+                .TotalDeducciones = Nodo.GetAttribute("TotalDeducciones")
+                .Emisor = New EmisorNominaEntity With {.RegistroPatronal = Emisor.GetAttribute("RegistroPatronal")}
+                With .Receptor
+                    .Curp = If(Receptor.HasAttribute("Curp"), Receptor.GetAttribute("Curp"), Receptor.GetAttribute("CURP"))
+                    .Antigüedad = If(Receptor.HasAttribute("Antigüedad"), Receptor.GetAttribute("Antigüedad"), Receptor.GetAttribute("Antiguedad"))
+                    .CuentaBancaria = If(Receptor.HasAttribute("CuentaBancaria"), Receptor.GetAttribute("CuentaBancaria"), Receptor.GetAttribute("CLABE"))
+                    .NumEmpleado = Receptor.GetAttribute("NumEmpleado")
+                    .Departamento = Receptor.GetAttribute("Departamento")
+                    .Puesto = Receptor.GetAttribute("Puesto")
+                    .NumSeguridadSocial = Receptor.GetAttribute("NumSeguridadSocial")
+                    .RiesgoPuesto = Receptor.GetAttribute("RiesgoPuesto")
+                    .TipoRegimen = Receptor.GetAttribute("TipoRegimen")
+                    .TipoJornada = Receptor.GetAttribute("TipoJornada")
+                    .TipoContrato = Receptor.GetAttribute("TipoContrato")
+                    .Sindicalizado = Receptor.GetAttribute("Sindicalizado")
+                    .PeriodicidadPago = Receptor.GetAttribute("PeriodicidadPago")
+                    .ClaveEntFed = Receptor.GetAttribute("ClaveEntFed")
+                    .SalarioBaseCotApor = Receptor.GetAttribute("SalarioBaseCotApor")
+                    .SalarioDiarioIntegrado = Receptor.GetAttribute("SalarioDiarioIntegrado")
+                    .Banco = Receptor.GetAttribute("Banco")
+                    Dim FechaInicio As Date
+                    If Date.TryParse(Receptor.GetAttribute("FechaInicioRelLaboral"), CultureInfo.InvariantCulture, DateTimeStyles.None, FechaInicio) Then .FechaInicioRelLaboral = FechaInicio
+                End With
+                Dim Percepciones As XmlElement = Hijo(Nodo, "Percepciones")
+                If Percepciones IsNot Nothing Then
+                    .PercepcionesEntity = New PercepcionesEntity
+                    For Each Percepcion As XmlElement In Percepciones.SelectNodes("*[local-name()='Percepcion']")
+                        .PercepcionesEntity.PersepcionEntity.Add(New PercepcionEntity With {.Clave = Percepcion.GetAttribute("Clave"), .Concepto = Percepcion.GetAttribute("Concepto")})
+                    Next
+                End If
+                Dim Deducciones As XmlElement = Hijo(Nodo, "Deducciones")
+                If Deducciones IsNot Nothing Then
+                    .DeduccionesEntity = New DeduccionesEntity
+                    For Each Deduccion As XmlElement In Deducciones.SelectNodes("*[local-name()='Deduccion']")
+                        .DeduccionesEntity.DeduccionEntity.Add(New DeduccionEntity With {.Clave = Deduccion.GetAttribute("Clave"), .Concepto = Deduccion.GetAttribute("Concepto")})
+                    Next
+                End If
+                ' HorasExtra cuelga de Nomina/HorasExtras en 1.1 y de cada Percepcion en nomina12.
+                For Each HoraExtra As XmlElement In Nodo.SelectNodes(".//*[local-name()='HorasExtra']")
+                    .HorasExtraEntity.Add(New HoraExtraEntity With {.TipoHoras = HoraExtra.GetAttribute("TipoHoras")})
+                Next
+                For Each Incapacidad As XmlElement In Nodo.SelectNodes(".//*[local-name()='Incapacidad']")
+                    .IncapacidadEntity.Add(New IncapacidadEntity With {.TipoIncapacidad = Incapacidad.GetAttribute("TipoIncapacidad")})
+                Next
+            End With
+            Return True
+        End Function
+
+        Private Function Hijo(ByVal Nodo As XmlElement, ByVal Nombre As String) As XmlElement
+            Return Nodo.SelectSingleNode(String.Format("*[local-name()='{0}']", Nombre))
+        End Function
+    End Class
+End Namespace
