@@ -422,3 +422,61 @@ INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'ComplementosPagosIm
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'ComplementosPagosRetencion', N'ComplementosPagosRetencion', N'NUM_DOC')
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'ComplementosPagosTraslado', N'ComplementosPagosTraslado', N'NUM_DOC')
 GO
+-- Certificados de sello de la compañía (CLS_CertificadoDAO): los campos de su plantilla y Active; el .cer va en eBook_FileAttachments (campo CertName).
+CREATE TABLE eFact_Certificados (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    CertName NVARCHAR(50) NULL,
+    SerialNumber NVARCHAR(50) NULL,
+    ValidFrom DATETIME NULL,
+    ValidTo DATETIME NULL,
+    Auxiliaries NVARCHAR(4000) NULL,
+    VigenciaSAT NVARCHAR(50) NULL,
+    Active BIT NOT NULL DEFAULT 1
+)
+GO
+-- Lista de certificados del SAT por RFC; las vigencias como texto yyyy-MM-dd HH:mm:ss (CLS_CertificadoBAL las compara así).
+CREATE TABLE eFact_CertificadosSAT (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    RFC NVARCHAR(13) NOT NULL,
+    Certificado_No NVARCHAR(20) NOT NULL,
+    VigenciaDel NVARCHAR(19) NULL,
+    VigenciaAl NVARCHAR(19) NULL,
+    Sta INT NOT NULL DEFAULT 0
+)
+GO
+INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'eFact_Certificados', N'eFact_Certificados', N'Id')
+GO
+-- Recibos de nómina (CLS_ReciboBAL): el complemento nomina/nomina12 de cada CFDI; gMaestra.ClaveNomina guarda su Id.
+CREATE TABLE gRecibo (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    IdComprobante INT NULL,
+    UUID NVARCHAR(50) NULL,
+    Version NVARCHAR(10) NULL,
+    TipoNomina NVARCHAR(10) NULL,
+    FechaPago NVARCHAR(30) NULL,
+    FechaInicialPago NVARCHAR(30) NULL,
+    FechaFinalPago NVARCHAR(30) NULL,
+    NumDiasPagados NVARCHAR(20) NULL,
+    PeriodicidadPago NVARCHAR(50) NULL,
+    RFCEmisor NVARCHAR(20) NULL,
+    RegistroPatronal NVARCHAR(50) NULL,
+    RFCReceptor NVARCHAR(20) NULL,
+    Curp NVARCHAR(20) NULL,
+    NumEmpleado NVARCHAR(50) NULL,
+    TotalPercepciones NVARCHAR(30) NULL,
+    TotalDeducciones NVARCHAR(30) NULL,
+    FechaAceptado DATETIME NULL
+)
+GO
+-- Formatos de impresión (CLS_PrintTemplateInfo.FieldName).
+CREATE TABLE gFormatosImpresion (
+    NUM_DOC INT IDENTITY(1,1) PRIMARY KEY,
+    TemplateName NVARCHAR(200) NULL,
+    ReportName NVARCHAR(200) NULL,
+    ReportType NVARCHAR(50) NULL,
+    Report NVARCHAR(MAX) NULL
+)
+GO
+INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gRecibo', N'gRecibo', N'Id')
+INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gFormatosImpresion', N'gFormatosImpresion', N'NUM_DOC')
+GO
