@@ -16,6 +16,8 @@ Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.cfdRetencionV1
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.Complementos
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.Multiempresa
 Imports LORVAVEX.PROCNASA.[GLOBAL]
+Imports Comprobante = LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer.CLS_IoXMLBAL.ColumnasComprobante
+Imports CLS_CompaniaInfo = LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.DefaultBooks.CLS_CompaniaInfo
 Namespace BusinessLayer
 Partial Public Class CLS_IoXMLBAL
     Private bx As String

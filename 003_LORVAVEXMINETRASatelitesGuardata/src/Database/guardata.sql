@@ -422,3 +422,12 @@ INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'ComplementosPagosIm
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'ComplementosPagosRetencion', N'ComplementosPagosRetencion', N'NUM_DOC')
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'ComplementosPagosTraslado', N'ComplementosPagosTraslado', N'NUM_DOC')
 GO
+-- Empresas del usuario (CLS_ComConBAL): RFC y cadena de conexión de cada una.
+CREATE TABLE gComCon (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    RFC NVARCHAR(20) NULL,
+    Conn NVARCHAR(500) NULL
+)
+GO
+INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gComCon', N'gComCon', N'Id')
+GO
