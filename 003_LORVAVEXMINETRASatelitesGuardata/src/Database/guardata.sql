@@ -456,3 +456,12 @@ GO
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gRecibo', N'gRecibo', N'Id')
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gFormatosImpresion', N'gFormatosImpresion', N'NUM_DOC')
 GO
+-- Empresas del usuario (CLS_ComConBAL): RFC y cadena de conexión de cada una.
+CREATE TABLE gComCon (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    RFC NVARCHAR(20) NULL,
+    Conn NVARCHAR(500) NULL
+)
+GO
+INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gComCon', N'gComCon', N'Id')
+GO
