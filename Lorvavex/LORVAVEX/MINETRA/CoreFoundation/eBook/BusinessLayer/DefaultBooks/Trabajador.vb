@@ -3,7 +3,7 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.DefaultBooks
 Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.DefaultBooks
     ''' <summary>Libro de trabajadores ("TODOS.CP.CLIENTES", el de CLS_AdditionalComponentsBAL.eTrabajador).</summary>
     Public Class Trabajador
-        Public Const BookName As String = "TODOS.CP.CLIENTES"
+        Friend Const BookName As String = "TODOS.CP.CLIENTES"
         Public Property ConnectionString As String = LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString
 
         ''' <summary>Los trabajadores con el RFC dado; Nothing si el libro no está en el catálogo.</summary>
