@@ -350,11 +350,11 @@ CREATE TABLE ComplementosPagosPago (
     CertPago NVARCHAR(500) NULL,
     CadPago NVARCHAR(MAX) NULL,
     SelloPago NVARCHAR(500) NULL,
-    OperacionId INT NULL,
+    IDENC INT NULL,
     RFC NVARCHAR(50) NULL,
-    IsGenerated NVARCHAR(50) NULL,
-    ComprobanteId NVARCHAR(50) NULL,
-    ComprobanteBookId NVARCHAR(50) NULL
+    Generated NVARCHAR(50) NULL,
+    Comprobante NVARCHAR(50) NULL,
+    BookId NVARCHAR(50) NULL
 )
 GO
 CREATE TABLE ComplementosPagosDoctoRelacionado (

@@ -33,5 +33,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
         End Property
 
         Public Property isMonthlyBook As Boolean
+        ''' <summary>Módulo al que pertenece el libro.</summary>
+        Public Property ModuleName As String = ""
     End Class
 End Namespace
