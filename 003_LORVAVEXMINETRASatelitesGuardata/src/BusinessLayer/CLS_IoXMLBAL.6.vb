@@ -61,7 +61,7 @@ Namespace BusinessLayer
                     ' "tfd:TimbreFiscalDigital" table. If that table or row is missing, this
                     ' throws and the whole call fails. The date text is converted using the
                     ' current culture.
-                    .FechaTimbrado = CType(ds.Tables("tfd:TimbreFiscalDigital").Rows(0)("FechaTimbrado").ToString, Date)
+                    .FechaTimbrado = CType(ds.Tables("TimbreFiscalDigital").Rows(0)("FechaTimbrado").ToString, Date)
                     .Folio = Comprobante.Folio
                     .FormaDePago = Comprobante.FormaPago
                     .IdgMaestra = Id
@@ -78,7 +78,7 @@ Namespace BusinessLayer
                     End If
 
 
-                    .NoCertificadoSAT = CStr(ds.Tables("tfd:TimbreFiscalDigital").Rows(0)("NoCertificadoSAT").ToString)
+                    .NoCertificadoSAT = CStr(ds.Tables("TimbreFiscalDigital").Rows(0)("NoCertificadoSAT").ToString)
                     .Confirmacion = Comprobante.Confirmacion
 
                     .CfdiRelacionadoTipoRelacion = Comprobante.CfdiRelacionados.TipoRelacion
@@ -102,12 +102,12 @@ Namespace BusinessLayer
                     .ReceptorResidenciafiscal = Comprobante.Receptor.ResidenciaFiscal
                     .ReceptorNumregidtrib = Comprobante.Receptor.NumRegIdTrib
                     .ReceptorUsoCFDI = Comprobante.Receptor.UsoCFDI
-                    .SelloCFD = CStr(ds.Tables("tfd:TimbreFiscalDigital").Rows(0)("SelloCFD").ToString)
-                    .SelloSAT = CStr(ds.Tables("tfd:TimbreFiscalDigital").Rows(0)("SelloSAT").ToString)
+                    .SelloCFD = CStr(ds.Tables("TimbreFiscalDigital").Rows(0)("SelloCFD").ToString)
+                    .SelloSAT = CStr(ds.Tables("TimbreFiscalDigital").Rows(0)("SelloSAT").ToString)
                     .Serie = Comprobante.Serie
                     .Subtotal = Comprobante.Subtotal
                     .Total = Comprobante.Total
-                    .UUID = CStr(ds.Tables("tfd:TimbreFiscalDigital").Rows(0)("UUID").ToString)
+                    .UUID = CStr(ds.Tables("TimbreFiscalDigital").Rows(0)("UUID").ToString)
                     .Detalle = GetConceptos3_3(ds)
 
                 End With

@@ -1,0 +1,56 @@
+Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer
+Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
+Imports CLS_CompaniaInfo = LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.DefaultBooks.CLS_CompaniaInfo
+
+''' <summary>Reading an imported CFDI 3.3 file through CLS_IoXMLBAL.</summary>
+Public Class CLS_IoXMLBALTests
+    Implements IClassFixture(Of SqlServerFixture)
+
+    Private ReadOnly m_File As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xml")
+
+    Public Sub New(ByVal Db As SqlServerFixture)
+        ' No XML declaration: ReadTextFile turns every "<?" into a line feed, which leaves the
+        ' declaration's text in front of the root.
+        IO.File.WriteAllText(m_File,
+            "<cfdi:Comprobante xmlns:cfdi=""http://www.sat.gob.mx/cfd/3"" xmlns:tfd=""http://www.sat.gob.mx/TimbreFiscalDigital"" Version=""3.3"" Serie=""A"" Folio=""15"" " &
+            "Fecha=""2021-03-04T10:20:30"" FormaPago=""03"" SubTotal=""1000.00"" Moneda=""MXN"" Total=""1190.00"" TipoDeComprobante=""I"" MetodoPago=""PUE"" LugarExpedicion=""64000"">" &
+            "<cfdi:CfdiRelacionados TipoRelacion=""04""><cfdi:CfdiRelacionado UUID=""11111111-2222-3333-4444-555555555555""/></cfdi:CfdiRelacionados>" &
+            "<cfdi:Emisor Rfc=""EMI010101AAA"" Nombre=""Emisora SA"" RegimenFiscal=""601""/>" &
+            "<cfdi:Receptor Rfc=""REC020202BBB"" Nombre=""Receptora SA"" UsoCFDI=""G03""/>" &
+            "<cfdi:Conceptos><cfdi:Concepto ClaveProdServ=""01010101"" Cantidad=""2"" ClaveUnidad=""H87"" Descripcion=""Pieza"" ValorUnitario=""500.00"" Importe=""1000.00"">" &
+            "<cfdi:Impuestos><cfdi:Traslados><cfdi:Traslado Base=""1000.00"" Impuesto=""002"" TipoFactor=""Tasa"" TasaOCuota=""0.160000"" Importe=""160.00""/></cfdi:Traslados></cfdi:Impuestos>" &
+            "</cfdi:Concepto></cfdi:Conceptos>" &
+            "<cfdi:Impuestos TotalImpuestosTrasladados=""190.00""><cfdi:Traslados>" &
+            "<cfdi:Traslado Impuesto=""002"" TipoFactor=""Tasa"" TasaOCuota=""0.160000"" Importe=""160.00""/>" &
+            "<cfdi:Traslado Impuesto=""003"" TipoFactor=""Tasa"" TasaOCuota=""0.030000"" Importe=""30.00""/>" &
+            "</cfdi:Traslados></cfdi:Impuestos>" &
+            "<cfdi:Complemento><tfd:TimbreFiscalDigital Version=""1.1"" UUID=""AB12CD34-0000-4000-8000-00000000ABCD"" FechaTimbrado=""2021-03-04T10:25:00"" " &
+            "RfcProvCertif=""SAT970701NN3"" SelloCFD=""SELLOCFD"" NoCertificadoSAT=""00001000000400000000"" SelloSAT=""SELLOSAT""/></cfdi:Complemento>" &
+            "</cfdi:Comprobante>")
+    End Sub
+
+    <Fact>
+    Public Sub ReadsCfdi33_UuidRfcsTotalsAndTransfers()
+        Dim oInfo As CLS_gComprobanteInfo = CLS_IoXMLBAL.CreategComprobanteObject3_3(Nothing, m_File, 7)
+        Assert.Equal({"AB12CD34-0000-4000-8000-00000000ABCD", "EMI010101AAA", "REC020202BBB", "00001000000400000000", "11111111-2222-3333-4444-555555555555"},
+                     {oInfo.UUID, oInfo.EmisorRFC, oInfo.ReceptorRFC, oInfo.NoCertificadoSAT, oInfo.CfdiRelacionadoUUID})
+        ' Only the IVA transfer (002) is summed, not the IEPS one.
+        Assert.Equal({1000.0, 1190.0, 160.0}, {oInfo.Subtotal, oInfo.Total, oInfo.Iva})
+
+        Dim oTraslados As List(Of CLS_gTrasladosInfo) = CLS_IoXMLBAL.ImpuestosTrasladosComprobante3_3(Nothing, m_File, 7)
+        Assert.Equal({"IVA|002|160|0.160000", "IEPS|003|30|0.030000"},
+                     oTraslados.Select(Function(t) String.Join("|", t.impuesto, t.Clave_Impuesto, t.importe, t.tasa)))
+        Assert.All(oTraslados, Sub(t) Assert.Equal(7, t.IdComprobante))
+    End Sub
+
+    <Fact>
+    Public Sub Origen_EmitidoBeforeRecibido_ByTheUserCompaniesRfc()
+        Dim oBal As New CLS_IoXMLBAL With {.FacturakInfo = New CLS_CompaniaInfo With {.Rfc = "OTR030303CCC"}}
+        oBal.CompanyList = New List(Of CLS_CompConInfo) From {New CLS_CompConInfo With {.RFC = "REC020202BBB"}}
+        Assert.Equal("Ingreso", oBal.GetComprobanteOrigen3_3(m_File))
+        oBal.CompanyList.Add(New CLS_CompConInfo With {.RFC = "EMI010101AAA"})
+        Assert.Equal("Venta", oBal.GetComprobanteOrigen3_3(m_File))
+        oBal.CompanyList.Clear()
+        Assert.Contains("no es emitido o recibido", Assert.Throws(Of Exception)(Function() oBal.GetComprobanteOrigen3_3(m_File)).Message)
+    End Sub
+End Class
