@@ -456,3 +456,30 @@ GO
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gRecibo', N'gRecibo', N'Id')
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gFormatosImpresion', N'gFormatosImpresion', N'NUM_DOC')
 GO
+-- Bitácora de las importaciones masivas (CLS_BitacoraMultiempresa_BAL): una corrida y el resultado de cada archivo.
+CREATE TABLE gBitacoraMultiempresa (
+    NUM_DOC INT IDENTITY(1,1) PRIMARY KEY,
+    FechaEjecucion DATETIME NULL,
+    FechaTerminacion DATETIME NULL,
+    FechaInicio DATETIME NULL,
+    FechaFin DATETIME NULL,
+    RFC NVARCHAR(20) NULL,
+    NumBuscados INT NULL,
+    NumError INT NULL,
+    NumImportados INT NULL
+)
+GO
+CREATE TABLE gBitacoraMultiempresaDET (
+    NUM_DOC INT IDENTITY(1,1) PRIMARY KEY,
+    IdBitacora INT NULL,
+    UUID NVARCHAR(50) NULL,
+    FechaCreacion DATETIME NULL,
+    RealizadoPor NVARCHAR(100) NULL,
+    Archivo NVARCHAR(500) NULL,
+    RFCEmpresa NVARCHAR(20) NULL,
+    Status NVARCHAR(50) NULL,
+    Mensaje NVARCHAR(MAX) NULL
+)
+GO
+INSERT INTO eBooks (Name, HeaderTable, DetailTable, PrimaryKey, LinkColumn) VALUES (N'gBitacoraMultiempresa', N'gBitacoraMultiempresa', N'gBitacoraMultiempresaDET', N'NUM_DOC', N'IdBitacora')
+GO
