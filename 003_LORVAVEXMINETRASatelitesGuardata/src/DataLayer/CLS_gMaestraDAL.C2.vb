@@ -31,11 +31,11 @@ Namespace DataLayer
             End Try
         End Function
 
-        ''' <summary>Tabla vacía con las columnas del libro: las del detalle si tipo es "D", si no las del encabezado.</summary>
+        ''' <summary>Tabla vacía con las columnas del libro: las del detalle si tipo es "D" o "Detalle", si no las del encabezado.</summary>
         Public Function GetTableSchemaG(ByVal Book As String, ByVal tipo As String) As DataTable
             Try
                 Dim oBook As New CLS_MAESTRA With {.ConnectionString = ConnectionString}
-                Dim sTabla As String = If(tipo = "D", oBook.GetDetailTableName(Book), oBook.GetHeaderTableName(Book))
+                Dim sTabla As String = If(tipo = "D" OrElse tipo = "Detalle", oBook.GetDetailTableName(Book), oBook.GetHeaderTableName(Book))
                 If String.IsNullOrEmpty(sTabla) Then Throw New Exception(String.Format("El libro {0} no está en el catálogo", Book))
                 Return SqlHelper.ExecuteDatatable(String.Format("SELECT TOP 0 * FROM [{0}]", sTabla), ConnectionString)
             Catch ex As Exception
