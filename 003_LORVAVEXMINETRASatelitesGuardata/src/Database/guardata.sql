@@ -483,3 +483,12 @@ CREATE TABLE gBitacoraMultiempresaDET (
 GO
 INSERT INTO eBooks (Name, HeaderTable, DetailTable, PrimaryKey, LinkColumn) VALUES (N'gBitacoraMultiempresa', N'gBitacoraMultiempresa', N'gBitacoraMultiempresaDET', N'NUM_DOC', N'IdBitacora')
 GO
+-- Empresas del usuario (CLS_ComConBAL): RFC y cadena de conexión de cada una.
+CREATE TABLE gComCon (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    RFC NVARCHAR(20) NULL,
+    Conn NVARCHAR(500) NULL
+)
+GO
+INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gComCon', N'gComCon', N'Id')
+GO
