@@ -52,7 +52,7 @@ Namespace BusinessLayer
 
                                     oGMaestraInfo = FillgMaestraObject(oComprobanteInterface, Origen, ConnectionString)
                                     oGMaestraInfo.ID = identificador
-                                    oGMaestraInfo.ID = oGMBAL.Save(oGMaestraInfo, , SQL)
+                                    oGMaestraInfo.ID = oGMBAL.Save(oGMaestraInfo, Nothing, SQL)
 
                                     Oitacora = FillBitacoraObject(oGMaestraInfo)
                                     Oitacora.Message = "La actualización del XML ha sido satisfactoria."
@@ -64,7 +64,7 @@ Namespace BusinessLayer
                                     UpdateComprobanteTable(oComprobanteInterface, Origen, SQL)
 
                                     oGMaestraInfo = FillgMaestraObject(oComprobanteInterface, Origen, ConnectionString)
-                                    oGMaestraInfo.ID = oGMBAL.Save(oGMaestraInfo, , SQL)
+                                    oGMaestraInfo.ID = oGMBAL.Save(oGMaestraInfo, Nothing, SQL)
                                     Oitacora = FillBitacoraObject(oGMaestraInfo)
 
                                     ogComprobanteInfo = CLS_IoXMLBAL.CreategComprobanteObject(oGMaestraInfo.ID, oGMaestraInfo.XML)

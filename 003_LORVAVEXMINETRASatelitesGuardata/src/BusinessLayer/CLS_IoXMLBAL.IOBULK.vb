@@ -44,5 +44,20 @@ Namespace BusinessLayer
         Public Sub UpdateStatusSAT(ByVal Row As DataRow)
             RevisarQRCode(Row)
         End Sub
+
+        ''' <summary>Como CreategComprobanteObject(FullFileName, ...): el renglón lleva la ruta del XML en su primera columna.</summary>
+        Public Shared Function CreategComprobanteObject(ByVal Row As DataRow, ByVal Id As Integer, ByVal version_comprobante As String, ByVal _ConnectionString As String) As CLS_gComprobanteInfo
+            Return CreategComprobanteObject(CStr(Row(0)), Id, version_comprobante, _ConnectionString)
+        End Function
+
+        ''' <summary>Como ImpuestosTrasladosComprobante(FullFileName, ...), con la ruta del XML en la primera columna del renglón.</summary>
+        Public Shared Function ImpuestosTrasladosComprobante(ByVal Row As DataRow, ByVal Id As Integer, ByVal version_comprobante As String) As List(Of CLS_gTrasladosInfo)
+            Return ImpuestosTrasladosComprobante(CStr(Row(0)), Id, version_comprobante)
+        End Function
+
+        ''' <summary>Como ImpuestosRetencionesComprobante(FullFileName, ...), con la ruta del XML en la primera columna del renglón.</summary>
+        Public Shared Function ImpuestosRetencionesComprobante(ByVal Row As DataRow, ByVal Id As Integer, ByVal version_comprobante As String) As List(Of CLS_gRetencionesInfo)
+            Return ImpuestosRetencionesComprobante(CStr(Row(0)), Id, version_comprobante)
+        End Function
     End Class
 End Namespace

@@ -9,7 +9,7 @@ Imports LORVAVEX.MINETRA.Satelites.NorlaVik.BusinessLayer
 Namespace BusinessLayer
     Partial Public Class CLS_IoXMLBAL
 
-        Partial Public Class CLS_Interface2NorlaVik
+        Partial Public Class CLS_Interface2GuardataCore
 
 
             Private boMgr As CLS_BookDataset
@@ -149,7 +149,7 @@ Namespace BusinessLayer
                                 ' Payment records are written only for a positive ID and type
                                 ' "PAGO", compared case-insensitively through ToUpper.
                                 If _gMaestraInfo.ID > 0 AndAlso _gMaestraInfo.TipoComprobante.ToUpper = "PAGO" Then
-                                    Save_Pago_Zalrevik(Origen, ConnectionString, CStr(_gMaestraInfo.ID), CFDI_Info.UUID, _gMaestraInfo.XML)
+                                    Save_Pago_Guardata(Origen, ConnectionString, CStr(_gMaestraInfo.ID), CFDI_Info.UUID, _gMaestraInfo.XML)
                                 End If
 
                                 'Actualizar la bitacora
