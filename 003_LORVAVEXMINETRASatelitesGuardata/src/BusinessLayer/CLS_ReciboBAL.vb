@@ -110,6 +110,42 @@ Namespace BusinessLayer
             End Try
         End Function
 
+        ''' <summary>
+        ''' Guarda el complemento de pagos del CFDI (el texto XML, o la ruta de su archivo si esArchivo) ligado al comprobante
+        ''' IdgMaestra en la base ConnectionString: el complemento, sus pagos y de cada pago sus documentos relacionados y sus
+        ''' impuestos con retenciones y traslados, cada uno con el Id de su padre en OperacionId. Devuelve el Id del complemento.
+        ''' </summary>
+        Public Function Save3_3Pagos(ByVal XML As String, ByVal IdgMaestra As Integer, ByVal ConnectionString As String, ByVal esArchivo As Boolean) As Integer
+            Try
+                Dim PagosBAL As New CLS_ComplementosPagosBAL
+                Dim Complemento As New CLS_ComplementosPagosInfo With {.OperacionId = IdgMaestra, .Pagos = PagosBAL.GetListPagosFromXML(XML, esArchivo)}
+                Complemento.Id = PagosBAL.Insert(Complemento, ConnectionString)
+                For Each Pago As CLS_Pago In Complemento.Pagos
+                    Pago.OperacionId = Complemento.Id
+                    Pago.Id = PagosBAL.Insert2(Pago, ConnectionString)
+                    For Each Documento As CLS_DoctoRelacionado In Pago.Documentos
+                        Documento.OperacionId = Pago.Id
+                        PagosBAL.Insert3(Documento, ConnectionString)
+                    Next
+                    For Each Impuestos As CLS_Impuestos In Pago.Impuestos
+                        Impuestos.OperacionId = Pago.Id
+                        Impuestos.Id = PagosBAL.Insert4(Impuestos, ConnectionString)
+                        For Each Retencion As CLS_Retencion In Impuestos.Retenciones
+                            Retencion.OperacionId = Impuestos.Id
+                            PagosBAL.Insert5(Retencion, ConnectionString)
+                        Next
+                        For Each Traslado As CLS_Traslado In Impuestos.Traslados
+                            Traslado.OperacionId = Impuestos.Id
+                            PagosBAL.Insert6(Traslado, ConnectionString)
+                        Next
+                    Next
+                Next
+                Return Complemento.Id
+            Catch ex As Exception
+                Throw New Exception(ex.Message)
+            End Try
+        End Function
+
         ''' <summary>Pasa al comprobante el tipo de nómina, la periodicidad y la fecha de pago del recibo del archivo.</summary>
         Public Sub FillgMaestraObjectWithRecibo(ByVal gMaestraInfo As CLS_gMaestraInfo, ByVal Path As String)
             Dim Nomina As NominaEntity = GetNominaObject(Path)
