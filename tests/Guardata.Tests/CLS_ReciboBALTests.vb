@@ -57,4 +57,19 @@ Public Class CLS_ReciboBALTests
         Assert.Equal("2", Assert.Single(oNomina.IncapacidadEntity).TipoIncapacidad)
         Assert.Equal("Dobles", Assert.Single(oNomina.HorasExtraEntity).TipoHoras)
     End Sub
+
+    <Fact>
+    Public Sub GetNomina12BookDataSet_List_OneReciboRowPerNominaNode()
+        Dim sPath As String = Archivo("<nomina12:Nomina xmlns:nomina12=""http://www.sat.gob.mx/nomina12"" Version=""1.2"" FechaPago=""2023-07-15""><nomina12:Receptor NumEmpleado=""E-1""/></nomina12:Nomina>" &
+                                      "<nomina12:Nomina xmlns:nomina12=""http://www.sat.gob.mx/nomina12"" Version=""1.2"" FechaPago=""2023-07-20""><nomina12:Receptor NumEmpleado=""E-2""/></nomina12:Nomina>")
+        Dim oComprobante As New cfdv3_2.Comprobante With {.metodoDePago = "PUE", .Emisor = New cfdv3_2.ComprobanteEmisor With {.rfc = "EMP010101AAA"}, .Receptor = New cfdv3_2.ComprobanteReceptor With {.rfc = "TRAB800101AB1"}}
+
+        Dim lRecibos = New CLS_ReciboBAL().GetNomina12BookDataSet_List(sPath, oComprobante, "66666666-FFFF-4000-8000-000000000001")
+
+        Assert.Equal({"E-1", "E-2"}, lRecibos.Select(Function(r) CStr(Assert.Single(r.HeaderTable.Rows.Cast(Of DataRow))("NumEmpleado"))).ToArray)
+        Dim oRow As DataRow = lRecibos(1).HeaderTable.Rows(0)
+        Assert.Equal("66666666-FFFF-4000-8000-000000000001", oRow("NumConceptoComplemento"))
+        Assert.Equal("2023-07-20", oRow("FechaUltimoPago"))
+        Assert.Equal("PUE", oRow("Metodo"))
+    End Sub
 End Class

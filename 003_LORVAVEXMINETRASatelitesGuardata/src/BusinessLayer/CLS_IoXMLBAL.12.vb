@@ -736,7 +736,7 @@ Namespace BusinessLayer
                     BitacoraInfo.FechaTerminacion = Date.Now
                     If GuardarBitacora = True Then
                         Callback.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "XMLBUSY", .MssgGral = "Presentando resultados...", .MssgDet = "Guardando bitácora"})
-                        Dim bitacoraBAL As New LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer.Multiempresa.CLS_BitacoraMultiempresa_BAL
+                        Dim bitacoraBAL As New CLS_BitacoraMultiempresa_BAL
                         bitacoraBAL.Save(BitacoraInfo)
                     End If
                 End If

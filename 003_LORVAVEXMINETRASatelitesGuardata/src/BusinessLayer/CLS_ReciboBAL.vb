@@ -21,8 +21,8 @@ Namespace BusinessLayer
         Private Const TablaFormatos As String = "gFormatosImpresion"
 
         ''' <summary>Columnas del libro gRecibo (además de Id), en el orden de su plantilla.</summary>
-        Private Shared ReadOnly Campos() As String = {"IdComprobante", "UUID", "Version", "TipoNomina", "FechaPago", "FechaInicialPago", "FechaFinalPago", "NumDiasPagados",
-                                                      "PeriodicidadPago", "RFCEmisor", "RegistroPatronal", "RFCReceptor", "Curp", "NumEmpleado", "TotalPercepciones",
+        Private Shared ReadOnly Campos() As String = {"IdComprobante", "UUID", "NumConceptoComplemento", "Version", "TipoNomina", "FechaPago", "FechaInicialPago", "FechaFinalPago", "NumDiasPagados",
+                                                      "PeriodicidadPago", "MetodoPago", "RFCEmisor", "RegistroPatronal", "RFCReceptor", "Curp", "NumEmpleado", "TotalPercepciones",
                                                       "TotalDeducciones", gReciboResources.Recibo_FechaAceptado_Field}
 
         Public Property ConnectionString As String = PROCNASA.GLOBAL.CONFIG.SystemConnectionString
@@ -96,12 +96,7 @@ Namespace BusinessLayer
             Try
                 Dim Nomina As NominaEntity = GetNominaObject(Path)
                 Fecha = Nomina.FechaPago
-                Dim Valores As New Dictionary(Of String, Object) From {
-                    {"UUID", UUID}, {"Version", Nomina.Version}, {"TipoNomina", Nomina.TipoNomina}, {"FechaPago", Nomina.FechaPago},
-                    {"FechaInicialPago", Nomina.FechaInicialPago}, {"FechaFinalPago", Nomina.FechaFinalPago}, {"NumDiasPagados", Nomina.NumDiasPagados},
-                    {"PeriodicidadPago", Nomina.Receptor.PeriodicidadPago}, {"RFCEmisor", Comprobante.Emisor.rfc}, {"RegistroPatronal", Nomina.Emisor.RegistroPatronal},
-                    {"RFCReceptor", Comprobante.Receptor.rfc}, {"Curp", Nomina.Receptor.Curp}, {"NumEmpleado", Nomina.Receptor.NumEmpleado},
-                    {"TotalPercepciones", Nomina.TotalPercepciones}, {"TotalDeducciones", Nomina.TotalDeducciones}}
+                Dim Valores As Dictionary(Of String, Object) = ValoresRecibo(Nomina, Comprobante, UUID)
                 Dim Sql As String = String.Format("INSERT INTO [{0}] ({1}) VALUES ({2}); SELECT CAST(SCOPE_IDENTITY() AS INT)", TablaRecibo(),
                                                   String.Join(", ", Valores.Keys), String.Join(", ", Valores.Keys.Select(Function(k) "@" & k)))
                 Return CStr(SqlHelper.ExecuteScalar(Sql, ConnectionString, Valores.Select(Function(v) New SqlParameter("@" & v.Key, If(v.Value, ""))).ToArray))
@@ -146,6 +141,50 @@ Namespace BusinessLayer
             End Try
         End Function
 
+        ''' <summary>Los valores del renglón de gRecibo para el complemento Nomina del CFDI Comprobante con su UUID (NumConceptoComplemento es el UUID).</summary>
+        Private Function ValoresRecibo(ByVal Nomina As NominaEntity, ByVal Comprobante As cfdv3_2.Comprobante, ByVal UUID As String) As Dictionary(Of String, Object)
+            Return New Dictionary(Of String, Object) From {
+                {"UUID", UUID}, {"NumConceptoComplemento", UUID}, {"Version", Nomina.Version}, {"TipoNomina", Nomina.TipoNomina}, {"FechaPago", Nomina.FechaPago},
+                {"FechaInicialPago", Nomina.FechaInicialPago}, {"FechaFinalPago", Nomina.FechaFinalPago}, {"NumDiasPagados", Nomina.NumDiasPagados},
+                {"PeriodicidadPago", Nomina.Receptor.PeriodicidadPago}, {"MetodoPago", Comprobante.metodoDePago}, {"RFCEmisor", Comprobante.Emisor.rfc},
+                {"RegistroPatronal", Nomina.Emisor.RegistroPatronal}, {"RFCReceptor", Comprobante.Receptor.rfc}, {"Curp", Nomina.Receptor.Curp},
+                {"NumEmpleado", Nomina.Receptor.NumEmpleado}, {"TotalPercepciones", Nomina.TotalPercepciones}, {"TotalDeducciones", Nomina.TotalDeducciones}}
+        End Function
+
+        ''' <summary>
+        ''' Un renglón nuevo de gRecibo por cada complemento Nomina del CFDI del archivo Path (Comprobante es el mismo archivo ya
+        ''' leído), cada uno en su CLS_BookDataset; la tabla lleva además FechaUltimoPago y Metodo, los nombres con que la
+        ''' importación con estatus lee FechaPago y MetodoPago.
+        ''' </summary>
+        Public Function GetNomina12BookDataSet_List(ByVal Path As String, ByVal Comprobante As cfdv3_2.Comprobante, ByVal UUID As String) As List(Of CLS_BookDataset)
+            Try
+                Dim Documento As New XmlDocument
+                Documento.Load(Path)
+                Dim Lista As New List(Of CLS_BookDataset)
+                For Each Nodo As XmlElement In Documento.DocumentElement.SelectNodes(XPathNomina)
+                    Dim Nomina As New NominaEntity
+                    LeerNomina(Nodo, Nomina)
+                    Dim Recibo As New CLS_BookDataset(BookName, BookName, Nothing, ConnectionString)
+                    Recibo.HeaderTable.Columns.Add("FechaUltimoPago", GetType(String), "FechaPago")
+                    Recibo.HeaderTable.Columns.Add("Metodo", GetType(String), "MetodoPago")
+                    Dim Renglon As DataRow = Recibo.HeaderTable.NewRow
+                    For Each Valor In ValoresRecibo(Nomina, Comprobante, UUID)
+                        Renglon(Valor.Key) = If(Valor.Value, DBNull.Value)
+                    Next
+                    Recibo.HeaderTable.Rows.Add(Renglon)
+                    Lista.Add(Recibo)
+                Next
+                Return Lista
+            Catch ex As Exception
+                Throw New Exception(ex.Message)
+            End Try
+        End Function
+
+        ''' <summary>El CLS_BookDataset del primer complemento Nomina del CFDI (Nothing si no trae).</summary>
+        Public Function GetNominaBookDataSet(ByVal Path As String, ByVal Comprobante As cfdv3_2.Comprobante, ByVal UUID As String) As CLS_BookDataset
+            Return GetNomina12BookDataSet_List(Path, Comprobante, UUID).FirstOrDefault
+        End Function
+
         ''' <summary>Pasa al comprobante el tipo de nómina, la periodicidad y la fecha de pago del recibo del archivo.</summary>
         Public Sub FillgMaestraObjectWithRecibo(ByVal gMaestraInfo As CLS_gMaestraInfo, ByVal Path As String)
             Dim Nomina As NominaEntity = GetNominaObject(Path)
@@ -165,23 +204,24 @@ Namespace BusinessLayer
             Dim Documento As New XmlDocument
             Documento.Load(XmlPath)
             Dim Nomina As New Global.CFDLib.Entities.Complementos.Nomina12.NominaEntity
-            LeerNomina(Documento.DocumentElement, Nomina)
+            Dim Nodo As XmlElement = Documento.DocumentElement.SelectSingleNode(XPathNomina)
+            If Nodo IsNot Nothing Then LeerNomina(Nodo, Nomina)
             Return Nomina
         End Function
 
         ''' <summary>El complemento de nómina entre los nodos de Complemento.Any del CFDI.</summary>
         Public Function CreateReceptorNominaObject(ByVal Nodos As List(Of XmlElement)) As Global.CFDLib.Entities.Complementos.Nomina12.NominaEntity
             Dim Nomina As New Global.CFDLib.Entities.Complementos.Nomina12.NominaEntity
-            For Each Nodo As XmlElement In Nodos
-                If LeerNomina(Nodo, Nomina) Then Exit For
-            Next
+            Dim Nodo As XmlElement = Nodos.Select(Function(n) CType(n.SelectSingleNode(XPathNomina), XmlElement)).FirstOrDefault(Function(n) n IsNot Nothing)
+            If Nodo IsNot Nothing Then LeerNomina(Nodo, Nomina)
             Return Nomina
         End Function
 
-        ''' <summary>Llena Nomina con el primer nodo Nomina (espacio http://www.sat.gob.mx/nomina o .../nomina12) de Raiz o sus descendientes; False si no hay.</summary>
-        Private Function LeerNomina(ByVal Raiz As XmlNode, ByVal Nomina As NominaEntity) As Boolean
-            Dim Nodo As XmlElement = Raiz.SelectSingleNode("descendant-or-self::*[local-name()='Nomina' and starts-with(namespace-uri(), 'http://www.sat.gob.mx/nomina')]")
-            If Nodo Is Nothing Then Return False
+        ''' <summary>Los nodos Nomina (espacio http://www.sat.gob.mx/nomina o .../nomina12) del nodo o sus descendientes.</summary>
+        Private Const XPathNomina As String = "descendant-or-self::*[local-name()='Nomina' and starts-with(namespace-uri(), 'http://www.sat.gob.mx/nomina')]"
+
+        ''' <summary>Llena Nomina con el nodo Nomina del complemento.</summary>
+        Private Sub LeerNomina(ByVal Nodo As XmlElement, ByVal Nomina As NominaEntity)
             ' En nomina 1.1 los datos del trabajador y el registro patronal son atributos del propio nodo Nomina.
             Dim Receptor As XmlElement = If(Hijo(Nodo, "Receptor"), Nodo)
             Dim Emisor As XmlElement = If(Hijo(Nodo, "Emisor"), Nodo)
@@ -238,8 +278,7 @@ Namespace BusinessLayer
                     .IncapacidadEntity.Add(New IncapacidadEntity With {.TipoIncapacidad = Incapacidad.GetAttribute("TipoIncapacidad")})
                 Next
             End With
-            Return True
-        End Function
+        End Sub
 
         Private Function Hijo(ByVal Nodo As XmlElement, ByVal Nombre As String) As XmlElement
             Return Nodo.SelectSingleNode(String.Format("*[local-name()='{0}']", Nombre))
