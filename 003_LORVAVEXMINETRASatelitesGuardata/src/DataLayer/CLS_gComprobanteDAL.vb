@@ -7,7 +7,7 @@ Imports LORVAVEX.PROCNASA
 Namespace DataLayer
 
 
-	Public Class CLS_gComprobanteDAL
+	Partial Public Class CLS_gComprobanteDAL
 
 
         Public Const m_BookName As String = "gComprobanteENC"

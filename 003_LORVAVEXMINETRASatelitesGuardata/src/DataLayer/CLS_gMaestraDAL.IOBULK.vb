@@ -7,6 +7,27 @@ Namespace DataLayer
         ''' <summary>Contador de la bitácora en la carga por lotes, como los demás Id*.</summary>
         Public IdBitacora As Integer
 
+        ''' <summary>La columna con que un renglón de comprobante o de su detalle se liga a su comprobante.</summary>
+        Public ReadOnly Property IdComprobanteColumnName As String
+            Get
+                Return CLS_gComprobanteDetalleInfo.FieldNames.ComprobanteId
+            End Get
+        End Property
+
+        ''' <summary>La columna con que el comprobante se liga a su renglón de la maestra.</summary>
+        Public ReadOnly Property IdMaestraColumnName As String
+            Get
+                Return CLS_gComprobanteInfo.FieldNames.IdgMaestra
+            End Get
+        End Property
+
+        ''' <summary>La columna de la versión del CFDI en la maestra.</summary>
+        Public ReadOnly Property Version As String
+            Get
+                Return CLS_gMaestraInfo.FieldNames.VersionCFDI
+            End Get
+        End Property
+
         Partial Public Structure GuardataBooks
             ''' <summary>El libro con que AddDTToProcessG agregó la tabla (su TableName).</summary>
             Public ReadOnly Property Nodo As String
