@@ -451,6 +451,7 @@ CREATE TABLE gRecibo (
     Id INT IDENTITY(1,1) PRIMARY KEY,
     IdComprobante INT NULL,
     UUID NVARCHAR(50) NULL,
+    NumConceptoComplemento NVARCHAR(60) NULL,
     Version NVARCHAR(10) NULL,
     TipoNomina NVARCHAR(10) NULL,
     FechaPago NVARCHAR(30) NULL,
@@ -458,6 +459,7 @@ CREATE TABLE gRecibo (
     FechaFinalPago NVARCHAR(30) NULL,
     NumDiasPagados NVARCHAR(20) NULL,
     PeriodicidadPago NVARCHAR(50) NULL,
+    MetodoPago NVARCHAR(50) NULL,
     RFCEmisor NVARCHAR(20) NULL,
     RegistroPatronal NVARCHAR(50) NULL,
     RFCReceptor NVARCHAR(20) NULL,
@@ -479,6 +481,33 @@ CREATE TABLE gFormatosImpresion (
 GO
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gRecibo', N'gRecibo', N'Id')
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gFormatosImpresion', N'gFormatosImpresion', N'NUM_DOC')
+GO
+-- Bitácora de las importaciones masivas (CLS_BitacoraMultiempresa_BAL): una corrida y el resultado de cada archivo.
+CREATE TABLE gBitacoraMultiempresa (
+    NUM_DOC INT IDENTITY(1,1) PRIMARY KEY,
+    FechaEjecucion DATETIME NULL,
+    FechaTerminacion DATETIME NULL,
+    FechaInicio DATETIME NULL,
+    FechaFin DATETIME NULL,
+    RFC NVARCHAR(20) NULL,
+    NumBuscados INT NULL,
+    NumError INT NULL,
+    NumImportados INT NULL
+)
+GO
+CREATE TABLE gBitacoraMultiempresaDET (
+    NUM_DOC INT IDENTITY(1,1) PRIMARY KEY,
+    IdBitacora INT NULL,
+    UUID NVARCHAR(50) NULL,
+    FechaCreacion DATETIME NULL,
+    RealizadoPor NVARCHAR(100) NULL,
+    Archivo NVARCHAR(500) NULL,
+    RFCEmpresa NVARCHAR(20) NULL,
+    Status NVARCHAR(50) NULL,
+    Mensaje NVARCHAR(MAX) NULL
+)
+GO
+INSERT INTO eBooks (Name, HeaderTable, DetailTable, PrimaryKey, LinkColumn) VALUES (N'gBitacoraMultiempresa', N'gBitacoraMultiempresa', N'gBitacoraMultiempresaDET', N'NUM_DOC', N'IdBitacora')
 GO
 -- Empresas del usuario (CLS_ComConBAL): RFC y cadena de conexión de cada una.
 CREATE TABLE gComCon (
