@@ -18,12 +18,12 @@ Public Class CLS_BitacoraMultiempresa_BALTests
         Dim iId As Integer = New CLS_BitacoraMultiempresa_BAL().Save(oInfo)
 
         Dim sConn As String = LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString
-        Dim oRun As DataRow = SqlHelper.ExecuteDatatable("SELECT * FROM gBitacoraMultiempresa WHERE NUM_DOC = " & iId, sConn).Rows(0)
+        Dim oRun As DataRow = SqlHelper.ExecuteDatatable("SELECT * FROM gBitacoraMultiempresa WHERE NUM_DOC = @Id", sConn, New SqlClient.SqlParameter("@Id", iId)).Rows(0)
         Assert.Equal("AAA010101AAA", oRun("RFC"))
         Assert.Equal(New Date(2024, 2, 1, 8, 0, 0), CDate(oRun("FechaEjecucion")))
         Assert.Equal(1, CInt(oRun("NumError")))
         Assert.True(IsDBNull(oRun("FechaTerminacion")))
-        Dim dtFiles As DataTable = SqlHelper.ExecuteDatatable("SELECT Archivo, Status, Mensaje FROM gBitacoraMultiempresaDET WHERE IdBitacora = " & iId & " ORDER BY Archivo", sConn)
+        Dim dtFiles As DataTable = SqlHelper.ExecuteDatatable("SELECT Archivo, Status, Mensaje FROM gBitacoraMultiempresaDET WHERE IdBitacora = @Id ORDER BY Archivo", sConn, New SqlClient.SqlParameter("@Id", iId))
         Assert.Equal({"Importado", "Error"}, dtFiles.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Status"))).ToArray)
         Assert.Equal("XML no válido", dtFiles.Rows(1)("Mensaje"))
     End Sub

@@ -26,7 +26,7 @@ Public Class CLS_ReciboBALTests
         Dim sClave As String = New CLS_ReciboBAL().Save(sPath, oComprobante, sFecha, "33333333-CCCC-4000-8000-000000000001")
 
         Assert.Equal("2023-06-15", sFecha)
-        Dim oRow As DataRow = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteDatatable("SELECT * FROM gRecibo WHERE Id = " & CInt(sClave), LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString).Rows(0)
+        Dim oRow As DataRow = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteDatatable("SELECT * FROM gRecibo WHERE Id = @Id", LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString, New SqlClient.SqlParameter("@Id", CInt(sClave))).Rows(0)
         Assert.Equal("33333333-CCCC-4000-8000-000000000001", oRow("UUID"))
         Assert.Equal("O", oRow("TipoNomina"))
         Assert.Equal("04", oRow("PeriodicidadPago"))
