@@ -315,29 +315,3 @@ CREATE TABLE TODOS_CP_CLIENTES (
 GO
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'TODOS.CP.CLIENTES', N'TODOS_CP_CLIENTES', N'Id')
 GO
--- Menú y cinta del programa anfitrión (Estuder): grupos y opciones de tMenu, raíz/páginas/opciones de tRibbonConfiguration.
-CREATE TABLE tMenu (
-    Id INT IDENTITY(1,1) PRIMARY KEY,
-    ParentId INT NOT NULL DEFAULT 0,
-    OptionName NVARCHAR(200) NOT NULL,
-    Description NVARCHAR(400) NULL,
-    ProgramCode NVARCHAR(50) NULL,
-    IsOption BIT NOT NULL DEFAULT 0,
-    OptionType NVARCHAR(50) NULL,
-    OptionId INT NOT NULL DEFAULT 0,
-    AssemblyPath NVARCHAR(400) NULL,
-    Parameters NVARCHAR(400) NULL,
-    Icon VARBINARY(MAX) NULL,
-    UrlDocumentation NVARCHAR(400) NULL
-)
-GO
-CREATE TABLE tRibbonConfiguration (
-    Id INT IDENTITY(1,1) PRIMARY KEY,
-    ParentId INT NOT NULL DEFAULT 0,
-    Descripcion NVARCHAR(200) NOT NULL,
-    ItemType INT NOT NULL,
-    [Order] INT NOT NULL DEFAULT 0,
-    ProgramCode NVARCHAR(50) NULL,
-    MenuOptionId INT NOT NULL DEFAULT 0
-)
-GO

@@ -16,9 +16,6 @@ Namespace BusinessLayer
     ''' </summary>
     Public Class CLS_ReciboBAL
         Public Const BookName As String = "gRecibo"
-        Private Const TemplateVersion As String = "1.0"
-        Private Const NombreSP As String = "GetRecibosNomina_SP"
-        Private Const TablaFormatos As String = "gFormatosImpresion"
 
         ''' <summary>Columnas del libro gRecibo (además de Id), en el orden de su plantilla.</summary>
         Private Shared ReadOnly Campos() As String = {"IdComprobante", "UUID", "NumConceptoComplemento", "Version", "TipoNomina", "FechaPago", "FechaInicialPago", "FechaFinalPago", "NumDiasPagados",
@@ -26,61 +23,6 @@ Namespace BusinessLayer
                                                       "TotalDeducciones", gReciboResources.Recibo_FechaAceptado_Field}
 
         Public Property ConnectionString As String = PROCNASA.GLOBAL.CONFIG.SystemConnectionString
-
-        Public Function GetBookStructure(ByVal AssemblyName As String) As CLS_BookStructure
-            Try
-                Dim BookInfo As New CLS_BookInfo With {.Name = BookName, .Description = "Recibos de nómina", .Status = CLS_BookInfo.eStatus.Completo}
-                Dim BookTemplate As New CLS_Template With {.Description = BookName, .Version = TemplateVersion}
-                For i As Integer = 0 To Campos.Length - 1
-                    BookTemplate.Fields.Add(New CLS_Template_Fields With {.FieldName = Campos(i), .Description = Campos(i), .Documentation = Campos(i),
-                                                                          .FieldType = If(i = 0, "System.Int32", "System.String"), .SectionType = "E"c, .Length = 50,
-                                                                          .TabIndex = 4 * i, .Coord_X = 5, .Coord_Y = 5 + 26 * i, .Width = 112})
-                Next
-                Return New CLS_BookStructure(AssemblyName, BookInfo, BookName, BookTemplate)
-            Catch ex As Exception
-                Throw New Exception(ex.Message)
-            End Try
-        End Function
-
-        ''' <summary>El formato de impresión de los recibos (por su nombre); si no existe lo crea con el diseño del recurso. Devuelve su Id.</summary>
-        Public Function GetOrCreateDefaultFormatPrint() As Integer
-            Try
-                Dim Nombre As New SqlParameter("@" & CLS_PrintTemplateInfo.FieldName.Descripcion, gReciboResources.Recibo_FormatoImpresion_Name)
-                Dim Id As Object = SqlHelper.ExecuteScalar(String.Format("SELECT {0} FROM {1} WHERE {2} = @{2}", CLS_PrintTemplateInfo.FieldName.Id, TablaFormatos, CLS_PrintTemplateInfo.FieldName.Descripcion), ConnectionString, Nombre)
-                If Id IsNot Nothing AndAlso Not IsDBNull(Id) Then Return CInt(Id)
-                Return CInt(SqlHelper.ExecuteScalar(String.Format("INSERT INTO {0} ({1}, {2}, {3}) VALUES (@{1}, @{2}, @{3}); SELECT CAST(SCOPE_IDENTITY() AS INT)", TablaFormatos,
-                                                                  CLS_PrintTemplateInfo.FieldName.Descripcion, CLS_PrintTemplateInfo.FieldName.ReportName, CLS_PrintTemplateInfo.FieldName.Report), ConnectionString,
-                                                    New SqlParameter("@" & CLS_PrintTemplateInfo.FieldName.Descripcion, gReciboResources.Recibo_FormatoImpresion_Name),
-                                                    New SqlParameter("@" & CLS_PrintTemplateInfo.FieldName.ReportName, BookName),
-                                                    New SqlParameter("@" & CLS_PrintTemplateInfo.FieldName.Report, gReciboResources.Recibo_FormatoImpresion_Report)))
-            Catch ex As Exception
-                Throw New Exception(ex.Message)
-            End Try
-        End Function
-
-        ''' <summary>Crea el procedimiento GetRecibosNomina_SP si no está instalado.</summary>
-        Public Sub VerifyDefaultStored()
-            If Not SqlHelper.StoreProcedureExists(NombreSP) Then SqlHelper.ExecuteNonQuery(gReciboResources.GetRecibosNomina_SP, ConnectionString)
-        End Sub
-
-        ''' <summary>Ejecuta el script de las funciones de base de datos de los recibos.</summary>
-        Public Sub VerifyDefaultFunctions()
-            SqlHelper.ExecuteNonQuery(gReciboResources.Recibo_Funciones_SQL, ConnectionString)
-        End Sub
-
-        ''' <summary>Índice de gRecibo por IdComprobante.</summary>
-        Public Sub CreateIdComprobanteIndex()
-            CrearIndice(TablaRecibo(), "IdComprobante")
-        End Sub
-
-        ''' <summary>Índice de gMaestra por ClaveNomina, la liga de cada comprobante con su recibo.</summary>
-        Public Sub CreateClaveNominaIndex()
-            CrearIndice(New CLS_MAESTRA With {.ConnectionString = ConnectionString}.GetHeaderTableName("gMaestra"), CLS_gMaestraInfo.FieldNames.ClaveNomina)
-        End Sub
-
-        Private Sub CrearIndice(ByVal Tabla As String, ByVal Campo As String)
-            SqlHelper.ExecuteNonQuery(String.Format("DROP INDEX IF EXISTS {0}.idx_{1}; CREATE INDEX idx_{1} ON {0}({1} ASC);", Tabla, Campo), ConnectionString, 15 * 60)
-        End Sub
 
         Private Function TablaRecibo() As String
             Dim Tabla As String = New CLS_MAESTRA With {.ConnectionString = ConnectionString}.GetHeaderTableName(BookName)

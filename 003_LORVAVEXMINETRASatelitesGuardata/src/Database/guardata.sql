@@ -470,17 +470,7 @@ CREATE TABLE gRecibo (
     FechaAceptado DATETIME NULL
 )
 GO
--- Formatos de impresión (CLS_PrintTemplateInfo.FieldName).
-CREATE TABLE gFormatosImpresion (
-    NUM_DOC INT IDENTITY(1,1) PRIMARY KEY,
-    TemplateName NVARCHAR(200) NULL,
-    ReportName NVARCHAR(200) NULL,
-    ReportType NVARCHAR(50) NULL,
-    Report NVARCHAR(MAX) NULL
-)
-GO
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gRecibo', N'gRecibo', N'Id')
-INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gFormatosImpresion', N'gFormatosImpresion', N'NUM_DOC')
 GO
 -- Bitácora de las importaciones masivas (CLS_BitacoraMultiempresa_BAL): una corrida y el resultado de cada archivo.
 CREATE TABLE gBitacoraMultiempresa (

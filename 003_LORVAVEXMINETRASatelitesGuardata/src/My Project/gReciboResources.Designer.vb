@@ -45,40 +45,8 @@ Namespace Resources
                 Return ResourceManager.GetString("Recibo_FechaAceptado_Field", resourceCulture)
             End Get
         End Property
-        '''<summary>
-        '''  Looks up the localized string GetRecibosNomina_SP.
-        '''</summary>
-        Friend ReadOnly Property GetRecibosNomina_SP() As String
-            Get
-                Return ResourceManager.GetString("GetRecibosNomina_SP", resourceCulture)
-            End Get
-        End Property
 
-        '''<summary>
-        '''  Looks up the localized string Recibo_Funciones_SQL.
-        '''</summary>
-        Friend ReadOnly Property Recibo_Funciones_SQL() As String
-            Get
-                Return ResourceManager.GetString("Recibo_Funciones_SQL", resourceCulture)
-            End Get
-        End Property
 
-        '''<summary>
-        '''  Looks up the localized string Recibo_FormatoImpresion_Name.
-        '''</summary>
-        Friend ReadOnly Property Recibo_FormatoImpresion_Name() As String
-            Get
-                Return ResourceManager.GetString("Recibo_FormatoImpresion_Name", resourceCulture)
-            End Get
-        End Property
 
-        '''<summary>
-        '''  Looks up the localized string Recibo_FormatoImpresion_Report.
-        '''</summary>
-        Friend ReadOnly Property Recibo_FormatoImpresion_Report() As String
-            Get
-                Return ResourceManager.GetString("Recibo_FormatoImpresion_Report", resourceCulture)
-            End Get
-        End Property
     End Module
 End Namespace
