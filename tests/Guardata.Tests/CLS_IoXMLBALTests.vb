@@ -1,5 +1,6 @@
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
+Imports LORVAVEX.PROCNASA.DataAccess
 Imports CLS_CompaniaInfo = LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.DefaultBooks.CLS_CompaniaInfo
 
 ''' <summary>Reading an imported CFDI 3.3 file through CLS_IoXMLBAL.</summary>
@@ -8,7 +9,10 @@ Public Class CLS_IoXMLBALTests
 
     Private ReadOnly m_File As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xml")
 
+    Private ReadOnly m_Db As SqlServerFixture
+
     Public Sub New(ByVal Db As SqlServerFixture)
+        m_Db = Db
         ' No XML declaration: ReadTextFile turns every "<?" into a line feed, which leaves the
         ' declaration's text in front of the root.
         IO.File.WriteAllText(m_File,
@@ -52,5 +56,38 @@ Public Class CLS_IoXMLBALTests
         Assert.Equal("Venta", oBal.GetComprobanteOrigen3_3(m_File))
         oBal.CompanyList.Clear()
         Assert.Contains("no es emitido o recibido", Assert.Throws(Of Exception)(Function() oBal.GetComprobanteOrigen3_3(m_File)).Message)
+    End Sub
+    ''' The import's saving steps as the program joins them (StartImportation, Save_Pago): the gMaestra record from the
+    ''' import row (CreategMaestraObject) and the comprobante with its lines in one transaction, then the transferred taxes.
+    <Fact>
+    Public Sub ImportsCfdi33_IntoGMaestraAndItsBooks()
+        LORVAVEX.PROCNASA.GLOBAL.gUsuario = New LORVAVEX.PROCNASA.BusinessLayer.CLS_USUARIO With {.Login = "ana", .Iniciales = "AP"}
+        Dim sConn As String = LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString
+        ' The import row as GetXmlFileInfo fills it (that step reaches the hidden strings of GetComercioExterior).
+        Dim oRow As DataRow = New CLS_IoXMLBAL().GetTableSchema().NewRow()
+        For Each sPar In {"Folio|15", "fecha_timbrado|2021-03-04T10:25:00", "FechaFacturacion|2021-03-04T10:20:30", "iva|160", "origen|Ingreso", "razon_social_emisor|Emisora SA",
+                          "razon_social_receptor|Receptora SA", "rfc_emisor|EMI010101AAA", "rfc_receptor|REC020202BBB", "serie|A", "subtotal|1000", "total|1190",
+                          "uuid|AB12CD34-0000-4000-8000-00000000ABCD", "version|3.3", "tipo_comprobante|I", "fiscal_year|2021", "fiscal_period_s|Marzo", "moneda|MXN",
+                          "tipo_de_cambio|1", "FormaDePago|03", "MetodoDePago|PUE", "Cancelado|False"}
+            oRow(sPar.Split("|"c)(0)) = sPar.Split("|"c)(1)
+        Next
+        oRow("xml") = IO.File.ReadAllText(m_File)
+
+        Dim oMaestra As CLS_gMaestraInfo = CLS_IoXMLBAL.CreategMaestraObject(oRow)
+        Using oTran As New LORVAVEX.PROCNASA.DataAccess.CLS_SqlCommandWithTransaction(sConn)
+            oMaestra.ID = New CLS_gMaestraBAL().Save(oMaestra, Nothing, oTran)
+            Call New CLS_gComprobanteBAL().Save(CLS_IoXMLBAL.CreategComprobanteObject3_3(Nothing, m_File, oMaestra.ID), oTran)
+            oTran.CommitTransaction()
+        End Using
+        For Each oTraslado In CLS_IoXMLBAL.ImpuestosTrasladosComprobante3_3(Nothing, m_File, oMaestra.ID)
+            Call New CLS_gTrasladosBAL().Save(oTraslado, sConn)
+        Next
+
+        Dim Leer = Function(sSql As String) SqlHelper.ExecuteDatatable(sSql, sConn, New SqlClient.SqlParameter("@Id", oMaestra.ID)).Rows.Cast(Of DataRow)().Select(Function(r) String.Join("|", r.ItemArray.Select(Function(v) v.ToString())))
+        Assert.Equal({"AB12CD34-0000-4000-8000-00000000ABCD|EMI010101AAA|REC020202BBB|INGRESO|1190.000000|160.000000"},
+                     Leer("SELECT uuid, RFCEmisor, RFCReceptor, TipoComprobante, Total, Iva FROM gMaestra WHERE ID = @Id"))
+        Assert.Equal({"AB12CD34-0000-4000-8000-00000000ABCD|Pieza|2.000000|1000.000000"},
+                     Leer("SELECT c.UUID, d.Descripcion, d.Cantidad, d.Importe FROM gComprobanteENC c JOIN gComprobanteDET d ON d.ComprobanteId = c.Id WHERE c.IdgMaestra = @Id"))
+        Assert.Equal({"002|160.000000", "003|30.000000"}, Leer("SELECT Clave_Impuesto, importe FROM gTraslados WHERE IdComprobante = @Id ORDER BY Id"))
     End Sub
 End Class

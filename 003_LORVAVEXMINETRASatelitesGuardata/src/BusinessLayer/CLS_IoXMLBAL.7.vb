@@ -17,7 +17,7 @@ Namespace BusinessLayer
 
 #Region "conceptos"
         ''' <summary>
-        ''' Builds one line record per row of "ComprobanteConcepto3_3", attaching the transferred
+        ''' Builds one line record per row of "Concepto", attaching the transferred
         ''' and withheld taxes linked to it through the chain of tax tables. Returns Nothing when
         ''' that table is absent, and an empty list when it exists but has no rows.
         ''' </summary>
@@ -38,53 +38,53 @@ Namespace BusinessLayer
                 Dim drimpretenciondet As DataRow()
                 Dim objImpuestoProducto As CLS_ImpuestoProducto_Info
                 Dim objImpuestoProductoBase As CLS_ImpuestoProducto_Info
-                If ds.Tables.Contains("ComprobanteConcepto3_3") Then
-                    For Each row In ds.Tables("ComprobanteConcepto3_3").Rows
+                If ds.Tables.Contains("Concepto") Then
+                    For Each row In ds.Tables("Concepto").Rows
                         'llena la clase conceptos
                         Accesor = New CLS_gComprobanteDetalleInfo()
                         'validaciones para no generar errores por no mandar datos en el xml
-                        fn_result = ds.Tables("ComprobanteConcepto3_3").Columns.Contains(CurrentInvoice.NoIdentificacion)
+                        fn_result = ds.Tables("Concepto").Columns.Contains(CurrentInvoice.NoIdentificacion)
                         ' The Boolean becomes the text "True" or "False", which Visual Basic
                         ' converts back to a Boolean for the If. A missing column skips the field
                         ' and leaves its default.
                         If fn_result.ToString() Then
                             Accesor.NoIdentificacion = row(CurrentInvoice.NoIdentificacion).ToString()
                         End If
-                        fn_result = ds.Tables("ComprobanteConcepto3_3").Columns.Contains(CurrentInvoice.Cantidad)
+                        fn_result = ds.Tables("Concepto").Columns.Contains(CurrentInvoice.Cantidad)
                         If fn_result.ToString() Then
                             ' A DBNull cell gives empty text, which CDbl cannot convert, so the
                             ' error goes to the catch below. The same applies to ValorUnitario and
                             ' UnitarioValor.
                             Accesor.Cantidad = CDbl(row(CurrentInvoice.Cantidad).ToString())
                         End If
-                        fn_result = ds.Tables("ComprobanteConcepto3_3").Columns.Contains(CurrentInvoice.Descripcion)
+                        fn_result = ds.Tables("Concepto").Columns.Contains(CurrentInvoice.Descripcion)
                         If fn_result.ToString() Then
                             Accesor.Descripcion = row(CurrentInvoice.Descripcion).ToString()
                         End If
-                        fn_result = ds.Tables("ComprobanteConcepto3_3").Columns.Contains(CurrentInvoice.ValorUnitario)
+                        fn_result = ds.Tables("Concepto").Columns.Contains(CurrentInvoice.ValorUnitario)
                         If fn_result.ToString() Then
                             ' Importe is taken from the ValorUnitario column, and valorUnitario
                             ' from UnitarioValor below. Keep this mapping when renaming either
                             ' side.
                             Accesor.Importe = CDbl(row(CurrentInvoice.ValorUnitario).ToString())
                         End If
-                        fn_result = ds.Tables("ComprobanteConcepto3_3").Columns.Contains(CurrentInvoice.Unidad)
+                        fn_result = ds.Tables("Concepto").Columns.Contains(CurrentInvoice.Unidad)
                         If fn_result.ToString() Then
                             Accesor.Unidad = row(CurrentInvoice.Unidad).ToString()
                         End If
-                        fn_result = ds.Tables("ComprobanteConcepto3_3").Columns.Contains(CurrentInvoice.UnitarioValor)
+                        fn_result = ds.Tables("Concepto").Columns.Contains(CurrentInvoice.UnitarioValor)
                         If fn_result.ToString() Then
                             Accesor.valorUnitario = CDbl(row(CurrentInvoice.UnitarioValor).ToString())
                         End If
-                        fn_result = ds.Tables("ComprobanteConcepto3_3").Columns.Contains(CurrentInvoice.ClaveProdServ)
+                        fn_result = ds.Tables("Concepto").Columns.Contains(CurrentInvoice.ClaveProdServ)
                         If fn_result.ToString() Then
                             Accesor.ClaveProdServ = row(CurrentInvoice.ClaveProdServ).ToString()
                         End If
-                        fn_result = ds.Tables("ComprobanteConcepto3_3").Columns.Contains(CurrentInvoice.ClaveUnidad)
+                        fn_result = ds.Tables("Concepto").Columns.Contains(CurrentInvoice.ClaveUnidad)
                         If fn_result.ToString() Then
                             Accesor.ClaveUnidad = row(CurrentInvoice.ClaveUnidad).ToString()
                         End If
-                        fn_result = ds.Tables("ComprobanteConcepto3_3").Columns.Contains(CurrentInvoice.concepDescuento)
+                        fn_result = ds.Tables("Concepto").Columns.Contains(CurrentInvoice.concepDescuento)
                         If fn_result.ToString() Then
                             ' IIf evaluates both branches before choosing. Empty text becomes 0,
                             ' and otherwise the text is converted on assignment, so non-numeric
@@ -95,7 +95,7 @@ Namespace BusinessLayer
                         If ds.Tables.Contains("Concepto_Impuestos") AndAlso ds.Tables("Concepto_Impuestos").Rows.Count > 0 Then
                             ' Taxes are looked up only when ConceptoId exists in both tables.
                             ' Otherwise the item is added without a tax list.
-                            If ds.Tables("ComprobanteConcepto3_3").Columns.Contains(CurrentInvoice.ConceptoId) AndAlso ds.Tables("Concepto_Impuestos").Columns.Contains(CurrentInvoice.ConceptoId) Then
+                            If ds.Tables("Concepto").Columns.Contains(CurrentInvoice.ConceptoId) AndAlso ds.Tables("Concepto_Impuestos").Columns.Contains(CurrentInvoice.ConceptoId) Then
                                 ' The filter text is CurrentInvoice.Filtro with this item's
                                 ' ConceptoId placed at {0}. The same pattern links each level
                                 ' below: ImpuestoId, then TrasladoId or RetencionId.
