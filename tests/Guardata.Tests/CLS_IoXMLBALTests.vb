@@ -3,16 +3,13 @@ Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
 Imports LORVAVEX.PROCNASA.DataAccess
 Imports CLS_CompaniaInfo = LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.DefaultBooks.CLS_CompaniaInfo
 
-''' <summary>Reading an imported CFDI 3.3 file through CLS_IoXMLBAL.</summary>
+''' <summary>Reading an imported CFDI 3.3 file through CLS_IoXMLBAL, and saving it into gMaestra and its books.</summary>
 Public Class CLS_IoXMLBALTests
     Implements IClassFixture(Of SqlServerFixture)
 
     Private ReadOnly m_File As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xml")
 
-    Private ReadOnly m_Db As SqlServerFixture
-
     Public Sub New(ByVal Db As SqlServerFixture)
-        m_Db = Db
         ' No XML declaration: ReadTextFile turns every "<?" into a line feed, which leaves the
         ' declaration's text in front of the root.
         IO.File.WriteAllText(m_File,
@@ -57,11 +54,11 @@ Public Class CLS_IoXMLBALTests
         oBal.CompanyList.Clear()
         Assert.Contains("no es emitido o recibido", Assert.Throws(Of Exception)(Function() oBal.GetComprobanteOrigen3_3(m_File)).Message)
     End Sub
-    ''' The import's saving steps as the program joins them (StartImportation, Save_Pago): the gMaestra record from the
-    ''' import row (CreategMaestraObject) and the comprobante with its lines in one transaction, then the transferred taxes.
+
+    ' The import's saving steps as the program joins them (StartImportation, Save_Pago): the gMaestra record from the
+    ' import row (CreategMaestraObject) and the comprobante with its lines in one transaction, then the transferred taxes.
     <Fact>
     Public Sub ImportsCfdi33_IntoGMaestraAndItsBooks()
-        LORVAVEX.PROCNASA.GLOBAL.gUsuario = New LORVAVEX.PROCNASA.BusinessLayer.CLS_USUARIO With {.Login = "ana", .Iniciales = "AP"}
         Dim sConn As String = LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString
         ' The import row as GetXmlFileInfo fills it (that step reaches the hidden strings of GetComercioExterior).
         Dim oRow As DataRow = New CLS_IoXMLBAL().GetTableSchema().NewRow()
@@ -74,7 +71,7 @@ Public Class CLS_IoXMLBALTests
         oRow("xml") = IO.File.ReadAllText(m_File)
 
         Dim oMaestra As CLS_gMaestraInfo = CLS_IoXMLBAL.CreategMaestraObject(oRow)
-        Using oTran As New LORVAVEX.PROCNASA.DataAccess.CLS_SqlCommandWithTransaction(sConn)
+        Using oTran As New CLS_SqlCommandWithTransaction(sConn)
             oMaestra.ID = New CLS_gMaestraBAL().Save(oMaestra, Nothing, oTran)
             Call New CLS_gComprobanteBAL().Save(CLS_IoXMLBAL.CreategComprobanteObject3_3(Nothing, m_File, oMaestra.ID), oTran)
             oTran.CommitTransaction()
