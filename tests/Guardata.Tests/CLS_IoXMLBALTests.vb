@@ -55,6 +55,17 @@ Public Class CLS_IoXMLBALTests
         Assert.Contains("no es emitido o recibido", Assert.Throws(Of Exception)(Function() oBal.GetComprobanteOrigen3_3(m_File)).Message)
     End Sub
 
+    ' The withheld taxes as the import reads them (StartImportation: ImpuestosRetencionesComprobante(row, Id, "3.3")).
+    <Fact>
+    Public Sub RetencionesCfdi33_NoneGivesEmpty_EachNamedByItsKey()
+        Assert.Empty(CLS_IoXMLBAL.ImpuestosRetencionesComprobante(m_File, 7, "3.3"))
+        IO.File.WriteAllText(m_File, IO.File.ReadAllText(m_File).Replace("<cfdi:Impuestos TotalImpuestosTrasladados=""190.00"">",
+            "<cfdi:Impuestos TotalImpuestosRetenidos=""260.00"" TotalImpuestosTrasladados=""190.00""><cfdi:Retenciones><cfdi:Retencion Impuesto=""001"" Importe=""100.00""/>" &
+            "<cfdi:Retencion Impuesto=""002"" Importe=""160.00""/></cfdi:Retenciones>"))
+        Assert.Equal({"7|001|ISR|100", "7|002|IVA|160"},
+                     CLS_IoXMLBAL.ImpuestosRetencionesComprobante(m_File, 7, "3.3").Select(Function(t) String.Join("|", t.IdComprobante, t.Clave_Impuesto, t.impuesto, t.importe)))
+    End Sub
+
     ' The import's saving steps as the program joins them (StartImportation, Save_Pago): the gMaestra record from the
     ' import row (CreategMaestraObject) and the comprobante with its lines in one transaction, then the transferred taxes.
     <Fact>

@@ -230,6 +230,17 @@ CREATE TABLE gTraslados (
     importe DECIMAL(18,6) NULL
 )
 GO
+CREATE TABLE gImpuestoProducto (
+    Num_Doc INT IDENTITY(1,1) PRIMARY KEY,
+    IdDetalle INT NULL,
+    Tipo NVARCHAR(20) NULL,
+    Impuesto NVARCHAR(10) NULL,
+    TipoFactor NVARCHAR(10) NULL,
+    TasaOCuota DECIMAL(18,6) NULL,
+    Base DECIMAL(18,6) NULL,
+    Importe DECIMAL(18,6) NULL
+)
+GO
 CREATE TABLE gCFDIRelacionado (
     num_doc INT IDENTITY(1,1) PRIMARY KEY,
     OperacionId INT NULL,
@@ -408,6 +419,7 @@ INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gGruposComprobantes
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gGruposNombres', N'gGruposNombres', N'NUM_DOC')
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gRetenciones', N'gRetenciones', N'Id')
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gTraslados', N'gTraslados', N'Id')
+INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gImpuestoProducto', N'gImpuestoProducto', N'Num_Doc')
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gCFDIRelacionado', N'gCFDIRelacionado', N'num_doc')
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gMaestraObservaciones', N'gMaestraObservaciones', N'Id')
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'Aud_UserSerie', N'Aud_UserSerie', N'Id')
