@@ -10,10 +10,8 @@ Public Class CLS_IoXMLBALTests
     Private ReadOnly m_File As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xml")
 
     Public Sub New(ByVal Db As SqlServerFixture)
-        ' No XML declaration: ReadTextFile turns every "<?" into a line feed, which leaves the
-        ' declaration's text in front of the root.
         IO.File.WriteAllText(m_File,
-            "<cfdi:Comprobante xmlns:cfdi=""http://www.sat.gob.mx/cfd/3"" xmlns:tfd=""http://www.sat.gob.mx/TimbreFiscalDigital"" Version=""3.3"" Serie=""A"" Folio=""15"" " &
+            "<?xml version=""1.0"" encoding=""UTF-8""?>" & vbCrLf & "<cfdi:Comprobante xmlns:cfdi=""http://www.sat.gob.mx/cfd/3"" xmlns:tfd=""http://www.sat.gob.mx/TimbreFiscalDigital"" Version=""3.3"" Serie=""A"" Folio=""15"" " &
             "Fecha=""2021-03-04T10:20:30"" FormaPago=""03"" SubTotal=""1000.00"" Moneda=""MXN"" Total=""1190.00"" TipoDeComprobante=""I"" MetodoPago=""PUE"" LugarExpedicion=""64000"">" &
             "<cfdi:CfdiRelacionados TipoRelacion=""04""><cfdi:CfdiRelacionado UUID=""11111111-2222-3333-4444-555555555555""/></cfdi:CfdiRelacionados>" &
             "<cfdi:Emisor Rfc=""EMI010101AAA"" Nombre=""Emisora SA"" RegimenFiscal=""601""/>" &
@@ -32,16 +30,23 @@ Public Class CLS_IoXMLBALTests
 
     <Fact>
     Public Sub ReadsCfdi33_UuidRfcsTotalsAndTransfers()
-        Dim oInfo As CLS_gComprobanteInfo = CLS_IoXMLBAL.CreategComprobanteObject3_3(Nothing, m_File, 7)
+        ' As the import reads a file, by its version ("3.3" and "4.0" go to the CFDI 3.3 reader).
+        Dim oInfo As CLS_gComprobanteInfo = CLS_IoXMLBAL.CreategComprobanteObject(m_File, 7, "3.3")
         Assert.Equal({"AB12CD34-0000-4000-8000-00000000ABCD", "EMI010101AAA", "REC020202BBB", "00001000000400000000", "11111111-2222-3333-4444-555555555555"},
                      {oInfo.UUID, oInfo.EmisorRFC, oInfo.ReceptorRFC, oInfo.NoCertificadoSAT, oInfo.CfdiRelacionadoUUID})
         ' Only the IVA transfer (002) is summed, not the IEPS one.
         Assert.Equal({1000.0, 1190.0, 160.0}, {oInfo.Subtotal, oInfo.Total, oInfo.Iva})
 
-        Dim oTraslados As List(Of CLS_gTrasladosInfo) = CLS_IoXMLBAL.ImpuestosTrasladosComprobante3_3(Nothing, m_File, 7)
+        Dim oTraslados As List(Of CLS_gTrasladosInfo) = CLS_IoXMLBAL.ImpuestosTrasladosComprobante(m_File, 7, "3.3")
         Assert.Equal({"IVA|002|160|0.160000", "IEPS|003|30|0.030000"},
                      oTraslados.Select(Function(t) String.Join("|", t.impuesto, t.Clave_Impuesto, t.importe, t.tasa)))
         Assert.All(oTraslados, Sub(t) Assert.Equal(7, t.IdComprobante))
+    End Sub
+
+    ' GetUUID renames the cfdi prefix before it parses the file (the bulk imports skip a file without UUID).
+    <Fact>
+    Public Sub GetUUID_OfACfdiFile()
+        Assert.Equal("AB12CD34-0000-4000-8000-00000000ABCD", New CLS_IoXMLBAL().GetUUID(m_File))
     End Sub
 
     <Fact>
@@ -73,7 +78,7 @@ Public Class CLS_IoXMLBALTests
         Dim sConn As String = LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString
         ' The import row as GetXmlFileInfo fills it (that step reaches the hidden strings of GetComercioExterior).
         Dim oRow As DataRow = New CLS_IoXMLBAL().GetTableSchema().NewRow()
-        For Each sPar In {"Folio|15", "fecha_timbrado|2021-03-04T10:25:00", "FechaFacturacion|2021-03-04T10:20:30", "iva|160", "origen|Ingreso", "razon_social_emisor|Emisora SA",
+        For Each sPar In {"Folio|15", "FechaTimbrado|2021-03-04T10:25:00", "FechaFacturacion|2021-03-04T10:20:30", "iva|160", "origen|Ingreso", "razon_social_emisor|Emisora SA",
                           "razon_social_receptor|Receptora SA", "rfc_emisor|EMI010101AAA", "rfc_receptor|REC020202BBB", "serie|A", "subtotal|1000", "total|1190",
                           "uuid|AB12CD34-0000-4000-8000-00000000ABCD", "version|3.3", "tipo_comprobante|I", "fiscal_year|2021", "fiscal_period_s|Marzo", "moneda|MXN",
                           "tipo_de_cambio|1", "FormaDePago|03", "MetodoDePago|PUE", "Cancelado|False"}
@@ -92,8 +97,8 @@ Public Class CLS_IoXMLBALTests
         Next
 
         Dim Leer = Function(sSql As String) SqlHelper.ExecuteDatatable(sSql, sConn, New SqlClient.SqlParameter("@Id", oMaestra.ID)).Rows.Cast(Of DataRow)().Select(Function(r) String.Join("|", r.ItemArray.Select(Function(v) v.ToString())))
-        Assert.Equal({"AB12CD34-0000-4000-8000-00000000ABCD|EMI010101AAA|REC020202BBB|INGRESO|1190.000000|160.000000"},
-                     Leer("SELECT uuid, RFCEmisor, RFCReceptor, TipoComprobante, Total, Iva FROM gMaestra WHERE ID = @Id"))
+        Assert.Equal({"AB12CD34-0000-4000-8000-00000000ABCD|EMI010101AAA|REC020202BBB|INGRESO|1190.000000|160.000000|" & DateTimeOffset.Parse("2021-03-04T10:25:00", Nothing).UtcDateTime.ToString()},
+                     Leer("SELECT uuid, RFCEmisor, RFCReceptor, TipoComprobante, Total, Iva, FechaTimbrado FROM gMaestra WHERE ID = @Id"))
         Assert.Equal({"AB12CD34-0000-4000-8000-00000000ABCD|Pieza|2.000000|1000.000000"},
                      Leer("SELECT c.UUID, d.Descripcion, d.Cantidad, d.Importe FROM gComprobanteENC c JOIN gComprobanteDET d ON d.ComprobanteId = c.Id WHERE c.IdgMaestra = @Id"))
         Assert.Equal({"002|160.000000", "003|30.000000"}, Leer("SELECT Clave_Impuesto, importe FROM gTraslados WHERE IdComprobante = @Id ORDER BY Id"))

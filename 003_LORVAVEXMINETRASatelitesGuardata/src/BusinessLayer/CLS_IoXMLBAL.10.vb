@@ -204,8 +204,8 @@ Partial Public Class CLS_IoXMLBAL
         Try
             Dim Info As New EntityObjects.CLS_ComprobanteInfo
             ' The text is rewritten before any parsing, so both removal steps work on the
-            ' cfd-prefixed form.
-            Dim XMLSTR As String = ReadTextFile(FilePath, Nothing).Replace("xmlns:cfdi=", "xmlns:cfd=").Replace("</cfdi:", "</cfd:")
+            ' cfd-prefixed form (declaration, opening and closing tags).
+            Dim XMLSTR As String = ReadTextFile(FilePath, Nothing).Replace("xmlns:cfdi=", "xmlns:cfd=").Replace("<cfdi:", "<cfd:").Replace("</cfdi:", "</cfd:")
             Info.CFDXML = XMLSTR
 
             'se remueve el nodo de addenda

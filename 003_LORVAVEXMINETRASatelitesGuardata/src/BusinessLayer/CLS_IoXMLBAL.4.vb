@@ -146,14 +146,14 @@ Partial Public Class CLS_IoXMLBAL
                     End If
                 End With
 
-                Dim fechatimbrado = DateTime.Parse(Row("fecha_timbrado"))
+                Dim fechatimbrado = DateTime.Parse(Row(ColumnasComprobante.FECHA_TIMBRADO))
                 If Not String.IsNullOrEmpty(fechatimbrado.ToString("dd/MM/yyyy")) Then
                     ' DateTimeOffset.Parse with a Nothing provider reads the text with the current
                     ' culture; text without an offset is taken as local time, so the stored value
                     ' is that moment shifted to UTC.
-                    gComp.FechaTimbrado = DateTimeOffset.Parse(Row("fecha_timbrado"), Nothing).UtcDateTime
+                    gComp.FechaTimbrado = DateTimeOffset.Parse(Row(ColumnasComprobante.FECHA_TIMBRADO), Nothing).UtcDateTime
                 Else
-                    gComp.FechaTimbrado = DateTime.Parse(Row("fecha_timbrado"))
+                    gComp.FechaTimbrado = DateTime.Parse(Row(ColumnasComprobante.FECHA_TIMBRADO))
                 End If
 
                 Dim fechaFacturacion = DateTime.Parse(Row("FechaFacturacion"))
@@ -256,7 +256,7 @@ Partial Public Class CLS_IoXMLBAL
                 bsAgrupaciones.ConnectionString = ConnectionString
 
                 With gComp
-                    .FechaTimbrado = Row("fecha_timbrado")
+                    .FechaTimbrado = Row(ColumnasComprobante.FECHA_TIMBRADO)
                     .FechaFacturacion = Row("FechaFacturacion")
                     .Folio = Row("Folio")
                     .Iva = Row("iva")
@@ -309,8 +309,8 @@ Partial Public Class CLS_IoXMLBAL
 
 
     ''' <summary>
-    ''' The version must match "2.2" or "3.3" exactly. Any other value, including empty or Nothing,
-    ''' goes to the 3_3 reader. The "3.3" branch casts Nothing to CLS_gComprobanteInfo so that the
+    ''' The version must match "2.2" or "3.2" exactly. Any other value ("3.3", "4.0", empty or Nothing)
+    ''' goes to the 3_3 reader. The "3.2" branch casts Nothing to CLS_gComprobanteInfo so that the
     ''' call binds to the overload with that first parameter and not back to this method.
     ''' </summary>
     Public Shared Function CreategComprobanteObject(ByVal FullFileName As String, ByVal Id As Integer, ByVal version_comprobante As String _
@@ -318,11 +318,11 @@ Partial Public Class CLS_IoXMLBAL
         ' Si es un XML versión 2.2
         If version_comprobante = "2.2" Then
             Return CreategComprobanteObject2_2(Nothing, FullFileName, Id)
-        ElseIf version_comprobante = "3.3" Then
-            ' Si es un XML versión 3.3
+        ElseIf version_comprobante = "3.2" Then
+            ' Si es un XML versión 3.2
             Return CreategComprobanteObject(CType(Nothing, CLS_gComprobanteInfo), FullFileName, Id)
         Else
-            ' XML 4.0
+            ' XML 3.3 y 4.0
             Return CreategComprobanteObject3_3(Nothing, FullFileName, Id, _ConnectionString)
         End If
     End Function
@@ -332,11 +332,11 @@ Partial Public Class CLS_IoXMLBAL
         ' be changed together when a version is added.
         If version_comprobante = "2.2" Then
             Return ImpuestosTrasladosComprobante2_2(Nothing, FullFileName, Id)
-        ElseIf version_comprobante = "3.3" Then
-            ' Si es un XML versión 3.3
+        ElseIf version_comprobante = "3.2" Then
+            ' Si es un XML versión 3.2
             Return ImpuestosTrasladosComprobante(CType(Nothing, CLS_gComprobanteInfo), FullFileName, Id)
         Else
-            ' XML 4.0
+            ' XML 3.3 y 4.0
             Return ImpuestosTrasladosComprobante3_3(Nothing, FullFileName, Id)
         End If
     End Function

@@ -78,7 +78,7 @@ Namespace BusinessLayer
         Private Shared ReadOnly ColumnasImportacion() As String = {ColumnasComprobante.NOMBRE, ColumnasComprobante.MESSAGE_ERROR, ColumnasComprobante.VERSION, "uuid",
             ColumnasComprobante.FOLIO, ColumnasComprobante.STATUS, ColumnasComprobante.SERIE, ColumnasComprobante.FISCAL_EMISOR, ColumnasComprobante.FISCAL_RECEPTOR,
             ColumnasComprobante.TOTAL, ColumnasComprobante.ARCHIVO, "Operacion", "RFCEmpresa", CLS_gMaestraInfo.FieldNames.FechaUltSAT, ColumnasComprobante.ORIGEN,
-            ColumnasComprobante.TIPO_COMPROBANTE, CLS_gMaestraInfo.FieldNames.EstatusSAT, "Estructura", "Cancelado", "fecha_timbrado", "idSucursal"}
+            ColumnasComprobante.TIPO_COMPROBANTE, CLS_gMaestraInfo.FieldNames.EstatusSAT, "Estructura", "Cancelado", "idSucursal"}
 
         ''' <summary>Tabla vacía del renglón de importación que llena GetXmlFileInfo: ColumnasImportacion y las demás de ColumnasComprobante.</summary>
         Public Function GetTableSchema() As DataTable

@@ -36,13 +36,6 @@ Namespace BusinessLayer
                     XMLContent = sr.ReadToEnd
                 End Using
 
-                ' Every "<?" becomes a line feed, so the XML declaration and any processing
-                ' instruction lose their opening marker. A single Replace clears all occurrences,
-                ' and the loop only rechecks.
-                While XMLContent.Contains("<?")
-                    XMLContent = XMLContent.Replace("<?", vbLf)
-                End While
-
                 Dim PosIni As Integer = 0
                 ' For a match at index p, line feeds go in at p+20, then p+24 and p+30, each
                 ' counted in the string as already grown. The string must run at least 28
