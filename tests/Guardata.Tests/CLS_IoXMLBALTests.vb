@@ -17,7 +17,8 @@ Public Class CLS_IoXMLBALTests
             "<cfdi:Emisor Rfc=""EMI010101AAA"" Nombre=""Emisora SA"" RegimenFiscal=""601""/>" &
             "<cfdi:Receptor Rfc=""REC020202BBB"" Nombre=""Receptora SA"" UsoCFDI=""G03""/>" &
             "<cfdi:Conceptos><cfdi:Concepto ClaveProdServ=""01010101"" Cantidad=""2"" ClaveUnidad=""H87"" Descripcion=""Pieza"" ValorUnitario=""500.00"" Importe=""1000.00"">" &
-            "<cfdi:Impuestos><cfdi:Traslados><cfdi:Traslado Base=""1000.00"" Impuesto=""002"" TipoFactor=""Tasa"" TasaOCuota=""0.160000"" Importe=""160.00""/></cfdi:Traslados></cfdi:Impuestos>" &
+            "<cfdi:Impuestos><cfdi:Traslados><cfdi:Traslado Base=""1000.00"" Impuesto=""002"" TipoFactor=""Tasa"" TasaOCuota=""0.160000"" Importe=""160.00""/></cfdi:Traslados>" &
+            "<cfdi:Retenciones><cfdi:Retencion Base=""1000.00"" Impuesto=""001"" TipoFactor=""Tasa"" TasaOCuota=""0.100000"" Importe=""100.00""/></cfdi:Retenciones></cfdi:Impuestos>" &
             "</cfdi:Concepto></cfdi:Conceptos>" &
             "<cfdi:Impuestos TotalImpuestosTrasladados=""190.00""><cfdi:Traslados>" &
             "<cfdi:Traslado Impuesto=""002"" TipoFactor=""Tasa"" TasaOCuota=""0.160000"" Importe=""160.00""/>" &
@@ -36,6 +37,11 @@ Public Class CLS_IoXMLBALTests
                      {oInfo.UUID, oInfo.EmisorRFC, oInfo.ReceptorRFC, oInfo.NoCertificadoSAT, oInfo.CfdiRelacionadoUUID})
         ' Only the IVA transfer (002) is summed, not the IEPS one.
         Assert.Equal({1000.0, 1190.0, 160.0}, {oInfo.Subtotal, oInfo.Total, oInfo.Iva})
+        ' The line's own taxes, from the tables ReadXml makes of its Impuestos node.
+        Dim oLinea As CLS_gComprobanteDetalleInfo = Assert.Single(oInfo.Detalle)
+        Assert.Equal({"002|1000.00|160.00|160.00", "001|1000.00|100.00|0.100000"}, {String.Join("|", oLinea.Tras_Impuesto, oLinea.Tras_Base, oLinea.Tras_Importe, oLinea.Tras_Iva),
+                     String.Join("|", oLinea.Ret_Impuesto, oLinea.Ret_Base, oLinea.Ret_Importe, oLinea.Ret_TasaoCuota)})
+        Assert.Equal({"002|160.00", "001|100.00"}, oLinea.Impuesto.Select(Function(i) i.Impuesto & "|" & i.Importe))
 
         Dim oTraslados As List(Of CLS_gTrasladosInfo) = CLS_IoXMLBAL.ImpuestosTrasladosComprobante(m_File, 7, "3.3")
         Assert.Equal({"IVA|002|160|0.160000", "IEPS|003|30|0.030000"},

@@ -92,14 +92,14 @@ Namespace BusinessLayer
                             Accesor.DescuentoC = IIf(row(CurrentInvoice.concepDescuento).ToString() = String.Empty, 0, row(CurrentInvoice.concepDescuento).ToString())
                         End If
                         'traslados
-                        If ds.Tables.Contains("Concepto_Impuestos") AndAlso ds.Tables("Concepto_Impuestos").Rows.Count > 0 Then
+                        If ds.Tables.Contains("Impuestos") AndAlso ds.Tables("Impuestos").Rows.Count > 0 Then
                             ' Taxes are looked up only when ConceptoId exists in both tables.
                             ' Otherwise the item is added without a tax list.
-                            If ds.Tables("Concepto").Columns.Contains(CurrentInvoice.ConceptoId) AndAlso ds.Tables("Concepto_Impuestos").Columns.Contains(CurrentInvoice.ConceptoId) Then
+                            If ds.Tables("Concepto").Columns.Contains(CurrentInvoice.ConceptoId) AndAlso ds.Tables("Impuestos").Columns.Contains(CurrentInvoice.ConceptoId) Then
                                 ' The filter text is CurrentInvoice.Filtro with this item's
                                 ' ConceptoId placed at {0}. The same pattern links each level
                                 ' below: ImpuestoId, then TrasladoId or RetencionId.
-                                rows = ds.Tables("Concepto_Impuestos").Select(String.Format(CurrentInvoice.Filtro, row(CurrentInvoice.ConceptoId)))
+                                rows = ds.Tables("Impuestos").Select(String.Format(CurrentInvoice.Filtro, row(CurrentInvoice.ConceptoId)))
 
                                 ' From here on the item always gets a list, even an empty one when
                                 ' no transfer or withholding detail rows match.
@@ -107,42 +107,42 @@ Namespace BusinessLayer
                                     'impuestos de producto lista
                                     Dim objListaImpuestosProducto As New List(Of CLS_ImpuestoProducto_Info)
 
-                                    If ds.Tables.Contains("Concepto_Impuestos_Traslados") AndAlso ds.Tables("Concepto_Impuestos_Traslados").Rows.Count > 0 Then
+                                    If ds.Tables.Contains("Traslados") AndAlso ds.Tables("Traslados").Rows.Count > 0 Then
                                         For Each rowImpuesto As DataRow In rows
                                             ' Transfers and withholdings are both matched to the
                                             ' tax row by ImpuestoId through the same Filtro1
                                             ' format.
-                                            rows0 = ds.Tables("Concepto_Impuestos_Traslados").Select(String.Format(CurrentInvoice.Filtro1, rowImpuesto(CurrentInvoice.ImpuestoId)))
+                                            rows0 = ds.Tables("Traslados").Select(String.Format(CurrentInvoice.Filtro1, rowImpuesto(CurrentInvoice.ImpuestoId)))
                                             If rows0 IsNot Nothing AndAlso rows0.Count > 0 Then
-                                                If ds.Tables.Contains("Concepto_Impuestos_Traslados_Detalle") AndAlso ds.Tables("Concepto_Impuestos_Traslados_Detalle").Rows.Count > 0 Then
+                                                If ds.Tables.Contains("Traslado") AndAlso ds.Tables("Traslado").Rows.Count > 0 Then
                                                     For Each r0 In rows0
-                                                        rows1 = ds.Tables("Concepto_Impuestos_Traslados_Detalle").Select(String.Format(CurrentInvoice.Filtro3, r0(CurrentInvoice.TrasladoId)))
+                                                        rows1 = ds.Tables("Traslado").Select(String.Format(CurrentInvoice.Filtro3, r0(CurrentInvoice.TrasladoId)))
                                                         If rows1 IsNot Nothing AndAlso rows1.Count() > 0 Then
                                                             For Each r1 In rows1
 
-                                                                If ds.Tables("Concepto_Impuestos_Traslados_Detalle").Columns.Contains(CurrentInvoice.Base) Then
+                                                                If ds.Tables("Traslado").Columns.Contains(CurrentInvoice.Base) Then
                                                                     ' These single fields are overwritten by each
                                                                     ' matching detail row, so with several rows the last
                                                                     ' one processed wins. Each row still adds its own
                                                                     ' entry to the tax list.
                                                                     Accesor.Tras_Base = If(r1(CurrentInvoice.Base).ToString() = String.Empty, 0, r1(CurrentInvoice.Base).ToString())
                                                                 End If
-                                                                fn_result = ds.Tables("Concepto_Impuestos_Traslados_Detalle").Columns.Contains(CurrentInvoice.Impuesto)
+                                                                fn_result = ds.Tables("Traslado").Columns.Contains(CurrentInvoice.Impuesto)
                                                                 If fn_result.ToString() Then
                                                                     Accesor.Tras_Impuesto = r1(CurrentInvoice.Impuesto).ToString()
                                                                 End If
-                                                                fn_result = ds.Tables("Concepto_Impuestos_Traslados_Detalle").Columns.Contains(CurrentInvoice.TipoFactor)
+                                                                fn_result = ds.Tables("Traslado").Columns.Contains(CurrentInvoice.TipoFactor)
                                                                 If fn_result.ToString() Then
                                                                     Accesor.Tras_TipoFactor = r1(CurrentInvoice.TipoFactor).ToString()
                                                                 End If
-                                                                fn_result = ds.Tables("Concepto_Impuestos_Traslados_Detalle").Columns.Contains(CurrentInvoice.Tasaocuota)
+                                                                fn_result = ds.Tables("Traslado").Columns.Contains(CurrentInvoice.Tasaocuota)
                                                                 If fn_result.ToString() Then
                                                                     ' Empty text becomes 0 for rate, amount and base. A
                                                                     ' DBNull cell also gives empty text, so it becomes 0
                                                                     ' here too.
                                                                     Accesor.Tras_TasaoCuota = If(r1(CurrentInvoice.Tasaocuota).ToString() = String.Empty, 0, r1(CurrentInvoice.Tasaocuota).ToString())
                                                                 End If
-                                                                fn_result = ds.Tables("Concepto_Impuestos_Traslados_Detalle").Columns.Contains(CurrentInvoice.Importe)
+                                                                fn_result = ds.Tables("Traslado").Columns.Contains(CurrentInvoice.Importe)
                                                                 If fn_result.ToString() Then
                                                                     Accesor.Tras_Importe = If(r1(CurrentInvoice.Importe).ToString() = String.Empty, 0, r1(CurrentInvoice.Importe).ToString())
                                                                     ' Only a non-null tax code is compared. A null code
@@ -175,7 +175,7 @@ Namespace BusinessLayer
                                                                     If Not IsDBNull(r1(CurrentInvoice.Base)) Then
                                                                         .Base = If(r1(CurrentInvoice.Base) Is DBNull.Value, Convert.ToDecimal(0), Convert.ToDecimal(r1(CurrentInvoice.Base).ToString()))
                                                                     End If
-                                                                    If (ds.Tables("Concepto_Impuestos_Traslados_Detalle").Columns.Contains(CurrentInvoice.Importe)) Then
+                                                                    If (ds.Tables("Traslado").Columns.Contains(CurrentInvoice.Importe)) Then
                                                                         If Not IsDBNull(r1(CurrentInvoice.Importe)) Then
                                                                             .Importe = If(r1(CurrentInvoice.Importe) Is DBNull.Value, Convert.ToDecimal(0), Convert.ToDecimal(r1(CurrentInvoice.Importe).ToString()))
                                                                         End If
@@ -184,7 +184,7 @@ Namespace BusinessLayer
                                                                     If Not IsDBNull(r1(CurrentInvoice.Impuesto)) Then
                                                                         .Impuesto = If(r1(CurrentInvoice.Impuesto) Is DBNull.Value, String.Empty, r1(CurrentInvoice.Impuesto).ToString())
                                                                     End If
-                                                                    If (ds.Tables("Concepto_Impuestos_Traslados_Detalle").Columns.Contains(CurrentInvoice.Tasaocuota)) Then
+                                                                    If (ds.Tables("Traslado").Columns.Contains(CurrentInvoice.Tasaocuota)) Then
                                                                         If Not IsDBNull(r1(CurrentInvoice.Tasaocuota)) Then
                                                                             .TasaOCuota = If(r1(CurrentInvoice.Tasaocuota) Is DBNull.Value, Convert.ToDecimal(0), Convert.ToDecimal(r1(CurrentInvoice.Tasaocuota).ToString()))
                                                                         End If
@@ -211,13 +211,13 @@ Namespace BusinessLayer
                                     End If
 
 
-                                    If ds.Tables.Contains("Concepto_Impuestos_Retenciones") AndAlso ds.Tables("Concepto_Impuestos_Retenciones").Rows.Count > 0 Then
+                                    If ds.Tables.Contains("Retenciones") AndAlso ds.Tables("Retenciones").Rows.Count > 0 Then
                                         For Each rowImpuesto As DataRow In rows
-                                            rows2 = ds.Tables("Concepto_Impuestos_Retenciones").Select(String.Format(CurrentInvoice.Filtro1, rowImpuesto(CurrentInvoice.ImpuestoId)))
+                                            rows2 = ds.Tables("Retenciones").Select(String.Format(CurrentInvoice.Filtro1, rowImpuesto(CurrentInvoice.ImpuestoId)))
                                             If rows2 IsNot Nothing AndAlso rows2.Count > 0 Then
-                                                If ds.Tables.Contains("Concepto_Impuestos_Retenciones_Detalle") AndAlso ds.Tables("Concepto_Impuestos_Retenciones_Detalle").Rows.Count > 0 Then
+                                                If ds.Tables.Contains("Retencion") AndAlso ds.Tables("Retencion").Rows.Count > 0 Then
                                                     For Each r2 In rows2
-                                                        drimpretenciondet = ds.Tables("Concepto_Impuestos_Retenciones_Detalle").Select(String.Format(CurrentInvoice.Filtro4, r2(CurrentInvoice.RetencionId)))
+                                                        drimpretenciondet = ds.Tables("Retencion").Select(String.Format(CurrentInvoice.Filtro4, r2(CurrentInvoice.RetencionId)))
                                                         If drimpretenciondet IsNot Nothing AndAlso drimpretenciondet.Count() > 0 Then
                                                             For Each row2 As DataRow In drimpretenciondet
                                                                 ' The withholding detail row is copied into r so the
@@ -227,15 +227,15 @@ Namespace BusinessLayer
 
                                                                 'retencion
 
-                                                                fn_result = ds.Tables("Concepto_Impuestos_Retenciones_Detalle").Columns.Contains(CurrentInvoice.Base)
+                                                                fn_result = ds.Tables("Retencion").Columns.Contains(CurrentInvoice.Base)
                                                                 If fn_result.ToString() Then
                                                                     Accesor.Ret_Base = If(r(CurrentInvoice.Base).ToString() = String.Empty, 0, r(CurrentInvoice.Base).ToString())
                                                                 End If
-                                                                fn_result = ds.Tables("Concepto_Impuestos_Retenciones_Detalle").Columns.Contains(CurrentInvoice.Impuesto)
+                                                                fn_result = ds.Tables("Retencion").Columns.Contains(CurrentInvoice.Impuesto)
                                                                 If fn_result.ToString() Then
                                                                     Accesor.Ret_Impuesto = r(CurrentInvoice.Impuesto).ToString()
                                                                 End If
-                                                                fn_result = ds.Tables("Concepto_Impuestos_Retenciones_Detalle").Columns.Contains(CurrentInvoice.TipoFactor)
+                                                                fn_result = ds.Tables("Retencion").Columns.Contains(CurrentInvoice.TipoFactor)
                                                                 If fn_result.ToString() Then
                                                                     Accesor.Ret_TipoFactor = r(CurrentInvoice.TipoFactor).ToString()
                                                                 End If
@@ -243,11 +243,11 @@ Namespace BusinessLayer
                                                                 ' while the list entry's TasaOCuota further down
                                                                 ' reads Tasaocuota. The two are filled
                                                                 ' independently.
-                                                                fn_result = ds.Tables("Concepto_Impuestos_Retenciones_Detalle").Columns.Contains(CurrentInvoice.RetTasaoCuota)
+                                                                fn_result = ds.Tables("Retencion").Columns.Contains(CurrentInvoice.RetTasaoCuota)
                                                                 If fn_result.ToString() Then
                                                                     Accesor.Ret_TasaoCuota = If(r(CurrentInvoice.RetTasaoCuota).ToString() = String.Empty, 0, r(CurrentInvoice.RetTasaoCuota).ToString())
                                                                 End If
-                                                                fn_result = ds.Tables("Concepto_Impuestos_Retenciones_Detalle").Columns.Contains(CurrentInvoice.Importe)
+                                                                fn_result = ds.Tables("Retencion").Columns.Contains(CurrentInvoice.Importe)
                                                                 If fn_result.ToString() Then
                                                                     Accesor.Ret_Importe = If(r(CurrentInvoice.Importe).ToString() = String.Empty, 0, r(CurrentInvoice.Importe).ToString())
                                                                 End If
@@ -262,7 +262,7 @@ Namespace BusinessLayer
                                                                         ' Convert.ToDecimal raise an error.
                                                                         .Base = If(r(CurrentInvoice.Base) Is DBNull.Value, Convert.ToDecimal(0), Convert.ToDecimal(r(CurrentInvoice.Base).ToString()))
                                                                     End If
-                                                                    If (ds.Tables("Concepto_Impuestos_Retenciones_Detalle").Columns.Contains(CurrentInvoice.Importe)) Then
+                                                                    If (ds.Tables("Retencion").Columns.Contains(CurrentInvoice.Importe)) Then
                                                                         If Not IsDBNull(r(CurrentInvoice.Importe)) Then
                                                                             .Importe = If(r(CurrentInvoice.Importe) Is DBNull.Value, Convert.ToDecimal(0), Convert.ToDecimal(r(CurrentInvoice.Importe).ToString()))
                                                                         End If
@@ -271,7 +271,7 @@ Namespace BusinessLayer
                                                                     If Not IsDBNull(r(CurrentInvoice.Impuesto)) Then
                                                                         .Impuesto = If(r(CurrentInvoice.Impuesto) Is DBNull.Value, String.Empty, r(CurrentInvoice.Impuesto).ToString())
                                                                     End If
-                                                                    If (ds.Tables("Concepto_Impuestos_Retenciones_Detalle").Columns.Contains(CurrentInvoice.Tasaocuota)) Then
+                                                                    If (ds.Tables("Retencion").Columns.Contains(CurrentInvoice.Tasaocuota)) Then
                                                                         If Not IsDBNull(r(CurrentInvoice.Tasaocuota)) Then
                                                                             .TasaOCuota = If(r(CurrentInvoice.Tasaocuota) Is DBNull.Value, Convert.ToDecimal(0), Convert.ToDecimal(r(CurrentInvoice.Tasaocuota).ToString()))
                                                                         End If
@@ -292,7 +292,7 @@ Namespace BusinessLayer
                                         Next
                                     End If
                                     ' The list replaces any earlier value only when the item has
-                                    ' matching rows in Concepto_Impuestos.
+                                    ' matching rows in Impuestos.
                                     Accesor.Impuesto = objListaImpuestosProducto
                                 End If
 
