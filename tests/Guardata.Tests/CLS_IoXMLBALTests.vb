@@ -49,6 +49,28 @@ Public Class CLS_IoXMLBALTests
         Assert.All(oTraslados, Sub(t) Assert.Equal(7, t.IdComprobante))
     End Sub
 
+    ' The CFDI 3.2 and CFD 2.2 readers as the import reaches them, by the file's version.
+    <Fact>
+    Public Sub ReadsCfdi32AndCfd22_StampAndLines()
+        Dim Archivo = Function(sNs As String, sVersion As String, sComplemento As String) As String
+                          Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xml")
+                          IO.File.WriteAllText(sFile, String.Format("<?xml version=""1.0"" encoding=""UTF-8""?><Comprobante xmlns=""{0}"" version=""{1}"" serie=""B"" folio=""9"" " &
+                              "fecha=""2012-05-06T07:08:09"" formaDePago=""UNA EXHIBICION"" subTotal=""100.00"" total=""116.00"" tipoDeComprobante=""ingreso"" metodoDePago=""efectivo"">" &
+                              "<Emisor rfc=""EMI010101AAA"" nombre=""Emisora SA""><DomicilioFiscal calle=""Uno"" pais=""Mexico""/></Emisor>" &
+                              "<Receptor rfc=""REC020202BBB"" nombre=""Receptora SA""><Domicilio calle=""Dos"" pais=""Mexico""/></Receptor>" &
+                              "<Conceptos><Concepto cantidad=""1"" unidad=""pieza"" descripcion=""Pieza"" valorUnitario=""100.00"" importe=""100.00""/></Conceptos>" &
+                              "<Impuestos><Traslados><Traslado impuesto=""IVA"" tasa=""16.00"" importe=""16.00""/></Traslados></Impuestos>{2}</Comprobante>", sNs, sVersion, sComplemento))
+                          Return sFile
+                      End Function
+        Dim o32 As CLS_gComprobanteInfo = CLS_IoXMLBAL.CreategComprobanteObject(Archivo("http://www.sat.gob.mx/cfd/3", "3.2",
+            "<Complemento><tfd:TimbreFiscalDigital xmlns:tfd=""http://www.sat.gob.mx/TimbreFiscalDigital"" version=""1.0"" UUID=""CD34AB12-0000-4000-8000-00000000ABCD"" " &
+            "FechaTimbrado=""2012-05-06T07:10:00"" selloCFD=""SELLOCFD"" noCertificadoSAT=""00001000000100000000"" selloSAT=""SELLOSAT""/></Complemento>"), 7, "3.2")
+        Assert.Equal({"CD34AB12-0000-4000-8000-00000000ABCD", "00001000000100000000", "EMI010101AAA", "Pieza"}, {o32.UUID, o32.NoCertificadoSAT, o32.EmisorRFC, Assert.Single(o32.Detalle).Descripcion})
+        Assert.Equal(New Date(2012, 5, 6, 7, 10, 0), o32.FechaTimbrado)
+        Dim o22 As CLS_gComprobanteInfo = CLS_IoXMLBAL.CreategComprobanteObject(Archivo("http://www.sat.gob.mx/cfd/2", "2.2", ""), 7, "2.2")
+        Assert.Equal({"REC020202BBB", "Pieza", "100"}, {o22.ReceptorRFC, Assert.Single(o22.Detalle).Descripcion, o22.Detalle(0).Importe.ToString()})
+    End Sub
+
     ' GetUUID renames the cfdi prefix before it parses the file (the bulk imports skip a file without UUID).
     <Fact>
     Public Sub GetUUID_OfACfdiFile()

@@ -60,10 +60,10 @@ Partial Public Class CLS_IoXMLBAL
                 .EmisorRFC = Comprobante.Emisor.rfc
                 .InvoiceDate = Comprobante.fecha
                 ' This line and the other stamp lines below need a table named
-                ' "ComprobanteTimbreFiscalDigital" with at least one row. If the table is missing,
+                ' "TimbreFiscalDigital" with at least one row. If the table is missing,
                 ' Tables returns Nothing and the access throws. If it has no rows, Rows(0) throws.
                 ' CDate parses the text with the current culture settings.
-                .FechaTimbrado = CDate(dt.Tables("ComprobanteTimbreFiscalDigital").Rows(0).Item("FechaTimbrado").ToString)
+                .FechaTimbrado = CDate(dt.Tables("TimbreFiscalDigital").Rows(0).Item("FechaTimbrado").ToString)
                 .Folio = Comprobante.folio
                 .FormaDePago = Comprobante.formaDePago
                 .IdgMaestra = Id
@@ -71,7 +71,7 @@ Partial Public Class CLS_IoXMLBAL
                 ' and 30.00 give Iva = 160. With no traslados, Iva keeps whatever value the
                 ' incoming object already had.
                 If Comprobante.Impuestos.Traslados.Count > 0 Then .Iva = Convert.ToDouble(Comprobante.Impuestos.Traslados(0).importe)
-                .NoCertificadoSAT = dt.Tables("ComprobanteTimbreFiscalDigital").Rows(0).Item("noCertificadoSAT").ToString
+                .NoCertificadoSAT = dt.Tables("TimbreFiscalDigital").Rows(0).Item("noCertificadoSAT").ToString
                 .ReceptorCalle = Comprobante.Receptor.Domicilio.calle
                 .ReceptorCodigoPostal = Comprobante.Receptor.Domicilio.codigoPostal
                 .ReceptorColonia = Comprobante.Receptor.Domicilio.colonia
@@ -81,36 +81,36 @@ Partial Public Class CLS_IoXMLBAL
                 .ReceptorPais = Comprobante.Receptor.Domicilio.pais
                 .ReceptorRazonSocial = Comprobante.Receptor.nombre
                 .ReceptorRFC = Comprobante.Receptor.rfc
-                .SelloCFD = dt.Tables("ComprobanteTimbreFiscalDigital").Rows(0).Item("selloCFD").ToString
-                .SelloSAT = dt.Tables("ComprobanteTimbreFiscalDigital").Rows(0).Item("selloSAT").ToString
+                .SelloCFD = dt.Tables("TimbreFiscalDigital").Rows(0).Item("selloCFD").ToString
+                .SelloSAT = dt.Tables("TimbreFiscalDigital").Rows(0).Item("selloSAT").ToString
                 .Serie = Comprobante.serie
                 .Subtotal = Convert.ToDouble(Comprobante.subTotal)
                 .Total = Convert.ToDouble(Comprobante.total)
-                .UUID = dt.Tables("ComprobanteTimbreFiscalDigital").Rows(0).Item("UUID").ToString
-                ' There is one detail per ComprobanteConcepto row, so zero rows give an empty
+                .UUID = dt.Tables("TimbreFiscalDigital").Rows(0).Item("UUID").ToString
+                ' There is one detail per Concepto row, so zero rows give an empty
                 ' list. The table itself must exist, or this line throws.
-                For Each r As DataRow In dt.Tables("ComprobanteConcepto").Rows
+                For Each r As DataRow In dt.Tables("Concepto").Rows
                     Concepto = New CLS_gComprobanteDetalleInfo
                     '#NoIdentificacion
-                    ColumnBoolean = dt.Tables("ComprobanteConcepto").Columns.Contains("NoIdentificacion")
+                    ColumnBoolean = dt.Tables("Concepto").Columns.Contains("NoIdentificacion")
                     ' The If turns the text "True" or "False" back into a Boolean. Contains checks
                     ' the table, not the row. A column exists if any concept carried that
                     ' attribute, and rows without it hold DBNull, which becomes an empty string.
                     If ColumnBoolean.ToString Then Concepto.NoIdentificacion = r("NoIdentificacion").ToString
                     '#Cantidad
-                    ColumnBoolean = dt.Tables("ComprobanteConcepto").Columns.Contains("cantidad")
+                    ColumnBoolean = dt.Tables("Concepto").Columns.Contains("cantidad")
                     If ColumnBoolean.ToString Then Concepto.Cantidad = r("cantidad").ToString
                     '#Descripcion
-                    ColumnBoolean = dt.Tables("ComprobanteConcepto").Columns.Contains("descripcion")
+                    ColumnBoolean = dt.Tables("Concepto").Columns.Contains("descripcion")
                     If ColumnBoolean.ToString Then Concepto.Descripcion = r("descripcion").ToString
                     '#Importe
-                    ColumnBoolean = dt.Tables("ComprobanteConcepto").Columns.Contains("importe")
+                    ColumnBoolean = dt.Tables("Concepto").Columns.Contains("importe")
                     If ColumnBoolean.ToString Then Concepto.Importe = r("importe").ToString
                     '#Unidad
-                    ColumnBoolean = dt.Tables("ComprobanteConcepto").Columns.Contains("unidad")
+                    ColumnBoolean = dt.Tables("Concepto").Columns.Contains("unidad")
                     If ColumnBoolean.ToString Then Concepto.Unidad = r("unidad").ToString
                     '#valorUnitario
-                    ColumnBoolean = dt.Tables("ComprobanteConcepto").Columns.Contains("valorUnitario")
+                    ColumnBoolean = dt.Tables("Concepto").Columns.Contains("valorUnitario")
                     If ColumnBoolean.ToString Then Concepto.valorUnitario = r("valorUnitario").ToString
                     'TRASLADO
                     Concepto.Tras_Base = 0
@@ -214,30 +214,30 @@ Partial Public Class CLS_IoXMLBAL
                 .Subtotal = Convert.ToDouble(Comprobante.subTotal)
                 .Total = Convert.ToDouble(Comprobante.total)
 
-                ' The table "ComprobanteConcepto" must exist. Zero rows give an empty Detalle
+                ' The table "Concepto" must exist. Zero rows give an empty Detalle
                 ' list.
-                For Each r As DataRow In dt.Tables("ComprobanteConcepto").Rows
+                For Each r As DataRow In dt.Tables("Concepto").Rows
                     Concepto = New CLS_gComprobanteDetalleInfo
                     '#NoIdentificacion
-                    Columnboolean = dt.Tables("ComprobanteConcepto").Columns.Contains("NoIdentificacion")
+                    Columnboolean = dt.Tables("Concepto").Columns.Contains("NoIdentificacion")
                     ' The If turns the text "True" or "False" back into a Boolean. A column that
                     ' appears on only some concepts yields DBNull on the others, which becomes an
                     ' empty string.
                     If Columnboolean.ToString Then Concepto.NoIdentificacion = r("NoIdentificacion").ToString
                     '#Cantidad
-                    Columnboolean = dt.Tables("ComprobanteConcepto").Columns.Contains("cantidad")
+                    Columnboolean = dt.Tables("Concepto").Columns.Contains("cantidad")
                     If Columnboolean.ToString Then Concepto.Cantidad = r("cantidad").ToString
                     '#Descripcion
-                    Columnboolean = dt.Tables("ComprobanteConcepto").Columns.Contains("descripcion")
+                    Columnboolean = dt.Tables("Concepto").Columns.Contains("descripcion")
                     If Columnboolean.ToString Then Concepto.Descripcion = r("descripcion").ToString
                     '#Importe
-                    Columnboolean = dt.Tables("ComprobanteConcepto").Columns.Contains("importe")
+                    Columnboolean = dt.Tables("Concepto").Columns.Contains("importe")
                     If Columnboolean.ToString Then Concepto.Importe = r("importe").ToString
                     '#Unidad
-                    Columnboolean = dt.Tables("ComprobanteConcepto").Columns.Contains("unidad")
+                    Columnboolean = dt.Tables("Concepto").Columns.Contains("unidad")
                     If Columnboolean.ToString Then Concepto.Unidad = r("unidad").ToString
                     '#valorUnitario
-                    Columnboolean = dt.Tables("ComprobanteConcepto").Columns.Contains("valorUnitario")
+                    Columnboolean = dt.Tables("Concepto").Columns.Contains("valorUnitario")
                     If Columnboolean.ToString Then Concepto.valorUnitario = r("valorUnitario").ToString
                     'TRASLADO
                     Concepto.Tras_Base = 0
@@ -307,9 +307,9 @@ Partial Public Class CLS_IoXMLBAL
                 .EmisorRazonSocial = Comprobante.Emisor.nombre
                 .EmisorRFC = Comprobante.Emisor.rfc
                 .InvoiceDate = Comprobante.fecha
-                ' This needs the "ComprobanteTimbreFiscalDigital" table with at least one row, or
+                ' This needs the "TimbreFiscalDigital" table with at least one row, or
                 ' it throws. The same applies to the certificate, seal and UUID lines below.
-                .FechaTimbrado = CDate(dt.Tables("ComprobanteTimbreFiscalDigital").Rows(0).Item("FechaTimbrado").ToString)
+                .FechaTimbrado = CDate(dt.Tables("TimbreFiscalDigital").Rows(0).Item("FechaTimbrado").ToString)
                 .Folio = Comprobante.folio
                 .FormaDePago = Comprobante.formaDePago
                 ' This overload has no Id parameter, so the master id is always 0. A caller that
@@ -317,7 +317,7 @@ Partial Public Class CLS_IoXMLBAL
                 .IdgMaestra = 0
                 ' Only the first transfer tax is kept. With none, Iva is left unchanged.
                 If Comprobante.Impuestos.Traslados.Count > 0 Then .Iva = Convert.ToDouble(Comprobante.Impuestos.Traslados(0).importe)
-                .NoCertificadoSAT = dt.Tables("ComprobanteTimbreFiscalDigital").Rows(0).Item("noCertificadoSAT").ToString
+                .NoCertificadoSAT = dt.Tables("TimbreFiscalDigital").Rows(0).Item("noCertificadoSAT").ToString
 
                 .ReceptorCalle = Comprobante.Receptor.Domicilio.calle
                 .ReceptorCodigoPostal = Comprobante.Receptor.Domicilio.codigoPostal
@@ -328,39 +328,39 @@ Partial Public Class CLS_IoXMLBAL
                 .ReceptorPais = Comprobante.Receptor.Domicilio.pais
                 .ReceptorRazonSocial = Comprobante.Receptor.nombre
                 .ReceptorRFC = Comprobante.Receptor.rfc
-                .SelloCFD = dt.Tables("ComprobanteTimbreFiscalDigital").Rows(0).Item("selloCFD").ToString
-                .SelloSAT = dt.Tables("ComprobanteTimbreFiscalDigital").Rows(0).Item("selloSAT").ToString
+                .SelloCFD = dt.Tables("TimbreFiscalDigital").Rows(0).Item("selloCFD").ToString
+                .SelloSAT = dt.Tables("TimbreFiscalDigital").Rows(0).Item("selloSAT").ToString
                 .Serie = Comprobante.serie
                 .Subtotal = Convert.ToDouble(Comprobante.subTotal)
                 .Total = Convert.ToDouble(Comprobante.total)
-                .UUID = dt.Tables("ComprobanteTimbreFiscalDigital").Rows(0).Item("UUID").ToString
+                .UUID = dt.Tables("TimbreFiscalDigital").Rows(0).Item("UUID").ToString
                 Dim Detalle As New List(Of CLS_gComprobanteDetalleInfo)
                 Dim Concepto As CLS_gComprobanteDetalleInfo
                 ' Unlike the other two methods, the tax fields of each detail are not set here.
                 ' They keep the defaults of CLS_gComprobanteDetalleInfo.
-                For Each r As DataRow In dt.Tables("ComprobanteConcepto").Rows
+                For Each r As DataRow In dt.Tables("Concepto").Rows
                     Concepto = New CLS_gComprobanteDetalleInfo
                     '#NoIdentificacion
                     Dim ColumnBoolean As Boolean
-                    ColumnBoolean = dt.Tables("ComprobanteConcepto").Columns.Contains("NoIdentificacion")
+                    ColumnBoolean = dt.Tables("Concepto").Columns.Contains("NoIdentificacion")
                     ' The If turns the text "True" or "False" back into a Boolean. The check is
                     ' per table, so concepts that lack an attribute still get an empty string from
                     ' DBNull.
                     If ColumnBoolean.ToString Then Concepto.NoIdentificacion = r("NoIdentificacion").ToString
                     '#Cantidad
-                    ColumnBoolean = dt.Tables("ComprobanteConcepto").Columns.Contains("cantidad")
+                    ColumnBoolean = dt.Tables("Concepto").Columns.Contains("cantidad")
                     If ColumnBoolean.ToString Then Concepto.Cantidad = r("cantidad").ToString
                     '#Descripcion
-                    ColumnBoolean = dt.Tables("ComprobanteConcepto").Columns.Contains("descripcion")
+                    ColumnBoolean = dt.Tables("Concepto").Columns.Contains("descripcion")
                     If ColumnBoolean.ToString Then Concepto.Descripcion = r("descripcion").ToString
                     '#Importe
-                    ColumnBoolean = dt.Tables("ComprobanteConcepto").Columns.Contains("importe")
+                    ColumnBoolean = dt.Tables("Concepto").Columns.Contains("importe")
                     If ColumnBoolean.ToString Then Concepto.Importe = r("importe").ToString
                     '#Unidad
-                    ColumnBoolean = dt.Tables("ComprobanteConcepto").Columns.Contains("unidad")
+                    ColumnBoolean = dt.Tables("Concepto").Columns.Contains("unidad")
                     If ColumnBoolean.ToString Then Concepto.Unidad = r("unidad").ToString
                     '#valorUnitario
-                    ColumnBoolean = dt.Tables("ComprobanteConcepto").Columns.Contains("valorUnitario")
+                    ColumnBoolean = dt.Tables("Concepto").Columns.Contains("valorUnitario")
                     If ColumnBoolean.ToString Then Concepto.valorUnitario = r("valorUnitario").ToString
                     Detalle.Add(Concepto)
                 Next
