@@ -88,7 +88,7 @@ Public Class CLS_IoXMLBALTests
         Assert.Contains("no es emitido o recibido", Assert.Throws(Of Exception)(Function() oBal.GetComprobanteOrigen3_3(m_File)).Message)
     End Sub
 
-    ' The withheld taxes as the import reads them (StartImportation: ImpuestosRetencionesComprobante(row, Id, "3.3")).
+    ' The withheld taxes as the import reads them (StartImportation: ImpuestosRetencionesComprobante(row, Id, "3.3")), and the local ones.
     <Fact>
     Public Sub RetencionesCfdi33_NoneGivesEmpty_EachNamedByItsKey()
         Assert.Empty(CLS_IoXMLBAL.ImpuestosRetencionesComprobante(m_File, 7, "3.3"))
@@ -97,6 +97,11 @@ Public Class CLS_IoXMLBALTests
             "<cfdi:Retencion Impuesto=""002"" Importe=""160.00""/></cfdi:Retenciones>"))
         Assert.Equal({"7|001|ISR|100", "7|002|IVA|160"},
                      CLS_IoXMLBAL.ImpuestosRetencionesComprobante(m_File, 7, "3.3").Select(Function(t) String.Join("|", t.IdComprobante, t.Clave_Impuesto, t.impuesto, t.importe)))
+        ' A local withholding (implocal complement) of the hotel tax.
+        IO.File.WriteAllText(m_File, IO.File.ReadAllText(m_File).Replace("</cfdi:Complemento>", "<implocal:ImpuestosLocales xmlns:implocal=""http://www.sat.gob.mx/implocal"" " &
+            "version=""1.0"" TotaldeRetenciones=""30.00"" TotaldeTraslados=""0.00""><implocal:RetencionesLocales ImpLocRetenido=""ISH"" TasadeRetencion=""3.00"" ImporteRetencion=""30.00""/>" &
+            "</implocal:ImpuestosLocales></cfdi:Complemento>"))
+        Assert.Equal({"7|ISH|30.00"}, New CLS_IoXMLBAL().GetRetencionesLocales33(7, cfdv3_3.Comprobante.LoadFromFile(m_File)).Select(Function(t) String.Join("|", t.IdComprobante, t.impuesto, t.importe)))
     End Sub
 
     ' The import's saving steps as the program joins them (StartImportation, Save_Pago): the gMaestra record from the

@@ -341,10 +341,10 @@ Partial Public Class CLS_IoXMLBAL
                 schemaElement = element
 
                 If schemaElement.Name = "implocal:ImpuestosLocales" Then
-                    ' This looks for the container element "RetencionesLocales", not the
-                    ' individual "RetencionLocal" elements used elsewhere in this class.
-                    If schemaElement.GetElementsByTagName("RetencionesLocales").Count > 0 Then
-                        Dim node As XmlNode = schemaElement.GetElementsByTagName("RetencionesLocales").Item(0)
+                    ' "RetencionesLocales" is looked up by its local name in the complement's
+                    ' namespace (its qualified name carries the implocal: prefix).
+                    If schemaElement.GetElementsByTagName("RetencionesLocales", schemaElement.NamespaceURI).Count > 0 Then
+                        Dim node As XmlNode = schemaElement.GetElementsByTagName("RetencionesLocales", schemaElement.NamespaceURI).Item(0)
                         Dim xr As XmlTextReader = New XmlTextReader(node.OuterXml, XmlNodeType.Element, Nothing)
                         Dim ds = New DataSet()
                         ds.ReadXml(xr)
