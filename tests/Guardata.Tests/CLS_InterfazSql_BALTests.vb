@@ -41,4 +41,17 @@ Public Class CLS_InterfazSql_BALTests
                      Assert.Throws(Of Exception)(Function() oBal.CheckColumns("ExtLayoutCols", Campos("UUID=FolioFiscal", "feccom=Fecha", "rfc=rfc"))).Message)
         Assert.Equal("No fields to query, they have not been specified.", Assert.Throws(Of Exception)(Function() oBal.GetComprobantes("ExtLayoutCols", Campos(), "")).Message)
     End Sub
+
+    ' The outside table's import status by the layout's UUID and status columns, and its first CFDI date.
+    <Fact>
+    Public Sub UpdateExternalImportationStatus_ByTheLayoutsUuidAndStatus_GetCfdFirstDate()
+        oDb.Execute("CREATE TABLE ExtStatus (FolioFiscal NVARCHAR(60) NULL, serie NVARCHAR(10) NULL, folio NVARCHAR(10) NULL, Estado NVARCHAR(10) NULL, feccom DATETIME NULL)")
+        oDb.Execute("INSERT INTO ExtStatus VALUES ('UUID-A', 'A', '1', NULL, NULL); INSERT INTO ExtStatus VALUES ('UUID-B', 'B', '2', NULL, '2021-01-05'); INSERT INTO ExtStatus VALUES ('UUID-C', 'C', '3', NULL, '2021-03-01')")
+        Dim oBal As New CLS_InterfazSql_BAL
+        Assert.Equal(New Date(2021, 1, 5), oBal.GetCfdFirstDate("ExtStatus", "feccom"))
+        Assert.Equal(1, oBal.UpdateExternalImportationStatus("ExtStatus", Campos("UUID=FolioFiscal", "serie=serie", "folio=folio", "status=Estado"), "UUID-B", "OK"))
+        Assert.Equal(1, oBal.DeleteProcessed("ExtStatus", "Estado"))
+        oDb.Execute("DELETE FROM ExtStatus")
+        Assert.Equal(Date.MinValue, oBal.GetCfdFirstDate("ExtStatus", "feccom"))
+    End Sub
 End Class

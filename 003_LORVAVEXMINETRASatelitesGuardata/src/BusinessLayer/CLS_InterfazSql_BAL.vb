@@ -275,9 +275,9 @@ Public Class CLS_InterfazSql_BAL
             If String.IsNullOrWhiteSpace(TableName) Then
                 Throw New Exception("You must specify the table.")
             End If
-            Dim glSerie = CType(FindBindingField(BindingFields, "serie"), String)
-            Dim glFolio = CType(FindBindingField(BindingFields, "folio"), String)
-            Return bo.UpdateExternalImportationStatus(TableName, glSerie, UUID, glFolio, Status)
+            Dim glUUID = CType(FindBindingField(BindingFields, "UUID"), String)
+            Dim glStatus = CType(FindBindingField(BindingFields, "status"), String)
+            Return bo.UpdateExternalImportationStatus(TableName, glUUID, UUID, glStatus, Status)
         Catch ex As Exception
             Throw New Exception(String.Format("Error updating the concept import status, detail = '{0}'.", ex.Message))
         End Try
@@ -359,7 +359,7 @@ Public Class CLS_InterfazSql_BAL
     Public Function GetCfdFirstDate(TableName As String, BindingFieldDate As String) As Date
         Try
             Dim sFilter = String.Format("[{0}] is not null", BindingFieldDate)
-            Dim dtData As DataTable = bo.GetComprobantes(TableName, sFilter, Nothing)
+            Dim dtData As DataTable = bo.GetComprobantes(TableName, String.Format("[{0}]", BindingFieldDate), sFilter)
             If dtData IsNot Nothing Then
                 If dtData.Rows.Count > 0 Then
                     Return CDate(dtData.Rows(0).Item(0))
