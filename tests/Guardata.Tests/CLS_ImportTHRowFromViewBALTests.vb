@@ -3,6 +3,9 @@ Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
 
 ''' <summary>A row of the issued or received invoices views mapped into a gMaestra record through CLS_ImportTHRowFromViewBAL.</summary>
 Public Class CLS_ImportTHRowFromViewBALTests
+    ' The BAL takes its connection from CONFIG, which the fixture loads.
+    Implements IClassFixture(Of SqlServerFixture)
+
     ''' <summary>The views' columns, all empty.</summary>
     Private Function Vista(ByVal ParamArray Sin() As String) As DataTable
         Dim dt As New DataTable
@@ -15,7 +18,7 @@ Public Class CLS_ImportTHRowFromViewBALTests
     End Function
 
     <Fact>
-    Public Sub ImportRowFromView_MapsAReceivedCfdi33_WithTheReceivedColumns()
+    Public Sub ImportRowFromView_MapsACfdi33_WithTheColumnsOfItsView()
         Dim oRow As DataRow = Vista().Rows.Add("3.3", "I", "15", "A", "UUID-1", "Gasto", "2021-03-04T10:25:00", "Emisora SA", "Receptora SA", "EMI010101AAA",
                                                "REC020202BBB", "2021-03-04", "03", "PUE", "USD", "20.5", "1000", "160", "1160", "True", "N01", "O", "02", "04", "<emitido/>", "<recibido/>")
         Dim r As CLS_gMaestraInfo = Assert.Single(New CLS_ImportTHRowFromViewBAL().ImportRowFromView(oRow, CLS_ImportTHFromView_Info.Vistas.Recibidos))
@@ -24,6 +27,12 @@ Public Class CLS_ImportTHRowFromViewBALTests
         Assert.Equal({20.5, 1000.0, 160.0, 1160.0}, {r.TipoDeCambio, r.Subtotal, r.Iva, r.Total})
         Assert.Equal({New Date(2021, 3, 4, 10, 25, 0), New Date(2021, 3, 4)}, {r.FechaTimbrado, r.FechaFacturacion})
         Assert.True(r.Cancelado)
+        ' Other views (Recibos) read the issued columns, whatever the version.
+        For Each sVersion In {"3.3", "2.2"}
+            oRow("Version") = sVersion
+            r = Assert.Single(New CLS_ImportTHRowFromViewBAL().ImportRowFromView(oRow, CLS_ImportTHFromView_Info.Vistas.Recibos))
+            Assert.Equal({"02", "<emitido/>"}, {r.PeriodicidadPago, r.XML})
+        Next
     End Sub
 
     <Fact>

@@ -209,7 +209,7 @@ Public Class CLS_ImportTHRowFromViewBAL
 
                             Case Else
                                 If (Not IsDBNull(RowFromView("Periodicidad Pago Emitidos"))) Then
-                                    .PeriodicidadPago = RowFromView("Periodicidad Pago Recibidos")
+                                    .PeriodicidadPago = RowFromView("Periodicidad Pago Emitidos")
                                 Else
                                     .PeriodicidadPago = String.Empty
                                 End If
@@ -374,7 +374,7 @@ Public Class CLS_ImportTHRowFromViewBAL
 
                         Case Else
                             If (Not IsDBNull(RowFromView("Periodicidad Pago Emitidos"))) Then
-                                .PeriodicidadPago = RowFromView("Periodicidad Pago Recibidos")
+                                .PeriodicidadPago = RowFromView("Periodicidad Pago Emitidos")
                             Else
                                 .PeriodicidadPago = String.Empty
                             End If
