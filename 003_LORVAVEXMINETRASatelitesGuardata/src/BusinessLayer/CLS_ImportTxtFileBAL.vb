@@ -144,11 +144,9 @@ Public Class CLS_ImportTxtFileBAL
                                 ArrayString = LineString.Split(CChar("|"))
 
 
-                                ' The check only guarantees 26 elements, yet index 26 is read
-                                ' below. A line needs at least 27 elements here, or
-                                ' GetDecimalValue throws and the file is aborted. Index 24 is
-                                ' never read.
-                                If ArrayString.Length - 2 >= 24 Then
+                                ' Fields 1 to 26 between the leading and trailing "|" (28
+                                ' elements), as index 26 is read below. Index 24 is never read.
+                                If ArrayString.Length - 2 >= 26 Then
                                     If ArrayString(1) = "3.2" Or ArrayString(1) = "3.3" Then
                                         Dim CFDRow As New CLS_gMaestraInfo
                                         CFDRow.Version = GetStringValue(ArrayString, 1)
