@@ -19,17 +19,19 @@ Public Class CLS_ImpuestoProducto_BALTests
         Dim Linea = Function(sDesc As String) CInt(oDb.Execute("INSERT INTO gComprobanteDET (ComprobanteId, ClaveProdServ, NoIdentificacion, Descripcion) VALUES (@C, '01010101', 'P1', @D); SELECT CAST(SCOPE_IDENTITY() AS INT)",
                                                                New SqlParameter("@C", iComp), New SqlParameter("@D", sDesc)))
         Linea("Otra")
+        Linea("Exenta")
         Dim iLinea As Integer = Linea("Pieza")
         Dim sXml As String = "<cfdi:Comprobante xmlns:cfdi=""http://www.sat.gob.mx/cfd/3"" Version=""3.3""><cfdi:Conceptos>" &
             "<cfdi:Concepto ClaveProdServ=""01010101"" NoIdentificacion=""P1"" Descripcion=""Pieza""><cfdi:Impuestos>" &
             "<cfdi:Traslados><cfdi:Traslado Base=""1000"" Impuesto=""002"" TipoFactor=""Tasa"" TasaOCuota=""0.16"" Importe=""160""/></cfdi:Traslados>" &
             "<cfdi:Retenciones><cfdi:Retencion Base=""1000"" Impuesto=""001"" TipoFactor=""Tasa"" TasaOCuota=""0.10"" Importe=""100""/></cfdi:Retenciones>" &
             "</cfdi:Impuestos></cfdi:Concepto>" &
+            "<cfdi:Concepto ClaveProdServ=""01010101"" NoIdentificacion=""P1"" Descripcion=""Exenta""/>" &
             "<cfdi:Concepto ClaveProdServ=""01010101"" NoIdentificacion=""P1"" Descripcion=""Sin renglon""/></cfdi:Conceptos></cfdi:Comprobante>"
 
         Dim oBal As New CLS_ImpuestoProducto_BAL
         Dim oImpuestos = oBal.GetImpuestos(iComp, sXml)
-        ' Withheld taxes before transferred ones; the concept with no stored line adds nothing.
+        ' Withheld taxes before transferred ones; the tax-free concept and the one with no stored line add nothing.
         Assert.Equal({iLinea & "|Retención|001|100", iLinea & "|Traslado|002|160"},
                      oImpuestos.Select(Function(i) String.Join("|", i.IdDetalle, i.Tipo, i.Impuesto, i.Importe)))
 

@@ -204,6 +204,8 @@ Namespace BusinessLayer
                     ' Concepts with no matching stored line are skipped, and their taxes are not
                     ' returned.
                     If _Item Is Nothing Then Continue For
+                    ' A concept with no Impuestos node (a tax-free line) adds nothing either.
+                    If _ComprobanteConcepto.Impuestos Is Nothing Then Continue For
 
                     ' A missing or empty Retenciones list adds nothing. Within a concept, withheld
                     ' taxes are listed before transferred ones.
