@@ -29,6 +29,22 @@ Public Class CLS_AdditionalComponentsBALTests
         File.Delete(sXml)
     End Sub
 
+    ' Clients gathered into a book in memory (FillAdditionalBooks with datasets): each receptor once, by its RFC.
+    <Fact>
+    Public Sub eClientSaveClient_AddsTheReceptorToTheBookInMemoryOnce()
+        Dim sXml As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString & ".xml")
+        File.WriteAllText(sXml, "<cfdi:Comprobante xmlns:cfdi=""http://www.sat.gob.mx/cfd/3"" version=""3.2""><cfdi:Receptor rfc=""RCP030303CCC"" nombre=""Otra SA""><cfdi:Domicilio pais=""México""/></cfdi:Receptor></cfdi:Comprobante>")
+        Dim oBook As New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.CLS_BookDataset("Receptor", "Cliente")
+        Dim oRow As DataRow = oBook.HeaderTable.NewRow()
+        oRow("RFC") = "OTR040404DDD"
+        oBook.HeaderTable.Rows.Add(oRow)
+        Dim oBal As New CLS_AdditionalComponentsBAL.eClient()
+        Assert.True(oBal.SaveClient(sXml, oBook))
+        Assert.True(oBal.SaveClient(sXml, oBook))
+        Assert.Equal({"OTR040404DDD", "RCP030303CCC"}, oBook.HeaderTable.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("RFC"))))
+        File.Delete(sXml)
+    End Sub
+
     <Fact>
     Public Sub eClientGetOrCreateDefaultSubset_SavesTheViewWithTheListedFieldsShownOnceForTheClientBook()
         Dim iTemplate As Integer = CInt(oDb.Execute("INSERT INTO eBook_Templates (Description, Version) VALUES (N'Clientes', '1'); SELECT CAST(SCOPE_IDENTITY() AS INT)"))

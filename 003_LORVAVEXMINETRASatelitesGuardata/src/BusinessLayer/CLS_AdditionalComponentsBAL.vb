@@ -139,7 +139,7 @@ Namespace BusinessLayer
                             ' throws.
                             bookDR(col.ColumnName) = clientBookDS.HeaderTable.Rows(0)(col.ColumnName)
                         Next
-                        cfdiRow = BookDataSet.HeaderTable.Select("RFC = " + bookDR("RFC") + "'")
+                        cfdiRow = BookDataSet.HeaderTable.Select("RFC = '" + bookDR("RFC") + "'")
                         ' The row is added only when the filter finds no row with the same RFC in
                         ' the target book.
                         If cfdiRow Is Nothing OrElse cfdiRow.Count < 1 Then
