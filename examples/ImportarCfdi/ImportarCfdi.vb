@@ -47,7 +47,7 @@ Module ImportarCfdi
                         {Columna.TOTAL, oCfdi.Total}, {Columna.IVA, oLeido.Iva}, {Columna.XML, oBal.ReadTextFile(sArchivo)}, {"uuid", oLeido.UUID},
                         {Columna.PERIODO, oLeido.FechaTimbrado.Year}, {Columna.MES, oBal.GetMonthName(oLeido.FechaTimbrado)}, {Columna.MONEDA, oCfdi.Moneda},
                         {Columna.TIPO_DE_CAMBIO, oCfdi.TipoCambio}, {Columna.FORMA_PAGO, oCfdi.FormaPago}, {Columna.METODOPAGO, oCfdi.MetodoPago},
-                        {Columna.VERSION, CLS_IoXMLBAL.cfdv3_3Comprobante.VERSION_33}, {"Cancelado", False}, {"fecha_timbrado", oLeido.FechaTimbrado.ToString("s")}}
+                        {Columna.VERSION, CLS_IoXMLBAL.cfdv3_3Comprobante.VERSION_33}, {"Cancelado", False}}
                     oRow(oPar.Key) = If(oPar.Value, DBNull.Value)
                 Next
 
