@@ -55,6 +55,20 @@ Public Class CLS_IoXMLBALTests
         Assert.Contains("no es emitido o recibido", Assert.Throws(Of Exception)(Function() oBal.GetComprobanteOrigen3_3(m_File)).Message)
     End Sub
 
+    ' An ordinary invoice: no related CFDIs and no header Impuestos node (a concept without taxes).
+    <Fact>
+    Public Sub ReadsCfdi33_WithoutCfdiRelacionadosNorHeaderImpuestos()
+        Dim sXml As String = IO.File.ReadAllText(m_File)
+        sXml = sXml.Remove(sXml.IndexOf("<cfdi:CfdiRelacionados"), sXml.IndexOf("<cfdi:Emisor") - sXml.IndexOf("<cfdi:CfdiRelacionados"))
+        sXml = sXml.Remove(sXml.IndexOf("<cfdi:Impuestos"), sXml.IndexOf("</cfdi:Concepto>") - sXml.IndexOf("<cfdi:Impuestos"))
+        IO.File.WriteAllText(m_File, sXml.Remove(sXml.IndexOf("<cfdi:Impuestos"), sXml.IndexOf("<cfdi:Complemento>") - sXml.IndexOf("<cfdi:Impuestos")))
+
+        Dim oInfo As CLS_gComprobanteInfo = CLS_IoXMLBAL.CreategComprobanteObject3_3(Nothing, m_File, 8)
+        Assert.Equal({"AB12CD34-0000-4000-8000-00000000ABCD", "", "0"}, {oInfo.UUID, oInfo.CfdiRelacionadoUUID & oInfo.CfdiRelacionadoTipoRelacion, CStr(oInfo.Iva)})
+        Assert.Empty(CLS_IoXMLBAL.ImpuestosTrasladosComprobante3_3(Nothing, m_File, 8))
+        Assert.Empty(CLS_IoXMLBAL.ImpuestosRetencionesComprobante(m_File, 8, "3.3"))
+    End Sub
+
     ' The withheld taxes as the import reads them (StartImportation: ImpuestosRetencionesComprobante(row, Id, "3.3")).
     <Fact>
     Public Sub RetencionesCfdi33_NoneGivesEmpty_EachNamedByItsKey()

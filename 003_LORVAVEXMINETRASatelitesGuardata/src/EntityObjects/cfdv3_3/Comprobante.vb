@@ -9,13 +9,13 @@ Namespace EntityObjects.cfdv3_3
         Public Const VersionCfdi As String = "Version='3.3'"
 
 
-        Public Property CfdiRelacionados As ComprobanteCfdiRelacionados
+        Public Property CfdiRelacionados As New ComprobanteCfdiRelacionados
         Public Property Emisor As ComprobanteEmisor
         Public Property Receptor As ComprobanteReceptor
         <XmlArrayItem("Concepto", IsNullable:=False)>
         Public Property Conceptos As List(Of ComprobanteConcepto)
-        Public Property Impuestos As ComprobanteImpuestos
-        Public Property Complemento As ComprobanteComplemento
+        Public Property Impuestos As New ComprobanteImpuestos
+        Public Property Complemento As New ComprobanteComplemento
         <XmlAttribute()>
         Public Property Serie As String
         <XmlAttribute()>

@@ -5,7 +5,7 @@ Namespace EntityObjects.cfdv3_3
     Public Class ComprobanteCfdiRelacionados
 
         <XmlElement("CfdiRelacionado")>
-        Public Property CfdiRelacionado As List(Of ComprobanteCfdiRelacionadosCfdiRelacionado)
+        Public Property CfdiRelacionado As New List(Of ComprobanteCfdiRelacionadosCfdiRelacionado)
         <XmlAttribute()>
         Public Property TipoRelacion As String
 

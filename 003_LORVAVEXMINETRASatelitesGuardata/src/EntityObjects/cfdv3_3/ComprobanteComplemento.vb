@@ -6,7 +6,7 @@ Namespace EntityObjects.cfdv3_3
     Public Class ComprobanteComplemento
 
         <XmlAnyElement()>
-        Public Property Any As List(Of XmlElement)
+        Public Property Any As New List(Of XmlElement)
 
     End Class
 End Namespace

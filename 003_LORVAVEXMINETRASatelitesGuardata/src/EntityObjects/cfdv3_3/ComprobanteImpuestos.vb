@@ -5,9 +5,9 @@ Namespace EntityObjects.cfdv3_3
     Public Class ComprobanteImpuestos
 
         <XmlArrayItem("Retencion", IsNullable:=False)>
-        Public Property Retenciones As List(Of ComprobanteImpuestosRetencion)
+        Public Property Retenciones As New List(Of ComprobanteImpuestosRetencion)
         <XmlArrayItem("Traslado", IsNullable:=False)>
-        Public Property Traslados As List(Of ComprobanteImpuestosTraslado)
+        Public Property Traslados As New List(Of ComprobanteImpuestosTraslado)
         <XmlAttribute()>
         Public Property TotalImpuestosRetenidos As Decimal
 
