@@ -33,6 +33,17 @@ Public Class MOD_FuncionesTests
         Assert.Equal(1, Convert.ToInt32(SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM LibroMF_Det", sCon)))
     End Sub
 
+    ' CreateBook checks the name through CLS_Book.ChkifBookExists, which CLS_TipoComprobanteBAL calls with SQL over TAB_EST.
+    <Fact>
+    Public Sub CreateBook_RegistersTheBookWhereTheNameAndSqlChecksLook_ASecondIsRefused()
+        Dim iBook As Integer = MOD_Funciones.CreateBook("LibroCB", "Libro de prueba", False, False, 80, CONFIG.SystemConnectionString)
+        Assert.Equal(iBook, New CLS_Book().GetId("LibroCB"))
+        Assert.True(New CLS_Book().ChkifBookExists("SELECT [NAME]  FROM TAB_EST WHERE  Tab_Tipo = 3 AND [NAME] = 'LibroCB' "))
+        Assert.False(New CLS_Book().ChkifBookExists("SELECT [NAME]  FROM TAB_EST WHERE  Tab_Tipo = 3 AND [NAME] = 'OtroLibro' "))
+        Assert.Equal("Ya existe una libro con el mismo nombre", Assert.Throws(Of Exception)(Function() MOD_Funciones.CreateBook("LibroCB", "", False, False, 80, CONFIG.SystemConnectionString)).Message)
+        Assert.True(New CLS_TipoComprobanteBAL().CheckIfBookExists())
+    End Sub
+
     <Fact>
     Public Sub GetSatelliteAlert_NamesAMissingOrInactiveProgram_AndIsNothingForAnActiveOne()
         Dim sCon As String = CONFIG.SystemConnectionString

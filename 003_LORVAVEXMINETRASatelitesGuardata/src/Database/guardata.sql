@@ -426,6 +426,7 @@ INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'Aud_UserSerie', N'A
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'Aud_UserSucursal', N'Aud_UserSucursal', N'Id')
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'eFact_Addendas', N'eFact_Addendas', N'Id')
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'eFact_OperType', N'eFact_OperType', N'ID')
+INSERT INTO TAB_EST (Name, Tab_Tipo) VALUES (N'eFact_OperType', 3)
 INSERT INTO eBooks (Name, HeaderTable, DetailTable, PrimaryKey, LinkColumn) VALUES (N'eduBOOK_COS_SERIES', N'eduBOOK_COS_SERIES', N'eduBOOK_COS_SERIES_DET', N'Id', N'Id_Master')
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'ComplementosPagos', N'ComplementosPagos', N'NUM_DOC')
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'ComplementosPagosPago', N'ComplementosPagosPago', N'NUM_DOC')

@@ -22,8 +22,12 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
             Return GetBook(BookName).Id
         End Function
 
-        ''' <summary>Corre la consulta dada (SQL que busca el libro): True si da algún renglón.</summary>
+        ''' <summary>
+        ''' Dice si el libro existe. Recibe la consulta SQL que lo busca (True si da algún renglón) o el nombre del libro
+        ''' (True si está en el catálogo).
+        ''' </summary>
         Public Function ChkifBookExists(ByVal Query As String) As Boolean
+            If Not Query.TrimStart().StartsWith("SELECT ", StringComparison.OrdinalIgnoreCase) Then Return GetId(Query) > 0
             Return LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(Query, ConnectionString).Rows.Count > 0
         End Function
 
@@ -38,7 +42,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
         End Function
 
         ''' <summary>
-        ''' Registra el libro en el catálogo eBooks y devuelve su Id. Su tabla de encabezado lleva el nombre del libro
+        ''' Registra el libro en el catálogo eBooks y en TAB_EST (Tab_Tipo 3, donde lo buscan las revisiones de libros) y devuelve su Id. Su tabla de encabezado lleva el nombre del libro
         ''' (con "_Det" la de detalle si IsForModule), con llave Id y liga IdEnc.
         ''' </summary>
         Public Function Save(ByVal Book As CLS_BookInfo) As Integer
@@ -49,6 +53,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
                 .Id = CInt(SqlHelper.ExecuteScalar("INSERT INTO eBooks (Name, HeaderTable, DetailTable, PrimaryKey, LinkColumn, TemplateId) VALUES (@Name, @HeaderTable, @DetailTable, @PrimaryKey, @LinkColumn, @TemplateId); SELECT CAST(SCOPE_IDENTITY() AS INT)",
                                                    ConnectionString, New SqlParameter("@Name", .Name), New SqlParameter("@HeaderTable", .HeaderTable), New SqlParameter("@DetailTable", If(.DetailTable = "", DBNull.Value, CObj(.DetailTable))),
                                                    New SqlParameter("@PrimaryKey", .PrimaryKey), New SqlParameter("@LinkColumn", If(.LinkColumn = "", DBNull.Value, CObj(.LinkColumn))), New SqlParameter("@TemplateId", .TemplateId)))
+                SqlHelper.ExecuteNonQuery("INSERT INTO TAB_EST (Name, Tab_Tipo) VALUES (@Name, 3)", ConnectionString, New SqlParameter("@Name", .Name))
                 Return .Id
             End With
         End Function
