@@ -46,6 +46,60 @@ Public Class CLS_CertificadoBALTests
         Assert.StartsWith("La consulta de vigencia", oBal.CertificateIsValidForSATEx("CCC010101CCC", "00001000000500000001", New Date(2025, 6, 1)))
     End Sub
 
+    ' The certificates book by the name MOD_Mensajes formats, and its template fields' labels.
+    <Fact>
+    Public Sub CheckIfBookExists_CreateBook_BookStructure_NameTheCertificatesBook()
+        Dim oBal As New CLS_CertificadoBAL
+        Assert.True(oBal.CheckIfBookExists())
+        Assert.Equal(0, oBal.CreateBook())
+        LORVAVEX.PROCNASA.GLOBAL.gUsuario = New LORVAVEX.PROCNASA.BusinessLayer.CLS_USUARIO With {.Login = "ana"}
+        Dim oStructure = oBal.GetCertificateBookStructure("Guardata")
+        Assert.Equal({"eFact_Certificados", "eFact_Certificados", "Certificados de sello digital de la compañía"}, {oStructure.BookName, oStructure.Book.Name, oStructure.Book.Description})
+        Assert.Equal("SerialNumber: Número de serie", oStructure.Template.Fields.Select(Function(f) f.FieldName & ": " & f.Description).ElementAt(1))
+        Assert.DoesNotContain(oStructure.Template.Fields, Function(f) f.Description = "" OrElse f.Documentation = "")
+    End Sub
+
+    <Fact>
+    Public Sub RestoreCertificadoFileFromDb_WithoutCompanyRefuses_WithoutCerNamesTheRevokedFile()
+        Dim oBal As New CLS_CertificadoBAL With {.TempPath = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())}
+        Dim oInfo As New CLS_CertificadoInfo With {.Id = 99, .SerialNumber = "SINCER"}
+        Assert.Equal("No se ha capturado la información de la compañía.", Assert.Throws(Of Exception)(Function() oBal.RestoreCertificadoFileFromDb(oInfo)).Message)
+        oDb.Execute("INSERT INTO CompanyInfo (Rfc) VALUES (N'AAA010101AAA')")
+        Assert.Equal(Path.Combine(oBal.TempPath, "CertificadoRevocado.cer"), oBal.RestoreCertificadoFileFromDb(oInfo))
+        oDb.Execute("DELETE FROM CompanyInfo")
+    End Sub
+
+    ' The expiry notice goes to the administrator by mail (a one-message SMTP listener here) once a day.
+    <Fact>
+    Public Sub NotifyCertificateExpiration_MailsTheAdministratorOnceADay()
+        Dim oListener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        oListener.Start()
+        Dim oMail = Task.Run(Function()
+                                 Using oClient = oListener.AcceptTcpClient(), oReader As New StreamReader(oClient.GetStream()), oWriter As New StreamWriter(oClient.GetStream()) With {.AutoFlush = True, .NewLine = vbCrLf}
+                                     Dim sData As New Text.StringBuilder, sLine As String = "", bData As Boolean = False
+                                     oWriter.WriteLine("220 listo")
+                                     Do Until sLine Is Nothing OrElse sLine.StartsWith("QUIT")
+                                         sLine = oReader.ReadLine()
+                                         If bData AndAlso sLine <> "." Then sData.AppendLine(sLine) : Continue Do
+                                         oWriter.WriteLine(If(sLine = "DATA", "354 datos", "250 ok"))
+                                         bData = (sLine = "DATA")
+                                     Loop
+                                     Return sData.ToString
+                                 End Using
+                             End Function)
+        Dim oCfg As New LORVAVEX.MINETRA.CoreFoundation.Estuder.EntityObjects.CLS_EstuderConfigurationInfo With {
+            .AdministratorEmail = "admin@empresa.mx", .SmtpServer = "127.0.0.1", .SmtpPort = CType(oListener.LocalEndpoint, Net.IPEndPoint).Port, .SmtpLogin = "avisos@empresa.mx"}
+        Dim oCert As New CLS_CertificadoInfo With {.SerialNumber = "30001000000500003416", .ValidTo = Now.AddDays(30.5)}
+
+        Assert.True(New CLS_CertificadoBAL().NotifyCertificateExpiration(oCert, oCfg))
+        Dim sMail As String = oMail.Result
+        oListener.Stop()
+        Assert.Contains("Subject: Vencimiento del certificado de sello digital", sMail)
+        Assert.EndsWith("<br/>El certificado con número de serie 30001000000500003416 vence en 30 días.", Text.Encoding.UTF8.GetString(Convert.FromBase64String(sMail.Substring(sMail.IndexOf("base64") + 6))))
+        Assert.Equal(1L, CLng(oDb.Execute("SELECT COUNT(*) FROM eBook_ProjectVariables WHERE ProgramName = N'GuarData' AND SectionName = N'Certificados' AND VariableName = N'AvisoVencimientoCertificado'")))
+        Assert.False(New CLS_CertificadoBAL().NotifyCertificateExpiration(oCert, oCfg))
+    End Sub
+
     ''' <summary>A self-signed X.509 v1 certificate (DER) with the RFC in its subject (OID 2.5.4.45), as the SAT's CSDs carry it.</summary>
     Private Shared Function CreateCer(ByVal Rfc As String, ByVal Serial As Byte(), ByVal Desde As Date, ByVal Hasta As Date) As Byte()
         Using oKey As New RSACryptoServiceProvider(1024)
