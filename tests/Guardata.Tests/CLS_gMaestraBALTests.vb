@@ -81,4 +81,14 @@ Public Class CLS_gMaestraBALTests
         Assert.False(oRead.ActualizarPorChk)
         Assert.Equal(1, CInt(oDb.Execute("SELECT COUNT(*) FROM eBook_ReportQuestions WHERE ReportId = " & iId)))
     End Sub
+
+    ' The invoices-and-payments report of the clients, with its questions: year, month and the title and subtitle with their defaults.
+    <Fact>
+    Public Sub GetOrCreateGenericFacturasPagosProveedoresClientes_SavesTheReportWithItsTitles()
+        Dim iId As Integer = New CLS_gMaestraBAL().GetOrCreateGenericFacturasPagosProveedoresClientes(0, "FacturasPagosClientes", New CLS_gMaestraInfo.FieldNames, New CLS_Pago.FieldNames, New CLS_DoctoRelacionado.FieldNames)
+        Assert.Equal(iId, New CLS_ReportBAL().GetReport("REPORTE.FACTURAS.PAGOS.CLIENTES").Id)
+        Assert.Equal({"Anio|", "Mes|", "TitleReport|Reporte de facturas y pagos", "TitleReportL2|$$FiltroRFC$$ "},
+                     LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteDatatable("SELECT FilterName, DefaultValue FROM eBook_ReportQuestions WHERE ReportId = " & iId & " ORDER BY Id", LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString).
+                        Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString & "|" & r(1).ToString))
+    End Sub
 End Class

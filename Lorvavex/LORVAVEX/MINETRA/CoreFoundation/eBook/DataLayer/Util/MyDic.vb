@@ -7,8 +7,8 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.DataLayer.Util
         Public Const CompanyId As String = "CompanyId"
         Public Const TitleReport As String = "TitleReport"
         Public Const TitleReportL2 As String = "TitleReportL2"
-        ''' <summary>Valor inicial del título del reporte (no está en el repositorio).</summary>
-        Public Const ReportName As String = ""
+        ''' <summary>Valor inicial del título del reporte.</summary>
+        Public Const ReportName As String = "Reporte de facturas y pagos"
         ''' <summary>Libro de los pagos que usa la ayuda de facturas y pagos (no está en el repositorio).</summary>
         Public Const ClaimBook As String = ""
         Public Const CLIENTSELECTMAPS As String = "CLIENTSELECTMAPS"
