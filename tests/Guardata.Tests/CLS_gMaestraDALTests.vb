@@ -73,4 +73,35 @@ Public Class CLS_gMaestraDALTests
         Assert.Equal(New Date(2023, 7, 1), oRead.FechaGeneracionPoliza)
         Assert.Equal(116.0, oRead.Total)
     End Sub
+    <Fact>
+    Public Sub InsertWithoutFieldNames_WritesTheYear_MisatixListsTheMonthsClientsByFolio()
+        Dim oDal As New CLS_gMaestraDAL
+        SqlHelper.ExecuteNonQuery("INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES ('egR_PROVEEDORES', 'gMaestra', 'ID')", oDal.ConnectionString)
+        LORVAVEX.PROCNASA.GLOBAL.gUsuario = New LORVAVEX.PROCNASA.BusinessLayer.CLS_USUARIO With {.Iniciales = "ZZ"}
+        For Each oInfo As CLS_gMaestraInfo In {Factura("11111111-AAAA-4000-8000-000000000013"), Factura("11111111-AAAA-4000-8000-000000000011"), Factura("11111111-AAAA-4000-8000-000000000012")}
+            oInfo.Año = 2030
+            oInfo.Folio = oInfo.uuid.Substring(34)
+            Assert.True(oDal.Insert(oInfo) > 0)
+        Next
+        Dim oOtra As CLS_gMaestraInfo = Factura("11111111-AAAA-4000-8000-000000000014")
+        oOtra.Año = 2030
+        oOtra.Origen = "Proveedores"
+        oDal.Insert(oOtra)
+        Assert.Equal(2030, oDal.GetEntityObjectsByUUID("11111111-AAAA-4000-8000-000000000012", oDal.FieldName).Año)
+
+        Dim lMes As List(Of CLS_gMaestraInfo) = oDal.GetEntityObjectsbyMesAño_MISATIX("Marzo", 2030, False, oDal.FieldName)
+        Assert.Equal({"11", "12", "13"}, lMes.Select(Function(i) i.Folio).ToArray)
+        Assert.Empty(oDal.GetEntityObjectsbyMesAño_MISATIX("Abril", 2030, False, oDal.FieldName))
+    End Sub
+    <Fact>
+    Public Sub UpdateVersionAud_Suc_StoresADottedVersion()
+        Dim oDal As New CLS_gMaestraDAL
+        ' tGEN_AUDITOR_CONT is made here where the schema lacks it.
+        If CInt(SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_NAME = 'tGEN_AUDITOR_CONT'", oDal.ConnectionString)) = 0 Then
+            SqlHelper.ExecuteNonQuery("CREATE TABLE tGEN_AUDITOR_CONT ([Version] NVARCHAR(20) NULL)", oDal.ConnectionString)
+        End If
+        SqlHelper.ExecuteNonQuery("INSERT INTO tGEN_AUDITOR_CONT ([Version]) VALUES ('1.0')", oDal.ConnectionString)
+        oDal.UpdateVersionAud_Suc("3.10.2")
+        Assert.Equal("3.10.2", oDal.getVersionAud_Sucursal())
+    End Sub
 End Class

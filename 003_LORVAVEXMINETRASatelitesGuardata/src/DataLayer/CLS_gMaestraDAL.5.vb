@@ -354,10 +354,8 @@ Namespace DataLayer
 
             ' There is no WHERE clause, so every row of the table gets the new version.
             Dim SQL As String =
-            "UPDATE dbo.tGEN_AUDITOR_CONT SET [Version] ={0}"
+            "UPDATE dbo.tGEN_AUDITOR_CONT SET [Version] ='{0}'"
 
-            ' The version is inserted without quotes, so it must be text SQL Server accepts as a
-            ' literal, such as 12. A value like 1.2.3 makes the statement fail.
             SQL = String.Format(SQL, version)
 
             Dim rows As New Integer

@@ -355,8 +355,8 @@ Namespace DataLayer
                         ' The table name is bracketed here. It is used without brackets in the
                         ' WHERE and ORDER BY clauses.
                         .AppendLine(String.Format("FROM [{0}]", hm))
-                        .AppendLine(String.Format(" ORDER BY {0}.{1}", _TableName_02, If(Me.hm = _TableName_02, "Folio", CLS_gMaestraInfo.fName.uuid)))
                         .AppendLine(String.Format("WHERE {0}.{3} = '{1}' AND {0}.{4} = {2} AND {0}.{5} In ({6}){7}", hm, Replace(Mes, "'", "''"), Anio, FieldName.Mes, FieldName.Año, FieldName.Origen, ListaOrigenSql(Origen), FiltroFinal))
+                        .AppendLine(String.Format(" ORDER BY {0}.{1}", _TableName_02, If(Me.hm = _TableName_02, "Folio", CLS_gMaestraInfo.fName.uuid)))
                     End With
 
                     'Guardando la tabla datos 

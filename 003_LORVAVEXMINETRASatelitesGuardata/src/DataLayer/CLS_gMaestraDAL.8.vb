@@ -34,9 +34,7 @@ Partial Public Class CLS_gMaestraDAL
                     camposActualizarRegistro.Add(New CLS_FieldValues("XML", .XML, ModEnums.FieldType.STRING))
                     camposActualizarRegistro.Add(New CLS_FieldValues("TipoComprobante", .TipoComprobante, ModEnums.FieldType.STRING))
                     camposActualizarRegistro.Add(New CLS_FieldValues("AgrupacionId", .AgrupacionId, ModEnums.FieldType.DOUBLE_NUMBER))
-                    ' The column name is spelled Ano while the property is Año. Column names are
-                    ' plain strings and must match the table exactly.
-                    camposActualizarRegistro.Add(New CLS_FieldValues("Ano", .Año, ModEnums.FieldType.DOUBLE_NUMBER))
+                    camposActualizarRegistro.Add(New CLS_FieldValues("Año", .Año, ModEnums.FieldType.DOUBLE_NUMBER))
                     camposActualizarRegistro.Add(New CLS_FieldValues("Mes", .Mes, ModEnums.FieldType.STRING))
                     ' Boolean flags are stored as the numbers 1 and 0. The same applies to IsValid
                     ' and CanceladoContabilizado.
