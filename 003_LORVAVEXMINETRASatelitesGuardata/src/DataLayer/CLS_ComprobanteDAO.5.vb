@@ -303,7 +303,7 @@ Namespace DataLayer
         ''' </summary>
         Public Function GetComprobanteFieldList(Optional recibidas As Boolean = False) As String
             ' Each AppendLine adds one line that holds one to three column names from
-            ' CLS_ComprobanteFieldConstants, in the order shown.
+            ' CLS_ComprobanteFieldConstants, in the order shown; the lines are joined with commas.
             Dim sbFieldList As New StringBuilder
 
             sbFieldList.AppendLine(String.Format("{0}, {1}, {2}",
@@ -443,7 +443,7 @@ Namespace DataLayer
             sbFieldList.AppendLine(String.Format("{0}",
                                        CLS_ComprobanteFieldConstants.Verificado))
 
-            Return sbFieldList.ToString
+            Return sbFieldList.ToString.TrimEnd.Replace(Environment.NewLine, ", ")
         End Function
 
 #End Region
