@@ -31,4 +31,20 @@ Public Class CLS_GruposComprobantesDALTests
         Assert.Null(oDal.GetEntityObjectByGroupId(5))
         Assert.NotNull(oDal.GetEntityObjectByGroupId(6))
     End Sub
+    <Fact>
+    Public Sub GetDistinctGroup_ListsEachGroupOnce_DeleteByIdRemovesThatLink()
+        Dim oDal As New CLS_GruposComprobantesDAL
+        Dim iId As Integer = oDal.Insert(New CLS_GruposComprobantesInfo With {.gMaestraId = 21, .UUID = "U-21", .GruposNombreId = 7})
+        oDal.Insert(New CLS_GruposComprobantesInfo With {.gMaestraId = 21, .UUID = "U-21", .GruposNombreId = 8})
+        oDal.Insert(New CLS_GruposComprobantesInfo With {.gMaestraId = 21, .UUID = "U-21", .GruposNombreId = 9})
+        oDal.Insert(New CLS_GruposComprobantesInfo With {.gMaestraId = 22, .UUID = "U-22", .GruposNombreId = 7})
+
+        Dim lGrupos As List(Of Integer) = oDal.GetDistinctGroup
+        Assert.Equal(lGrupos.Distinct.Count, lGrupos.Count)
+        Assert.Subset(lGrupos.ToHashSet, New HashSet(Of Integer) From {7, 8, 9})
+
+        oDal.Delete(iId)
+        Assert.Equal({"U-22"}, oDal.GetEntityObjectByGroupId(7).Select(Function(g) g.UUID))
+        Assert.Single(oDal.GetEntityObjectByGroupId(8))
+    End Sub
 End Class

@@ -98,9 +98,9 @@ Namespace DataLayer
                 If Not String.IsNullOrEmpty(Me.m_TableName) Then
                     Dim sb As New StringBuilder
                     sb.AppendLine(String.Format("SELECT DISTINCT [{0}] FROM", FieldName.GruposNombreId))
-                    sb.AppendLine("[" & Me.m_TableName)
+                    sb.AppendLine("[" & Me.m_TableName & "]")
                     sb.AppendLine(String.Format("WHERE [{0}] IS NOT NULL", FieldName.GruposNombreId))
-                    sb.AppendLine("GROUP BY [gGruposComprobantes].[gMaestraId]")
+                    sb.AppendLine(String.Format("GROUP BY [{0}]", FieldName.GruposNombreId))
                     Dim dt As DataTable = SqlHelper.ExecuteDatatable(sb.ToString, Me.ConnectionString)
                     If dt IsNot Nothing Then
                         If dt.Rows.Count > 0 Then
@@ -362,7 +362,7 @@ Namespace DataLayer
                 Dim oMaestra As New CLS_MAESTRA With {.ConnectionString = Me.ConnectionString}
                 Me.m_TableName = oMaestra.GetHeaderTableName(Me.BookName)
                 If Not String.IsNullOrEmpty(Me.m_TableName) Then
-                    Dim result As Integer = CInt(SqlHelper.ExecuteScalar(String.Format("DELETE FROM [{0}] WHERE [Id] = '{1}'", Me.m_TableName, Id), Me.ConnectionString, 0))
+                    Dim result As Integer = CInt(SqlHelper.ExecuteScalar(String.Format("DELETE FROM [{0}] WHERE [{2}] = '{1}'", Me.m_TableName, Id, FieldName.Id), Me.ConnectionString, 0))
                     Return result
                 End If
             Catch ex As Exception
