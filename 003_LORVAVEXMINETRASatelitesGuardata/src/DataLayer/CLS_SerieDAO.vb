@@ -629,7 +629,6 @@ Public Class CLS_SerieDAO
         Try
             Dim sTemplateSql As New Text.StringBuilder("SELECT TOP 0 CAST('000' as Text) AS PF_COS_SERIES_IdTipoFacturas, CAST('0' as Text) AS PF_COS_SERIES_SERIE, CAST('0' as Text) AS PF_COS_SERIES_ApprovalNumber")
             sTemplateSql.AppendLine()
-            sTemplateSql.AppendLine("INSERT INTO @Template ([PF_COS_SERIES_IdTipoFacturas],[PF_COS_SERIES_SERIE],[PF_COS_SERIES_ApprovalNumber])")
             Dim rawSerieData As DataTable = SqlHelper.ExecuteDatatable(sTemplateSql.ToString, ConnectionString)
             Return rawSerieData
         Catch ex As Exception
