@@ -48,4 +48,15 @@ Public Class CLS_TipoComprobanteDAOTests
         Assert.Equal({"Pagos y Complementos CXC", "ReporteFacturas.rpt", ".rpt"}, {oPago.Descripcion, oPago.ReportName, oPago.ReportType})
         Assert.Equal("", oDao.GetTipoComprobanteByDescription("Pagos y Complementos CXP").ReportName)
     End Sub
+    <Fact>
+    Public Sub GetTipoComprobanteInATransaction_AndGetReciboNet_ReadTheirKind()
+        Dim oDao As New CLS_TipoComprobanteDAO
+        oDao.VerifyDefaultCFDTypes()
+        Dim iId As Integer = oDao.Insert(New CLS_TipoComprobanteInfo With {.Descripcion = "Recibos Netpool", .TipoCfd = TypeCFD.Egreso, .TipoOperacion = TipoOperacion.Traslado})
+        Assert.Equal(iId, oDao.GetReciboNetTipoComprobante().Id)
+        Using oTransaction As New LORVAVEX.PROCNASA.DataAccess.CLS_SqlCommandWithTransaction(oDao.ConnectionString)
+            Assert.Equal("Pagos y Complementos CXC", oDao.GetTipoComprobante(TipoOperacion.Pago, oTransaction).Descripcion)
+            Assert.Null(oDao.GetTipoComprobante(CType(9, TipoOperacion), oTransaction))
+        End Using
+    End Sub
 End Class

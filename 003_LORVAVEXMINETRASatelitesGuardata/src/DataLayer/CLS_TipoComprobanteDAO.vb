@@ -143,7 +143,7 @@ Namespace DataLayer
                 ' transaction. Only the SELECT runs through Transaction.
                 BookHeaderTable = New CLS_MAESTRA With {.ConnectionString = CONFIG.SystemConnectionString.ToString()}.GetHeaderTableName(m_BookNamePrefix)
                 Dim mQuery As String = String.Format("SELECT * FROM {0} WHERE N2110 = {1} order by ID ", BookHeaderTable, _IdOper)
-                GlobalTable = Transaction.ExecuteScalar(mQuery)
+                GlobalTable = Transaction.ExecuteDatable(mQuery)
 
                 If GlobalTable IsNot Nothing Then
                     If GlobalTable.Rows.Count > 0 Then
@@ -197,9 +197,9 @@ Namespace DataLayer
 
                 If GlobalTable IsNot Nothing Then
                     If GlobalTable.Rows.Count > 0 Then
-                        ' Matches on the DataTable column "Descripcion". When no row matches,
-                        ' indexing YearRows(0) throws, and the exception is rethrown below.
-                        Dim YearRows() As DataRow = GlobalTable.Select("Descripcion = 'Recibos Netpool'")
+                        ' When no row matches, indexing YearRows(0) throws, and the exception is
+                        ' rethrown below.
+                        Dim YearRows() As DataRow = GlobalTable.Select("VC001 = 'Recibos Netpool'")
                         _TipoComprobante = GetTipoComprobante(YearRows(0))
                     End If
                 End If
