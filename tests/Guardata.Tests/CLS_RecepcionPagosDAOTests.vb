@@ -49,4 +49,15 @@ Public Class CLS_RecepcionPagosDAOTests
         Assert.Equal("1020-002", oLeido.CuentaPago)
         Assert.Equal("NC-1", oLeido.NoDeControl)
     End Sub
+    <Fact>
+    Public Sub Insert_ComplementReadsBackByItsOperationWithItsPayments()
+        Dim oDao As New CLS_RecepcionPagosDAO
+        Dim iId As Integer = oDao.Insert(New CLS_ComplementosPagosInfo With {.Version = "1.0", .OperacionId = 91, .OperacionBookId = 5})
+        Dim iPago As Integer = oDao.Insert2(Pago(iId))
+
+        Dim oLeido As CLS_ComplementosPagosInfo = oDao.GetComplementoByOperationId(5, 91)
+        Assert.Equal({iId, 91, 5}, {oLeido.Id, oLeido.OperacionId, oLeido.OperacionBookId})
+        Assert.Equal(iPago, Assert.Single(oLeido.Pagos).Id)
+        Assert.Equal(0, oDao.GetComplementoByOperationId(6, 91).Id)
+    End Sub
 End Class

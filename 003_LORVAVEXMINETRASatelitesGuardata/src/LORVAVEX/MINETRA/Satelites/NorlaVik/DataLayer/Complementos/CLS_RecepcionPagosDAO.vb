@@ -711,7 +711,7 @@ Namespace Global.LORVAVEX.MINETRA.Satelites.NorlaVik.DataLayer.Complementos
 
                 If String.IsNullOrEmpty(tableName) = False Then
 
-                    Dim sql As String = String.Format("SELECT * FROM {0} WHERE OperacionId = '{1}' AND OperacionBookId = '{2}'", tableName, OperationId, OperationBookId)
+                    Dim sql As String = String.Format("SELECT * FROM {0} WHERE IDENC = '{1}' AND OperacionBookId = '{2}'", tableName, OperationId, OperationBookId)
                     Dim dt As DataTable
 
                     dt = ExecuteDatatable(sql, Nothing, Nothing)
