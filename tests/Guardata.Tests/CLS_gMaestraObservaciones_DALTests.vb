@@ -41,14 +41,16 @@ Public Class CLS_gMaestraObservaciones_DALTests
     End Sub
 
     <Fact>
-    Public Sub ComprobanteTienePago_PaidOrPartlyPaidIgnoringCaseAndSpaces_OtherwiseFalse_BlankUUIDFails()
+    Public Sub ComprobanteTienePago_PaidOrPartlyPaidIgnoringCaseAndSpaces_OtherwiseFalse_NoStatusIsFalse_BlankUUIDFails()
         For Each sRow As String() In {({"P-1", " pagado "}), ({"P-2", "Pagado Parcialmente"}), ({"P-3", "Pendiente"})}
             oDb.Execute("INSERT INTO gMaestraObservaciones (UUID, Estatus) VALUES (@U, @E)", New SqlParameter("@U", sRow(0)), New SqlParameter("@E", sRow(1)))
         Next
         Dim oDal As New CLS_gMaestraObservaciones_DAL
+        oDal.Insert(New CLS_gMaestraObservaciones_Info With {.UUID = "P-4", .Observaciones1 = "sin estatus"}, Nothing)
         Assert.True(oDal.ComprobanteTienePago("P-1"))
         Assert.True(oDal.ComprobanteTienePago("P-2"))
         Assert.False(oDal.ComprobanteTienePago("P-3"))
+        Assert.False(oDal.ComprobanteTienePago("P-4"))
         Assert.False(oDal.ComprobanteTienePago("P-9"))
         Assert.Throws(Of Exception)(Function() oDal.ComprobanteTienePago(" "))
     End Sub

@@ -259,8 +259,8 @@ Namespace DataLayer
                     Return False
                 End If
 
-                ' A Nothing scalar becomes a Nothing string and ends in False.
-                Dim StatusGasto As String = CType(SqlHelper.ExecuteScalar(String.Format("Select Estatus from {0} Where UUID = '{1}'", HeaderTable, UUID.Replace("'", "''")), Me.ConnectionString), String)
+                ' No row, or a NULL Estatus, gives an empty string and ends in False.
+                Dim StatusGasto As String = Convert.ToString(SqlHelper.ExecuteScalar(String.Format("Select Estatus from {0} Where UUID = '{1}'", HeaderTable, UUID.Replace("'", "''")), Me.ConnectionString))
 
                 If Not String.IsNullOrWhiteSpace(StatusGasto) Then
 
