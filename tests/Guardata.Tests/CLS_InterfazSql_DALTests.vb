@@ -38,4 +38,16 @@ Public Class CLS_InterfazSql_DALTests
         Assert.Equal({"UUID", "Total", "Estatus"}, oDal.GetTableColumns("ExtColumnas"))
         Assert.Null(oDal.GetTableColumns("NoExiste"))
     End Sub
+    <Fact>
+    Public Sub UpdateStatuImport_AsTheBusinessLayerHandsIt_StoresThePlainStatus_WhichDeleteProcessedFinds()
+        oDb.Execute("CREATE TABLE ExtEstatus (UUID NVARCHAR(60) NULL, Estatus NVARCHAR(30) NULL)")
+        oDb.Execute("INSERT INTO ExtEstatus (UUID, Estatus) VALUES ('U-1', ''); INSERT INTO ExtEstatus (UUID, Estatus) VALUES ('U-2', ''); INSERT INTO ExtEstatus (UUID, Estatus) VALUES ('U-3', '')")
+        IO.Directory.CreateDirectory("C:") ' the update logs its SQL to C:\, under Mono a folder "C:" of the working directory
+        Dim oBal As New LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer.CLS_InterfazSql_BAL
+        oBal.UpdateStatuImport("ExtEstatus", New List(Of String) From {"'U-1'", "'U-2'"}, "Estatus", "UUID", "'OK'")
+        oBal.UpdateStatuImport("ExtEstatus", New List(Of String) From {"'U-3'"}, "Estatus", "UUID", "'MAL'")
+        Assert.Equal("ERROR VALIDA CFD", oDb.Execute("SELECT Estatus FROM ExtEstatus WHERE UUID = 'U-3'"))
+        Assert.Equal(2, New CLS_InterfazSql_DAL().DeleteProcessed("ExtEstatus", "Estatus"))
+        IO.Directory.Delete("C:", True)
+    End Sub
 End Class

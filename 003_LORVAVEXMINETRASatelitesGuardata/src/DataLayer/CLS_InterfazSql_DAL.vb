@@ -237,7 +237,7 @@ Public Class CLS_InterfazSql_DAL
             End If
             If Not String.IsNullOrEmpty(List) AndAlso Not String.IsNullOrEmpty(TableName) Then
                 updateStatement = New StringBuilder()
-                updateStatement.AppendFormat("Update {0} set {4}='{1}' where {2} in ({3}) and {4}<>'{1}'", TableName, Replace(ValueUpdate, "'", "''"), ColumnKey, List, ColumnUpdate)
+                updateStatement.AppendFormat("Update {0} set {4}={1} where {2} in ({3}) and {4}<>{1}", TableName, ValueUpdate, ColumnKey, List, ColumnUpdate)
                 dNow = DateTime.Now
                 CLS_FileAccess.WriteTextFile(String.Format("C:\CFDILOG01__{0}.LOG", dNow.ToString("yyyyMMdd")), updateStatement.ToString())
                 Return SqlHelper.ExecuteScalar(updateStatement.ToString, _ConnectionString)
