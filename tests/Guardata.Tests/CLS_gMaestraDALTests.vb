@@ -73,6 +73,7 @@ Public Class CLS_gMaestraDALTests
         Assert.Equal(New Date(2023, 7, 1), oRead.FechaGeneracionPoliza)
         Assert.Equal(116.0, oRead.Total)
     End Sub
+
     <Fact>
     Public Sub InsertWithoutFieldNames_WritesTheYear_MisatixListsTheMonthsClientsByFolio()
         Dim oDal As New CLS_gMaestraDAL
@@ -93,6 +94,7 @@ Public Class CLS_gMaestraDALTests
         Assert.Equal({"11", "12", "13"}, lMes.Select(Function(i) i.Folio).ToArray)
         Assert.Empty(oDal.GetEntityObjectsbyMesAño_MISATIX("Abril", 2030, False, oDal.FieldName))
     End Sub
+
     <Fact>
     Public Sub UpdateVersionAud_Suc_StoresADottedVersion()
         Dim oDal As New CLS_gMaestraDAL
