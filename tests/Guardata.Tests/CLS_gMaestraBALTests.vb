@@ -81,4 +81,16 @@ Public Class CLS_gMaestraBALTests
         Assert.False(oRead.ActualizarPorChk)
         Assert.Equal(1, CInt(oDb.Execute("SELECT COUNT(*) FROM eBook_ReportQuestions WHERE ReportId = " & iId)))
     End Sub
+
+    <Fact>
+    Public Sub GetMaestraOutputFileName_FillsTheFormatFromTheRowAndItsTemplate_VersionIsReadAndWritten()
+        Dim oBal As New CLS_gMaestraBAL
+        Dim iPlantilla As Integer = CInt(oDb.Execute("INSERT INTO tGEN_PLANTILLAS (PrimerCuentaMayor) VALUES (N'4100'); SELECT CAST(SCOPE_IDENTITY() AS INT)"))
+        Dim iId As Integer = CInt(oDb.Execute("INSERT INTO gMaestra (uuid, Serie, Folio, PlantillaId) VALUES (N'C3C3', N'A', N'105', @P); SELECT CAST(SCOPE_IDENTITY() AS INT)", New SqlClient.SqlParameter("@P", iPlantilla)))
+        Assert.Equal("A-105-4100", oBal.GetMaestraOutputFileName(New CLS_gMaestraInfo With {.ID = iId, .uuid = "C3C3"}, "<<SERIE>>-<<FOLIO>>-<<PRIMERCUENTAMAYOR>>"))
+
+        Assert.Equal("", oBal.getVersionAud_Sucursal())
+        oBal.UpdateVersionAud_Suc("7")
+        Assert.Equal("7", oBal.getVersionAud_Sucursal())
+    End Sub
 End Class

@@ -54,7 +54,8 @@ CREATE TABLE gMaestra (
     FechaUltSAT DATETIME NULL,
     FechaCambioEstatus DATETIME NULL,
     IdgEnvioCorreos INT NULL,
-    numOrden NVARCHAR(50) NULL
+    numOrden NVARCHAR(50) NULL,
+    PlantillaId INT NULL
 )
 GO
 CREATE TABLE gComprobanteENC (
@@ -519,4 +520,25 @@ CREATE TABLE gComCon (
 )
 GO
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gComCon', N'gComCon', N'Id')
+GO
+-- Claves de configuración del sistema (CLS_gMaestraDAL: GuardataUseSerie, GuardataUseSucursal, AplicaConversion_*), activas con Active = 1.
+CREATE TABLE CONFIGS (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    SystemKey NVARCHAR(100) NOT NULL,
+    Value NVARCHAR(100) NULL,
+    Active BIT NOT NULL DEFAULT 1
+)
+GO
+-- Plantillas contables de la maestra (gMaestra.PlantillaId): su primera cuenta de mayor (CLS_gMaestraDAL.GetDtMaestraById).
+CREATE TABLE tGEN_PLANTILLAS (
+    ID INT IDENTITY(1,1) PRIMARY KEY,
+    PrimerCuentaMayor NVARCHAR(100) NULL
+)
+GO
+-- Versión de la estructura de Guardata instalada (CLS_gMaestraDAL.getVersionAud_Sucursal lee el primer renglón; UpdateVersionAud_Suc la escribe).
+CREATE TABLE tGEN_AUDITOR_CONT (
+    [Version] NVARCHAR(50) NULL
+)
+GO
+INSERT INTO tGEN_AUDITOR_CONT ([Version]) VALUES (NULL)
 GO
