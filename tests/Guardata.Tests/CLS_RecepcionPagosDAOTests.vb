@@ -5,7 +5,10 @@ Imports LORVAVEX.MINETRA.Satelites.NorlaVik.DataLayer.Complementos
 Public Class CLS_RecepcionPagosDAOTests
     Implements IClassFixture(Of SqlServerFixture)
 
+    Private ReadOnly oDb As SqlServerFixture
+
     Public Sub New(ByVal Db As SqlServerFixture)
+        oDb = Db
     End Sub
 
     Private Shared Function Pago(ByVal Complemento As Integer) As CLS_Pago
@@ -48,5 +51,14 @@ Public Class CLS_RecepcionPagosDAOTests
         Assert.Equal("500.00", oLeido.Monto)
         Assert.Equal("1020-002", oLeido.CuentaPago)
         Assert.Equal("NC-1", oLeido.NoDeControl)
+    End Sub
+
+    <Fact>
+    Public Sub GetCFDXMLByPagos_ReadsTheStampedXmlOfThePaymentDocument()
+        oDb.Execute("INSERT INTO CPENC (Num_Doc, Comprobante, IDENC) VALUES (N'NC-91', N'1', 91)")
+        oDb.Execute("INSERT INTO CFDXML_FACT (IDENC, UUID, cfdi_xml) VALUES (91, N'44444444-DDDD-4000-8000-000000000001', N'<cfdi:Comprobante/>')")
+        Dim oBal As New LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer.Complementos.CLS_RecepcionPagosBAL
+        Assert.Equal("<cfdi:Comprobante/>", oBal.GetCFDXMLByPagos("NC-91", "44444444-DDDD-4000-8000-000000000001")("cfdi_xml"))
+        Assert.Null(oBal.GetCFDXMLByPagos("NC-92", "44444444-DDDD-4000-8000-000000000001"))
     End Sub
 End Class
