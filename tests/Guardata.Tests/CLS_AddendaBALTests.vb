@@ -1,8 +1,15 @@
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
 
-''' <summary>CLS_AddendaBAL taking the addenda out of a voucher's XML.</summary>
+''' <summary>CLS_AddendaBAL taking the addenda out of a voucher's XML, and the client RFC help of its book's field.</summary>
 Public Class CLS_AddendaBALTests
+    Implements IClassFixture(Of SqlServerFixture)
+
+    Private ReadOnly oDb As SqlServerFixture
+
+    Public Sub New(ByVal Db As SqlServerFixture)
+        oDb = Db
+    End Sub
 
     Private Const Cfdi As String = "<?xml version=""1.0""?><cfdi:Comprobante xmlns:cfdi=""http://www.sat.gob.mx/cfd/3"" Total=""116.00"">" &
         "<cfdi:Emisor Rfc=""AAA010101AAA"" /><cfdi:Addenda><Pedido Numero=""77"" /></cfdi:Addenda></cfdi:Comprobante>"
@@ -34,4 +41,15 @@ Public Class CLS_AddendaBALTests
         Assert.Contains("El nodo raíz del XML no tiene nodos hijos.", ex.Message)
     End Sub
 
+    <Fact>
+    Public Sub VerifyClientHelpInFieldAddenda_GivesTheBooksClientRfcFieldTheClientsRfcHelp()
+        oDb.Execute("INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'egR_CLIENTES', N'Receptor', N'Id')")
+        Dim iTemplate As Integer = CInt(oDb.Execute("INSERT INTO eBook_Templates (Description) VALUES (N'eFact_Addendas'); SELECT CAST(SCOPE_IDENTITY() AS INT)"))
+        oDb.Execute("INSERT INTO eBook_TemplateFields (TemplateId, FieldName, SectionType) VALUES (@T, N'ClienteRfc', N'E')", New SqlClient.SqlParameter("@T", iTemplate))
+        oDb.Execute("UPDATE eBooks SET TemplateId = @T WHERE Name = N'eFact_Addendas'", New SqlClient.SqlParameter("@T", iTemplate))
+
+        Call New CLS_AddendaBAL().VerifyClientHelpInFieldAddenda()
+
+        Assert.Equal(CInt(oDb.Execute("SELECT Id FROM TAB_EST WHERE TableName = N'Receptor'")), CInt(oDb.Execute("SELECT HelpId FROM eBook_TemplateFields WHERE FieldName = N'ClienteRfc'")))
+    End Sub
 End Class
