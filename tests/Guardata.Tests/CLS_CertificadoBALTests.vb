@@ -46,6 +46,12 @@ Public Class CLS_CertificadoBALTests
         Assert.StartsWith("La consulta de vigencia", oBal.CertificateIsValidForSATEx("CCC010101CCC", "00001000000500000001", New Date(2025, 6, 1)))
     End Sub
 
+    <Fact>
+    Public Sub GetCertificateBookStructure_TemplateCarriesTheBooksTemplateVersion()
+        LORVAVEX.PROCNASA.GLOBAL.gUsuario = New LORVAVEX.PROCNASA.BusinessLayer.CLS_USUARIO With {.Login = "ana"}
+        Assert.Equal("4.0.8.3", New CLS_CertificadoBAL().GetCertificateBookStructure("Guardata").Template.Version)
+    End Sub
+
     ''' <summary>A self-signed X.509 v1 certificate (DER) with the RFC in its subject (OID 2.5.4.45), as the SAT's CSDs carry it.</summary>
     Private Shared Function CreateCer(ByVal Rfc As String, ByVal Serial As Byte(), ByVal Desde As Date, ByVal Hasta As Date) As Byte()
         Using oKey As New RSACryptoServiceProvider(1024)
