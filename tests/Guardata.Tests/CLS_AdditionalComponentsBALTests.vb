@@ -46,4 +46,19 @@ Public Class CLS_AdditionalComponentsBALTests
         Assert.Equal(oSubset.Id, New CLS_AdditionalComponentsBAL.eClient().GetOrCreateDefaultSubset().Id)
         Assert.Equal(1L, CLng(oDb.Execute("SELECT COUNT(*) FROM eBook_Subsets")))
     End Sub
+
+    <Fact>
+    Public Sub Cfdi33_FillsTheClientBookAndTheWorkersDataset()
+        Dim sXml As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString & ".xml")
+        File.WriteAllText(sXml, "<?xml version=""1.0"" encoding=""UTF-8""?><cfdi:Comprobante xmlns:cfdi=""http://www.sat.gob.mx/cfd/3"" Version=""3.3"">" &
+                          "<cfdi:Emisor Rfc=""EMI010101AAA"" Nombre=""Emisora""/><cfdi:Receptor Rfc=""TRA030303CCC"" Nombre=""Trabajadora Tres"" UsoCFDI=""P01""/></cfdi:Comprobante>")
+
+        Call New CLS_AdditionalComponentsBAL().FillAdditionalBooks("Clientes", sXml, New List(Of Boolean) From {True, False, False, False})
+        Assert.Equal("Trabajadora Tres", CStr(oDb.Execute("SELECT [Organización] FROM Receptor WHERE RFC = N'TRA030303CCC'")))
+        oDb.Execute("DELETE FROM Receptor")
+
+        Dim oRow As DataRow = New CLS_AdditionalComponentsBAL.eTrabajador().GetTrabajadorFromXML(sXml).HeaderTable.Rows(0)
+        Assert.Equal({"TRA030303CCC", "Trabajadora Tres"}, {CStr(oRow("RFC")), CStr(oRow("RAZON_SOCIAL"))})
+        File.Delete(sXml)
+    End Sub
 End Class

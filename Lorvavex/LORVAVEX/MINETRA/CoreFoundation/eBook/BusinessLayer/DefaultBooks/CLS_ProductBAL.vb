@@ -7,9 +7,9 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.DefaultBooks
     Public Class CLS_ProductBAL
         Public Property ConnectionString As String = LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString
 
-        ''' <summary>Espacio de nombres XML de los CFDI 3.2 y 3.3 (el del SAT, cfdv3_2/cfdv3_3.Comprobante).</summary>
-        Public Const CFD_3_2_Namespace As String = "http://www.sat.gob.mx/cfd/3"
-        Public Const CFD_3_3_Namespace As String = "http://www.sat.gob.mx/cfd/3"
+        ''' <summary>Marca que distingue en el texto un CFDI 3.2 de un 3.3 (ambos usan el espacio de nombres http://www.sat.gob.mx/cfd/3): su atributo de versión, como cfdv3_2/cfdv3_3.Comprobante.VersionCfd.</summary>
+        Public Const CFD_3_2_Namespace As String = "version=""3.2"""
+        Public Const CFD_3_3_Namespace As String = "Version=""3.3"""
         Public Const IDENTIFICACION_COL As String = ""
         Public Const UNIDAD_COL As String = ""
         Public Const DESCRIPCION_COL As String = ""
