@@ -1,8 +1,11 @@
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.DefaultBooks
+Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.DataLayer
+Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
+Imports LORVAVEX.PROCNASA.DataAccess
 
-''' <summary>CLS_ComprobanteBAL's operation look-up and XML check, and the book classes it uses (CLS_Book_Document, CLS_CompaniaBAL, CLS_Book.GetBook by Id).</summary>
+''' <summary>CLS_ComprobanteBAL's operation look-up, XML check and invoice look-ups in the monthly books (with CLS_ComprobanteDAO's writing of them), and the book classes it uses (CLS_Book_Document, CLS_CompaniaBAL, CLS_Book.GetBook by Id).</summary>
 Public Class CLS_ComprobanteBALTests
     Implements IClassFixture(Of SqlServerFixture)
 
@@ -66,5 +69,44 @@ Public Class CLS_ComprobanteBALTests
         Assert.Equal("", sMensaje)
         Assert.False(New CLS_ComprobanteBAL().IsCFDXmlValid(sXsd, "<a n=""x""/>", sMensaje))
         Assert.NotEqual("", sMensaje)
+    End Sub
+
+    Private Sub Libro(ByVal Nombre As String, ByVal Columnas As IEnumerable(Of String))
+        oDb.Execute(String.Format("CREATE TABLE {0} (Id INT IDENTITY(1,1) PRIMARY KEY, {1})", Nombre, String.Join(", ", Columnas.Select(Function(c) "[" & c & "] NVARCHAR(MAX) NULL"))))
+        oDb.Execute("INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (@N, @N, N'Id')", New SqlClient.SqlParameter("@N", Nombre))
+    End Sub
+
+    <Fact>
+    Public Sub ExisteComprobante_FindsTheInvoiceInItsMonthlyBookBySeriesFolioUuidOrIssuer()
+        Libro("eFact_Cfds_203108", {"IdComprobante", "Id_Ct", "Versión", "FolioApprovalNumber", "FolioApprovalYear", "Serie", "FolioNumber", "NumeroCertificado", "CadenaOriginalSat", "SelloDigital", "CFDXML",
+            "Expedición", "FechaCreacion", "Modalidad", "CBId", "Id_CB", "CId", "Envio", "EMail", "Cancelado", "CanceladoEl", "isCancelledSAT", "CanceladoTimestamp", "isProgramado", "isPaid", "PaidOn",
+            "NumeroControl", "ReceptorRfc", "IMP_Num", "SubTotal", "IVA", "IvaRET", "IsrRET", "MTotal", "UUID", "TimbreFechaTimbrado", "Id_Emp", "RazonSocialRFC", "EMP_Num", "Moneda", "Paridad",
+            "Departamento", "isInGuardata", "isValid", "isCancelledInGuardata", "PDFFile", "DN2", "AcuseCancelado", "PSECFDI", "TotalEnLetras", "CertificadoSAT", "TimbreDigital", "EstadoPagado",
+            "EstatusCancelacion", "PSECFDICAN", "FolioCancelacion", "Cliente", "AgrupacionId", "fldSerie", "udsFolio", "udsUUID"})
+        oDb.Execute("INSERT INTO eFact_Cfds_203108 (IdComprobante, FolioApprovalNumber, FolioApprovalYear, [Expedición], FechaCreacion, Modalidad, CBId, CId, Cancelado, SubTotal, IVA, MTotal, " &
+                    "UUID, udsUUID, fldSerie, udsFolio, RazonSocialRFC) VALUES (N'8', N'0', N'0', N'2031-08-15', N'2031-08-15', N'1', N'1', N'1', N'0', N'100', N'16', N'116', " &
+                    "N'E8E8', N'E8E8', N'A', N'105', N'EMI010101AAA')")
+        Dim oBal As New CLS_ComprobanteBAL
+        Dim Factura = Function(Version As String, UUID As String, RFC As String) New CLS_ComprobanteInfo With {
+            .Version = Version, .FolioSeries = "A", .FolioNumber = "105", .UUID = UUID, .EmisorRFC = RFC, .InvoiceDate = New Date(2031, 8, 20)}
+
+        Dim oInfo As CLS_ComprobanteInfo = Factura("3.3", "E8E8", "")
+        Assert.True(oBal.ExisteComprobante(oInfo))
+        Assert.Equal(8, oInfo.Id)
+        Assert.True(oBal.ExisteComprobante(Factura("4.0", "E8E8", "")))
+        Assert.False(oBal.ExisteComprobante(Factura("4.0", "F9F9", "")))
+        Assert.True(oBal.ExisteComprobante(Factura("3.2", "", "EMI010101AAA"), "eFact_Cfds_203108"))
+        Assert.False(oBal.ExisteComprobante(Factura("3.2", "", "OTR010101AAA"), "eFact_Cfds_203108"))
+    End Sub
+
+    <Fact>
+    Public Sub DaoInsertThenUpdate_WriteTheSameMonthlyBook()
+        Libro("eFact_Cfds_203107", GetType(CLS_ComprobanteDAO).GetFields().Where(Function(f) f.Name.StartsWith("C_FIELD_VALUE_")).Select(Function(f) CStr(f.GetValue(Nothing))))
+        Dim oDao As New CLS_ComprobanteDAO
+        Dim oInfo As New CLS_ComprobanteInfo With {.CFDXML = "<cfdi:Comprobante/>", .FolioSeries = "A", .FolioNumber = "106", .InvoiceDate = New Date(2031, 7, 15), .Total = 116}
+        oInfo.Id = oDao.Insert(oInfo, CType(Nothing, CLS_SqlCommandWithTransaction))
+        oInfo.Total = 232
+        Assert.Equal(oInfo.Id, oDao.Update(oInfo, CType(Nothing, CLS_SqlCommandWithTransaction)))
+        Assert.Equal(232D, CDec(oDb.Execute("SELECT Total FROM eFact_Cfds_203107 WHERE Id = @Id", New SqlClient.SqlParameter("@Id", oInfo.Id))))
     End Sub
 End Class

@@ -7,8 +7,8 @@ Namespace DataLayer
     ''' llamadas no muestran no están en el repositorio y quedan vacíos (el README los lista).
     ''' </summary>
     Partial Public Class CLS_ComprobanteDAO
-        ''' <summary>Prefijo de los libros de comprobantes por periodo (prefijo + año + mes).</summary>
-        Public Const C_DOCUMENT_NAME_COMPROBANTE As String = TABLE_PREFIX
+        ''' <summary>Prefijo de los libros de comprobantes por periodo (prefijo + año + mes), los que escribe Insert.</summary>
+        Public Const C_DOCUMENT_NAME_COMPROBANTE As String = m_BookNamePrefix & "_"
 
         ''' <summary>Columnas del libro de comprobantes (las mismas que escribe Insert).</summary>
         Public Const C_FIELD_VALUE_CERTIFICATE_SERIAL_NUMBER As String = "CertificateSerialNumber"
