@@ -1,17 +1,20 @@
 // Stands in for DevExpress.XtraSplashScreen.SplashScreenManager (DevExpress WinForms): only the members the Guardata Core
-// calls. The wait form is a plain Windows Forms form of the type the caller names, shown without blocking; its
-// description is the form's caption.
+// and AuditaNET call. The wait form is a plain Windows Forms form of the type the caller names, shown without blocking;
+// its caption and description make the form's title.
 using System;
 using System.Windows.Forms;
 
 namespace DevExpress.XtraSplashScreen
 {
-    public class SplashScreenManager
+    public class SplashScreenManager : IDisposable
     {
         private readonly Type formType;
         private Form form;
+        private string caption = "";
 
         private SplashScreenManager(Type formType) { this.formType = formType; }
+
+        public SplashScreenManager(Form parentForm, Type splashFormType, bool useFadeIn, bool useFadeOut) : this(splashFormType) { }
 
         /// <summary>The manager of the last ShowForm call; null before it.</summary>
         public static SplashScreenManager Default { get; private set; }
@@ -33,10 +36,18 @@ namespace DevExpress.XtraSplashScreen
             form.Show();
         }
 
+        public void SetWaitFormCaption(string caption)
+        {
+            this.caption = caption ?? "";
+            if (IsSplashFormVisible) form.Text = this.caption;
+        }
+
         public void SetWaitFormDescription(string description)
         {
-            if (IsSplashFormVisible) form.Text = description;
+            if (IsSplashFormVisible) form.Text = caption == "" ? description : caption + " " + description;
         }
+
+        public void Dispose() { CloseWaitForm(); }
 
         public void CloseWaitForm()
         {

@@ -6,8 +6,6 @@ using System.Windows.Forms;
 
 using AuditaNET.Properties;
 
-using DevExpress.XtraPrinting;
-using DevExpress.XtraPrintingLinks;
 
 using LORVAVEX.MINETRA.CoreFoundation.Chk_Net.BusinessLayer;
 using LORVAVEX.MINETRA.CoreFoundation.CHK_NET.EntityObjects;
@@ -15,16 +13,13 @@ using LORVAVEX.MINETRA.CoreFoundation.MinetraLicenseService;
 using LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.DefaultBooks;
 using LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects;
 using LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.DefaultBooks;
-using LORVAVEX.MINETRA.CoreFoundation.eBookGlobal;
 using LORVAVEX.MINETRA.CoreFoundation.Estuder;
 using LORVAVEX.MINETRA.CoreFoundation.Estuder.BusinessLayer;
 using LORVAVEX.MINETRA.WinForms;
-using LORVAVEX.EVRERA.DataAccess;
-using LORVAVEX.EVRERA.GLOBAL;
-using LORVAVEX.EVRERA.General;
+using LORVAVEX.PROCNASA.DataAccess;
+using static LORVAVEX.PROCNASA.GLOBAL;
 
 using ClosedXML.Excel;
-using DevExpress.Data;
 using System.Globalization;
 using System.IO;
 using System.Windows.Forms.VisualStyles;
@@ -442,8 +437,8 @@ namespace AuditaNET.Forms.Utilerias
                     using (var service = new LORVAVEX.MINETRA.CoreFoundation.MinetraLicenseService.Service())
                     {
                         service.AuthSoapHdValue = new LORVAVEX.MINETRA.CoreFoundation.MinetraLicenseService.AuthSoapHd();
-                        service.AuthSoapHdValue.UserName = LORVAVEX.EVRERA.BusinessLayer.CLS_Encryption.Encrypt(LORVAVEX.EVRERA.BusinessLayer.CLS_Encryption.AES256_Decrypt("ENCRYPTED_SERVICE_USERNAME_PLACEHOLDER"));
-                        service.AuthSoapHdValue.Password = LORVAVEX.EVRERA.BusinessLayer.CLS_Encryption.Encrypt(LORVAVEX.EVRERA.BusinessLayer.CLS_Encryption.AES256_Decrypt("ENCRYPTED_SERVICE_PASSWORD_PLACEHOLDER"));
+                        service.AuthSoapHdValue.UserName = LORVAVEX.PROCNASA.BusinessLayer.CLS_Encryption.Encrypt(LORVAVEX.PROCNASA.BusinessLayer.CLS_Encryption.AES256_Decrypt("ENCRYPTED_SERVICE_USERNAME_PLACEHOLDER"));
+                        service.AuthSoapHdValue.Password = LORVAVEX.PROCNASA.BusinessLayer.CLS_Encryption.Encrypt(LORVAVEX.PROCNASA.BusinessLayer.CLS_Encryption.AES256_Decrypt("ENCRYPTED_SERVICE_PASSWORD_PLACEHOLDER"));
 
                         LORVAVEX.MINETRA.CoreFoundation.MinetraLicenseService.CLS_ProjectInfo relationProject = service.GetProject(Convert.ToInt32(ProjectId));
 

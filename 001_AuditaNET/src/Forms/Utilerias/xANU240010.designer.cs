@@ -7,19 +7,12 @@ using System.Windows.Forms;
 
 using AuditaNET.Properties;
 
-using DevExpress.XtraPrinting;
-using DevExpress.XtraPrintingLinks;
 
 using LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.DefaultBooks;
-using LORVAVEX.MINETRA.CoreFoundation.eBookGlobal;
 using LORVAVEX.MINETRA.CoreFoundation.Estuder;
 using LORVAVEX.MINETRA.WinForms;
-using LORVAVEX.EVRERA.DataAccess;
-using LORVAVEX.EVRERA.GLOBAL;
-using LORVAVEX.EVRERA.General;
 
 using ClosedXML.Excel;
-using DevExpress.Data;
 using System.Windows.Forms.VisualStyles;
 using System.Security.Principal;
 using System.Security.Policy;

@@ -21,6 +21,12 @@ Namespace LORVAVEX.PROCNASA.BusinessLayer
         Public Property CONN_STRING_BOOK As String
         Public Property CONN_STRING_LICENSE As String
         Public Property CLAVE_SISTEMA As String
+        ''' <summary>Proyecto en curso (Id y nombre) y su licencia; los fija el programa al elegir un proyecto.</summary>
+        Public Property ProjectCode As String = ""
+        Public Property ProjectName As String = ""
+        Public Property LicenseCode As String = ""
+        Public Property LicenseObjectId As String = ""
+        Public Property LicenseSerial As String = ""
 
         Public Sub New(ByVal SystemName As String)
             Me.SystemName = SystemName

@@ -35,5 +35,10 @@ Namespace LORVAVEX.PROCNASA.BusinessLayer
             End Using
         End Function
 
+        ' The key is 256 bits long (AES-256), so the AES-256 text of the configuration files is read as Decrypt reads it.
+        Public Shared Function AES256_Decrypt(ByVal Text As String) As String
+            Return Decrypt(Text)
+        End Function
+
     End Class
 End Namespace

@@ -4,9 +4,9 @@ Imports LORVAVEX.PROCNASA.BusinessLayer
 Imports LORVAVEX.PROCNASA.DataAccess
 
 Namespace LORVAVEX.MINETRA.CoreFoundation.Chk_Net.BusinessLayer
-    ''' <summary>Proyectos guardados en esta máquina (projects.xml junto al programa) y sus cadenas de conexión.</summary>
+    ''' <summary>Proyectos guardados en esta máquina (Projects.sys junto al programa: la lista de CLS_ProjectInfo en XML) y sus cadenas de conexión.</summary>
     Public Class CLS_Project
-        Public Const FileName As String = "projects.xml"
+        Public Const FileName As String = "Projects.sys"
 
         ''' <summary>Los proyectos guardados, o Nothing si no hay archivo.</summary>
         Public Function DeserializeProjects() As List(Of CLS_ProjectInfo)

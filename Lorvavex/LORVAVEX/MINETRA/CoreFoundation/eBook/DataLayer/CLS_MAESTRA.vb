@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
 Imports LORVAVEX.PROCNASA.DataAccess
 
-Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.DataLayer
+Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
     ''' <summary>Catálogo de libros (tabla eBooks). Un libro desconocido da nombres de tabla vacíos.</summary>
     Public Class CLS_MAESTRA
         Inherits CLS_BaseDataObject

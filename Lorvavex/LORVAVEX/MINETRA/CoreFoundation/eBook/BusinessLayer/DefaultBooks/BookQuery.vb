@@ -15,5 +15,15 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.DefaultBooks
             If Column2 IsNot Nothing Then sQuery &= String.Format(" AND [{0}] = @w", Column2) : lParameters.Add(New SqlParameter("@w", If(Value2, "")))
             Return If(Transaction Is Nothing, SqlHelper.ExecuteDatatable(sQuery, ConnectionString, lParameters.ToArray), Transaction.ExecuteDatable(sQuery, lParameters.ToArray))
         End Function
+
+        ''' <summary>Agrega al libro BookName un renglón con las propiedades de texto de Info, cada una en la columna de su nombre.</summary>
+        Friend Sub InsertRow(ByVal BookName As String, ByVal ConnectionString As String, ByVal Info As Object)
+            Dim TableName As String = New CLS_MAESTRA With {.ConnectionString = ConnectionString}.GetHeaderTableName(BookName)
+            If TableName = "" Then Throw New Exception(String.Format("El libro {0} no está en el catálogo", BookName))
+            Dim lProperties = Info.GetType.GetProperties.Where(Function(p) p.PropertyType Is GetType(String)).ToList
+            Dim sQuery As String = String.Format("INSERT INTO [{0}] ({1}) VALUES ({2})", TableName, String.Join(", ", lProperties.Select(Function(p) "[" & p.Name & "]")),
+                                                 String.Join(", ", lProperties.Select(Function(p, i) "@p" & i)))
+            SqlHelper.ExecuteNonQuery(sQuery, ConnectionString, lProperties.Select(Function(p, i) New SqlParameter("@p" & i, If(p.GetValue(Info), ""))).ToArray)
+        End Sub
     End Module
 End Namespace

@@ -1,7 +1,7 @@
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.DataLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
 
-Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.DefaultBooks
+Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer.DefaultBooks
     ''' <summary>Libro de clientes (egR_CLIENTES).</summary>
     Partial Public Class Client
         ''' <summary>Id de la ayuda (TAB_EST) de RFCs del libro de clientes; la crea si no existe. 0 si el libro no está en el catálogo.</summary>
