@@ -22,7 +22,7 @@ foreach (var s in scripts)
     foreach (var chunk in Regex.Split(File.ReadAllText(kv[1]), @"^\s*GO\s*$", RegexOptions.Multiline | RegexOptions.IgnoreCase))
         foreach (var st in TSql.Split(chunk))
         {
-            var q = TSql.Translate(st);
+            var q = TSql.Translate(st, kv[0]);
             if (q == null) continue;
             using var cmd = db.CreateCommand();
             cmd.CommandText = q;

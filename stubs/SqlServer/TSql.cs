@@ -18,15 +18,21 @@ static class TSql
         (@"\b0x([0-9A-F]*)\b", "X'$1'"),
         (@"\(\s*MAX\s*\)", ""),
         (@"(\[[^\]\['\r\n]*?)Ñ", "$1ñ"), // identifiers are case-insensitive in SQL Server, beyond ASCII too: [AÑO] is the column Año
+        (@"\bsys\.objects\b", "(SELECT rowid AS object_id, name COLLATE NOCASE AS name, CASE type WHEN 'table' THEN 'U' ELSE 'V' END AS type FROM sqlite_master WHERE type IN ('table','view') AND name NOT LIKE 'sqlite^_%' ESCAPE '^')"),
+        (@"\binformation_schema\.TABLES\b", "(SELECT name COLLATE NOCASE AS TABLE_NAME, 'dbo' AS TABLE_SCHEMA, CASE type WHEN 'table' THEN 'BASE TABLE' ELSE 'VIEW' END AS TABLE_TYPE FROM sqlite_master WHERE type IN ('table','view') AND name NOT LIKE 'sqlite^_%' ESCAPE '^')"),
+        (@"\binformation_schema\.VIEWS\b", "(SELECT name COLLATE NOCASE AS TABLE_NAME, 'dbo' AS TABLE_SCHEMA FROM sqlite_master WHERE type = 'view')"),
+        (@"\binformation_schema\.ROUTINES\b", "(SELECT '' AS ROUTINE_NAME, '' AS ROUTINE_TYPE WHERE 0)"), // SQLite keeps no procedures or functions
         (@"\binformation_schema\.Columns\b", "(SELECT m.name AS TABLE_NAME, c.name AS COLUMN_NAME FROM sqlite_master m JOIN pragma_table_info(m.name) c WHERE m.type = 'table')"),
         (@"\bSCOPE_IDENTITY\s*\(\s*\)|@@IDENTITY", "last_insert_rowid()"),
         (@"@@ROWCOUNT\b", "changes()"),
-        (@"\b(BIG)?INT\s+(NOT\s+NULL\s+)?IDENTITY\s*(\(\s*\d+\s*,\s*\d+\s*\))?\s*(NOT\s+NULL\s+)?PRIMARY\s+KEY(\s+CLUSTERED)?", "INTEGER PRIMARY KEY AUTOINCREMENT"),
+        (@"\b(BIG)?INT\s+(NOT\s+NULL\s+)?IDENTITY\s*(\(\s*\d+\s*,\s*\d+\s*\))?\s*(NOT\s+NULL\s*)?(PRIMARY\s+KEY(\s+CLUSTERED)?)?", "INTEGER PRIMARY KEY AUTOINCREMENT"),
+        (@"(?<=^CREATE\s+TABLE\b.*),(?=\s*\)\s*$)", ""), // SQL Server takes a comma after the last column
     };
 
-    // function -> template over its (balanced) argument
+    // function -> template over its (balanced) arguments; an argument left out is NULL
     static readonly (string, string)[] Functions =
     {
+        ("OBJECT_ID", "(SELECT rowid FROM sqlite_master WHERE name = trim({0}, '[]') COLLATE NOCASE AND type IN ('table','view') AND ({1} IS NULL OR upper({1}) = CASE type WHEN 'table' THEN 'U' ELSE 'V' END))"),
         ("YEAR", "CAST(strftime('%Y',{0}) AS INTEGER)"),
         ("MONTH", "CAST(strftime('%m',{0}) AS INTEGER)"),
     };
@@ -34,13 +40,15 @@ static class TSql
     static readonly string[] Starts = { "SELECT", "INSERT", "UPDATE", "DELETE", "CREATE", "DROP", "ALTER", "DECLARE", "EXEC", "EXECUTE", "BEGIN", "COMMIT", "ROLLBACK", "SET", "TRUNCATE" };
 
     // Returns the SQLite text of one T-SQL statement, or null when SQLite has nothing to do for it.
-    public static string Translate(string s)
+    // db: the session's database, which a three-part name Db.[dbo].Table may name.
+    public static string Translate(string s, string db)
     {
         s = s.Trim();
         if (s.Length == 0 || Regex.IsMatch(s, @"^SET\s+[A-Z_]", I)) return null;
         if (Regex.IsMatch(s, @"^BEGIN\s+TRAN(SACTION)?\b", I)) return "BEGIN IMMEDIATE";
         if (Regex.IsMatch(s, @"^COMMIT\b", I)) return "COMMIT";
         if (Regex.IsMatch(s, @"^ROLLBACK\b", I)) return "ROLLBACK";
+        s = Regex.Replace(s, @"(?<![\w.\]])\[?(\w+)\]?\.(\[dbo\]|dbo)?\.(?=[\[\w])", m => m.Groups[1].Value.Equals(db, StringComparison.OrdinalIgnoreCase) ? "" : m.Value, I);
         foreach (var (p, r) in Rules) s = Regex.Replace(s, p, r, I);
         foreach (var (f, t) in Functions)
         {
@@ -49,12 +57,49 @@ static class TSql
             {
                 int a = m.Index + m.Length, e = a, depth = 1;
                 for (; e < s.Length && depth > 0; e++) depth += s[e] == '(' ? 1 : s[e] == ')' ? -1 : 0;
-                s = s[..m.Index] + string.Format(t, s[a..(e - 1)]) + s[e..];
+                s = s[..m.Index] + string.Format(t, [.. Args(s[a..(e - 1)]), "NULL", "NULL"]) + s[e..];
             }
         }
         var top = Regex.Match(s, @"^(SELECT\s+(DISTINCT\s+)?)TOP\s*\(?\s*(\d+|@\w+)\s*\)?", I);
         if (top.Success) s = top.Groups[1].Value + s[top.Length..] + " LIMIT " + top.Groups[3].Value;
         return s;
+    }
+
+    // Splits a function's arguments at the commas outside parentheses and quotes.
+    static List<string> Args(string s)
+    {
+        var list = new List<string>();
+        int depth = 0, from = 0;
+        bool quoted = false;
+        for (int i = 0; i < s.Length; i++)
+        {
+            if (s[i] == '\'') quoted = !quoted;
+            else if (!quoted && s[i] is '(' or ')') depth += s[i] == '(' ? 1 : -1;
+            else if (!quoted && depth == 0 && s[i] == ',') { list.Add(s[from..i]); from = i + 1; }
+        }
+        list.Add(s[from..]);
+        return list;
+    }
+
+    // IF condition statement, or IF condition BEGIN statements END: the condition as a SELECT of 1 or 0, and the statements.
+    public static (string Test, string Body)? If(string s, string db)
+    {
+        var m = Regex.Match(s, @"^IF\b", I);
+        if (!m.Success) return null;
+        int depth = 0;
+        bool quoted = false;
+        for (int i = m.Length; i < s.Length; i++)
+        {
+            if (s[i] == '\'') quoted = !quoted;
+            else if (!quoted && s[i] is '(' or ')') depth += s[i] == '(' ? 1 : -1;
+            else if (!quoted && depth == 0 && char.IsLetter(s[i]) && !char.IsLetterOrDigit(s[i - 1]) && s[i - 1] != '_'
+                     && Regex.Match(s[i..], @"^[A-Za-z]+").Value.ToUpperInvariant() is var w && Array.IndexOf(Starts, w) >= 0)
+            {
+                var body = Regex.Match(s[i..], @"^BEGIN\b(.*)\bEND\s*;?\s*$", I);
+                return ("SELECT CASE WHEN " + Translate(s[m.Length..i], db) + " THEN 1 ELSE 0 END", body.Success ? body.Groups[1].Value : s[i..]);
+            }
+        }
+        return null;
     }
 
     // Splits a batch into statements at ';' and at line starts that begin a new statement; drops comments.

@@ -18,6 +18,7 @@ sealed class Session
     readonly NetworkStream net;
     readonly string dir;
     SqliteConnection db;
+    string dbName;
     int packetSize = 4096, nextSize = 4096, packetId;
 
     public Session(TcpClient c, string dataDir) { client = c; net = c.GetStream(); dir = dataDir; }
@@ -124,7 +125,7 @@ sealed class Session
         string Field(int at) => Encoding.Unicode.GetString(m, BitConverter.ToUInt16(m, at), BitConverter.ToUInt16(m, at + 2) * 2);
         string name = Field(68);
         if (name.Length == 0) name = "master";
-        db = Open(dir, name);
+        db = Open(dir, dbName = name);
         int size = Math.Clamp(BitConverter.ToInt32(m, 8), 512, 32767);
         w.Env(1, [.. BV(name), .. BV("master")]);
         w.Env(7, [5, .. Collation, 0]);
@@ -271,12 +272,9 @@ sealed class Session
         long start = w.S.Length;
         try
         {
-            foreach (var st in TSql.Split(sql))
+            SqliteCommand Command(string q)
             {
-                var q = TSql.Translate(st);
-                if (q == null) continue;
-                start = w.S.Length;
-                using var cmd = db.CreateCommand();
+                var cmd = db.CreateCommand();
                 cmd.CommandText = q;
                 foreach (Match m in Regex.Matches(q, @"@\w+"))
                     if (pars != null && pars.TryGetValue(m.Value, out var v) && !cmd.Parameters.Contains(m.Value))
@@ -289,6 +287,21 @@ sealed class Session
                             decimal d => (double)d,
                             _ => v,
                         });
+                return cmd;
+            }
+            var list = TSql.Split(sql);
+            for (int i = 0; i < list.Count; i++)
+            {
+                start = w.S.Length;
+                if (TSql.If(list[i], dbName) is var (test, body))
+                {
+                    using var t = Command(test);
+                    if (Convert.ToInt64(t.ExecuteScalar()) == 1) list.InsertRange(i + 1, TSql.Split(body));
+                    continue;
+                }
+                var q = TSql.Translate(list[i], dbName);
+                if (q == null) continue;
+                using var cmd = Command(q);
                 if (Regex.IsMatch(q, @"^(INSERT|UPDATE|DELETE)\b", RegexOptions.IgnoreCase) && !Regex.IsMatch(q, @"\bRETURNING\b", RegexOptions.IgnoreCase))
                     w.Done(tok, More | Count, 0, cmd.ExecuteNonQuery());
                 else

@@ -5,7 +5,10 @@ Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
 Public Class CLS_SerieDAOTests
     Implements IClassFixture(Of SqlServerFixture)
 
+    Private ReadOnly Db As SqlServerFixture
+
     Public Sub New(ByVal Db As SqlServerFixture)
+        Me.Db = Db
     End Sub
 
     <Fact>
@@ -37,5 +40,17 @@ Public Class CLS_SerieDAOTests
         Dim oUpdated As CLS_SerieInfo = oDao.GetSerie(iId)
         Assert.Equal({7L, 300L, 50L}, {oUpdated.NextFolio, CLng(oUpdated.ApprovalNumber), oUpdated.LastFolio})
         Assert.Equal(1, oUpdated.Folios.Count)
+    End Sub
+
+    <Fact>
+    Public Sub GetFoliosSATbyRFC_EmptyWithoutTheSatFolioTable_TheIssuersSeriesInOrderOnceItExists()
+        Dim oDao As New CLS_SerieDAO
+        Assert.False(oDao.SatFoliosTableExists())
+        Assert.Equal(0, oDao.GetFoliosSATbyRFC("AAA010101AAA").Rows.Count)
+
+        Db.Execute("CREATE TABLE ADM_TRX_FACT_FOLIOS (RFC_EMISOR VARCHAR(13), SERIE VARCHAR(10))")
+        Db.Execute("INSERT INTO ADM_TRX_FACT_FOLIOS VALUES ('AAA010101AAA', 'B'), ('BBB010101BBB', 'C'), ('AAA010101AAA', 'A')")
+        Assert.True(oDao.SatFoliosTableExists())
+        Assert.Equal({"A", "B"}, oDao.GetFoliosSATbyRFC("AAA010101AAA").Rows.Cast(Of DataRow).Select(Function(r) CStr(r("SERIE"))))
     End Sub
 End Class
