@@ -315,3 +315,51 @@ CREATE TABLE TODOS_CP_CLIENTES (
 GO
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'TODOS.CP.CLIENTES', N'TODOS_CP_CLIENTES', N'Id')
 GO
+-- Libros predeterminados de proveedores y clientes (CLS_SupplierBAL.Save, Client.Save; AuditaNET los une entre proyectos): Num_doc es el número de documento del libro.
+CREATE TABLE eSupplier (
+    Num_doc INT IDENTITY(1,1) PRIMARY KEY,
+    RFC NVARCHAR(13) NULL,
+    NombreComercial NVARCHAR(300) NULL,
+    RazonSocial NVARCHAR(300) NULL,
+    Calle NVARCHAR(200) NULL,
+    NoExterior NVARCHAR(50) NULL,
+    NoInterior NVARCHAR(50) NULL,
+    Referencia NVARCHAR(200) NULL,
+    Colonia NVARCHAR(200) NULL,
+    Localidad NVARCHAR(200) NULL,
+    Municipio NVARCHAR(200) NULL,
+    Estado NVARCHAR(100) NULL,
+    Pais NVARCHAR(100) NULL,
+    CodigoPostal NVARCHAR(10) NULL
+)
+GO
+INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'eSupplier', N'eSupplier', N'Num_doc')
+GO
+CREATE TABLE eClient (
+    Num_doc INT IDENTITY(1,1) PRIMARY KEY,
+    RFC NVARCHAR(13) NULL,
+    NombreComercial NVARCHAR(300) NULL,
+    RazonSocial NVARCHAR(300) NULL,
+    Calle NVARCHAR(200) NULL,
+    NoExterior NVARCHAR(50) NULL,
+    NoInterior NVARCHAR(50) NULL,
+    Referencia NVARCHAR(200) NULL,
+    Colonia NVARCHAR(200) NULL,
+    Localidad NVARCHAR(200) NULL,
+    Municipio NVARCHAR(200) NULL,
+    Estado NVARCHAR(100) NULL,
+    Pais NVARCHAR(100) NULL,
+    CodigoPostal NVARCHAR(10) NULL
+)
+GO
+INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'eClient', N'eClient', N'Num_doc')
+GO
+-- Bitácora de Estuder (CLS_Bitacora.PushBitacora): lo que anotan los programas, por usuario.
+CREATE TABLE Est_Bitacora (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    Fecha DATETIME NOT NULL,
+    UserId INT NOT NULL,
+    Tipo NVARCHAR(50) NOT NULL,
+    Mensaje NVARCHAR(MAX) NULL
+)
+GO
