@@ -55,6 +55,20 @@ Public Class CLS_gMaestraBALTests
     End Sub
 
     <Fact>
+    Public Sub ByFechas_ReadsTheRowsOfTheStampDays_CancelledListStopsAtItsFilters()
+        Dim oBal As New CLS_gMaestraBAL
+        Dim oCampos As CLS_gMaestraInfo.FieldNames = oBal.gMaestraDAL.FieldName
+        Dim iIds As Integer() = {1, 2, 3}.Select(Function(i) oBal.gMaestraDAL.Insert(New CLS_gMaestraInfo With {.uuid = "F3F3F3F3-0000-4000-8000-00000000000" & i, .Origen = "Clientes",
+            .Mes = "Marzo", .Año = 2033, .FechaTimbrado = New Date(2033, 3, i, 23, 0, 0)}, oCampos)).ToArray
+
+        Assert.Equal({iIds(0), iIds(1)}, oBal.GetEntityObjectsByFechas(New Date(2033, 3, 1), New Date(2033, 3, 2), oCampos).Select(Function(i) i.ID).ToArray)
+        oDb.Execute("IF OBJECT_ID('CONFIGS') IS NULL CREATE TABLE CONFIGS (SystemKey NVARCHAR(100), Value NVARCHAR(100), Active BIT)") ' the system's settings book, where the schema lacks it
+        LORVAVEX.PROCNASA.GLOBAL.gUsuario = New LORVAVEX.PROCNASA.BusinessLayer.CLS_USUARIO With {.Iniciales = "A"}
+        ' the cancelled list's filters name the origin column as a table (Origen.Sucursal, Origen.Folio): it stops there
+        Assert.Contains("Origen.Sucursal", Assert.Throws(Of Exception)(Function() oBal.GetCancelledEntityObjectsbyMesAño("4", 2033, False, oCampos, "'Clientes'")).Message)
+    End Sub
+
+    <Fact>
     Public Sub ReportSave_InsertsThenUpdatesTheReportAndReplacesItsQuestions()
         Dim oReportBAL As New CLS_ReportBAL
         Dim oReport As New CLS_ReportInfo With {.Name = "B1_Reporte", .Description = "Prueba", .ReportType = CLS_ReportInfo.eReportType.CrossTab, .SQLStatement = "SELECT 1"}
