@@ -21,6 +21,9 @@ static class TSql
         (@"\bWITH\s*\(\s*NOLOCK\s*\)", ""),
         (@"\bCONVERT\s*\(\s*DATE\s*,\s*([\w.\[\]]+)\s*\)(\s+BETWEEN\s+)'(\d{4})(\d\d)(\d\d)'\s+AND\s+'(\d{4})(\d\d)(\d\d)'", "date($1)$2'$3-$4-$5' AND '$6-$7-$8'"), // SQL Server reads 'yyyyMMdd' as a date there
         (@"\bCONVERT\s*\(\s*DATE\s*,\s*([\w.\[\]]+)\s*\)", "date($1)"),
+        (@"\bsys\.databases\b", "(SELECT value AS name FROM json_each(databases()))"),
+        (@"\bsys\.tables\b", "(SELECT object_id, name FROM sys.objects WHERE type = 'U')"),
+        (@"\bsyscolumns\b", "(SELECT m.rowid AS id, c.name AS name, c.cid + 1 AS colid FROM sqlite_master m JOIN pragma_table_info(m.name) c WHERE m.type IN ('table','view'))"),
         (@"\bsys\.objects\b", "(SELECT rowid AS object_id, name COLLATE NOCASE AS name, CASE type WHEN 'table' THEN 'U' ELSE 'V' END AS type FROM sqlite_master WHERE type IN ('table','view') AND name NOT LIKE 'sqlite^_%' ESCAPE '^')"),
         (@"\binformation_schema\.TABLES\b", "(SELECT name COLLATE NOCASE AS TABLE_NAME, 'dbo' AS TABLE_SCHEMA, CASE type WHEN 'table' THEN 'BASE TABLE' ELSE 'VIEW' END AS TABLE_TYPE FROM sqlite_master WHERE type IN ('table','view') AND name NOT LIKE 'sqlite^_%' ESCAPE '^')"),
         (@"\binformation_schema\.VIEWS\b", "(SELECT name COLLATE NOCASE AS TABLE_NAME, 'dbo' AS TABLE_SCHEMA FROM sqlite_master WHERE type = 'view')"),

@@ -27,6 +27,7 @@ sealed class Session
     {
         var c = new SqliteConnection(new SqliteConnectionStringBuilder { DataSource = Path.Combine(dir, name + ".db"), Pooling = false }.ToString());
         c.Open();
+        c.CreateFunction("databases", () => System.Text.Json.JsonSerializer.Serialize(Directory.GetFiles(dir, "*.db").Select(Path.GetFileNameWithoutExtension).Order()));
         using var k = c.CreateCommand();
         k.CommandText = "PRAGMA journal_mode=WAL";
         k.ExecuteNonQuery();

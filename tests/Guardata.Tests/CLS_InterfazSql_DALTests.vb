@@ -38,4 +38,16 @@ Public Class CLS_InterfazSql_DALTests
         Assert.Equal({"UUID", "Total", "Estatus"}, oDal.GetTableColumns("ExtColumnas"))
         Assert.Null(oDal.GetTableColumns("NoExiste"))
     End Sub
+
+    <Fact>
+    Public Sub OutsideTableChoice_ListsTheDatabasesTheTablesInOrderAndTheColumnsOfOne()
+        oDb.Execute("CREATE TABLE ExtB (Id INT NULL)")
+        oDb.Execute("CREATE TABLE ExtA (UUID NVARCHAR(60) NULL, Total DECIMAL(18,2) NULL)")
+        Dim oDal As New CLS_InterfazSql_DAL
+        Assert.Contains("Lorvavex", oDal.GetDatabases().Rows.Cast(Of DataRow).Select(Function(r) CStr(r("name"))))
+        Dim lTablas As List(Of String) = oDal.GetTablesName().Rows.Cast(Of DataRow).Select(Function(r) CStr(r("name"))).ToList
+        Assert.True(lTablas.IndexOf("ExtA") >= 0 AndAlso lTablas.IndexOf("ExtA") + 1 = lTablas.IndexOf("ExtB"))
+        Assert.Equal({"UUID", "Total"}, oDal.GetColumnsNameByExternalTable("exta").Rows.Cast(Of DataRow).Select(Function(r) CStr(r("name"))))
+        Assert.Equal(0, oDal.GetColumnsNameByExternalTable("NoExiste").Rows.Count)
+    End Sub
 End Class
