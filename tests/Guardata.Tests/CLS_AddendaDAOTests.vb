@@ -43,4 +43,13 @@ Public Class CLS_AddendaDAOTests
         Assert.Equal(2, oDao.FindBy(New CLS_AddendaInfo With {.Rfc = "BBB010101BBB", .TipoComprobante = "3"}).Count)
         Assert.Null(oDao.FindBy(New CLS_AddendaInfo With {.Rfc = "BBB010101BBB", .AddendaType = 9}))
     End Sub
+
+    <Fact>
+    Public Sub AlterTableFieldAddenda_KeepsTheAddendaXml()
+        Dim oDao As New CLS_AddendaDAO
+        Dim sXml As String = "<addenda>" & New String("x"c, 5000) & "</addenda>"
+        oDao.Insert(New CLS_AddendaInfo With {.Rfc = "BBB010101BBB", .TipoComprobante = "1", .AddendaXmlFile = sXml})
+        oDao.AlterTableFieldAddenda()
+        Assert.Equal(sXml, oDao.GetAddenda(New CLS_AddendaInfo With {.Rfc = "BBB010101BBB", .TipoComprobante = "1"}).AddendaXmlFile)
+    End Sub
 End Class

@@ -41,4 +41,10 @@ Public Class MOD_FuncionesTests
         Assert.Equal("El programa esta desactivado: OFF", MOD_Funciones.GetSatelliteAlert(sCon, "OFF"))
         Assert.Equal("Programa no encontrado: XYZ", MOD_Funciones.GetSatelliteAlert(sCon, "XYZ"))
     End Sub
+
+    <Fact>
+    Public Sub AlterColumnVarchar_WidensAColumn_AMissingColumnFails()
+        MOD_Funciones.AlterColumnVarchar("eFact_Addendas", "NombreComercial", 5000)
+        Assert.StartsWith("MOD_Funciones.AlterColumnVarchar: ", Assert.Throws(Of Exception)(Sub() MOD_Funciones.AlterColumnVarchar("eFact_Addendas", "NoExiste", 250)).Message)
+    End Sub
 End Class
