@@ -20,6 +20,8 @@ static class TSql
         (@"(\[[^\]\['\r\n]*?)Ñ", "$1ñ"), // identifiers are case-insensitive in SQL Server, beyond ASCII too: [AÑO] is the column Año
         (@"^TRUNCATE\s+TABLE\b", "DELETE FROM"),
         (@"^ALTER\s+TABLE\s+(\S+)\s+ALTER\s+COLUMN\s+(\S+)\s.*$", "SELECT $2 FROM $1 WHERE 0"), // SQLite keeps no column sizes: the column need only exist
+        (@"^DELETE\s+(\w+)\s+FROM\s+\1\b", "DELETE FROM $1"),
+        (@"(\bLIKE\s+'[^']*?)\[([_%])\]([^']*')", "$1\\$2$3 ESCAPE '\\'"), // [_] is a plain _ in a LIKE pattern
         (@"\bWITH\s*\(\s*NOLOCK\s*\)", ""),
         (@"\bCONVERT\s*\(\s*DATE\s*,\s*([\w.\[\]]+)\s*\)(\s+BETWEEN\s+)'(\d{4})(\d\d)(\d\d)'\s+AND\s+'(\d{4})(\d\d)(\d\d)'", "date($1)$2'$3-$4-$5' AND '$6-$7-$8'"), // SQL Server reads 'yyyyMMdd' as a date there
         (@"\bCONVERT\s*\(\s*DATE\s*,\s*([\w.\[\]]+)\s*\)", "date($1)"),

@@ -46,4 +46,19 @@ Public Class CLS_AgrupacionesDALTests
         Assert.DoesNotContain(iOtro, oDal.GetAgreupacionesDefault().Select(Function(a) a.Id))
         Assert.Contains(iOtro, oDal.GetAgrupacionesProveedores().Rows.Cast(Of DataRow).Select(Function(r) CInt(r("Id"))))
     End Sub
+
+    <Fact>
+    Public Sub DeleteInTransaction_RemovesTheGroupingOnlyForTheUserWhoMadeIt()
+        Dim oDal As New CLS_AgrupacionesDAL
+        oDal.GetEntityObjects()
+        Dim iId As Integer = oDal.Insert(New CLS_AgrupacionesInfo With {.Nombre = "Borrable", .Origen = "PRO", .TipoComprobante = "I"})
+        LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("UPDATE gAgrupaciones SET _createdby = 'AB' WHERE Id = " & iId, LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+        For Each sUsuario As String In {"CD", "AB"}
+            LORVAVEX.PROCNASA.GLOBAL.gUsuario = New LORVAVEX.PROCNASA.BusinessLayer.CLS_USUARIO With {.Iniciales = sUsuario}
+            Dim oTrx As New LORVAVEX.PROCNASA.DataAccess.CLS_SqlCommandWithTransaction(LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+            Assert.True(oDal.Delete(iId, oTrx))
+            oTrx.CommitTransaction()
+            Assert.Equal(sUsuario = "CD", oDal.GetEntityObjects(iId) IsNot Nothing)
+        Next
+    End Sub
 End Class
