@@ -55,7 +55,7 @@ static class TSql
     {
         s = s.Trim();
         if (s.Length == 0 || Regex.IsMatch(s, @"^SET\s+[A-Z_]", I)) return null;
-        if (Regex.IsMatch(s, @"^BEGIN\s+TRAN(SACTION)?\b", I)) return "BEGIN IMMEDIATE";
+        if (Regex.IsMatch(s, @"^BEGIN\s+TRAN(SACTION)?\b", I)) return "BEGIN";
         if (Regex.IsMatch(s, @"^COMMIT\b", I)) return "COMMIT";
         if (Regex.IsMatch(s, @"^ROLLBACK\b", I)) return "ROLLBACK";
         s = Regex.Replace(s, @"(?<![\w.\]])\[?(\w+)\]?\.(\[dbo\]|dbo)?\.(?=[\[\w])", m => m.Groups[1].Value.Equals(db, StringComparison.OrdinalIgnoreCase) ? "" : m.Value, I);

@@ -151,7 +151,8 @@ sealed class Session
     {
         int type = BitConverter.ToUInt16(m, BitConverter.ToInt32(m, 0));
         var id = BitConverter.GetBytes(Interlocked.Increment(ref tranIds));
-        if (type == 5) { Exec("BEGIN IMMEDIATE"); w.Env(8, [8, .. id, 0]); }
+        // deferred: as on SQL Server, a transaction that has written nothing blocks no other connection
+        if (type == 5) { Exec("BEGIN"); w.Env(8, [8, .. id, 0]); }
         else if (type == 7 || type == 8)
         {
             if (SQLitePCL.raw.sqlite3_get_autocommit(db.Handle) == 0) Exec(type == 7 ? "COMMIT" : "ROLLBACK");
