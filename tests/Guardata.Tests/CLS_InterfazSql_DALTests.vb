@@ -50,4 +50,16 @@ Public Class CLS_InterfazSql_DALTests
         Assert.Equal(2, New CLS_InterfazSql_DAL().DeleteProcessed("ExtEstatus", "Estatus"))
         IO.Directory.Delete("C:", True)
     End Sub
+
+    <Fact>
+    Public Sub OutsideTableChoice_ListsTheDatabasesTheTablesInOrderAndTheColumnsOfOne()
+        oDb.Execute("CREATE TABLE ExtB (Id INT NULL)")
+        oDb.Execute("CREATE TABLE ExtA (UUID NVARCHAR(60) NULL, Total DECIMAL(18,2) NULL)")
+        Dim oDal As New CLS_InterfazSql_DAL
+        Assert.Contains("Lorvavex", oDal.GetDatabases().Rows.Cast(Of DataRow).Select(Function(r) CStr(r("name"))))
+        Dim lTablas As List(Of String) = oDal.GetTablesName().Rows.Cast(Of DataRow).Select(Function(r) CStr(r("name"))).ToList
+        Assert.True(lTablas.IndexOf("ExtA") >= 0 AndAlso lTablas.IndexOf("ExtA") + 1 = lTablas.IndexOf("ExtB"))
+        Assert.Equal({"UUID", "Total"}, oDal.GetColumnsNameByExternalTable("exta").Rows.Cast(Of DataRow).Select(Function(r) CStr(r("name"))))
+        Assert.Equal(0, oDal.GetColumnsNameByExternalTable("NoExiste").Rows.Count)
+    End Sub
 End Class
