@@ -3,6 +3,7 @@ Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer
 
 ''' <summary>A pipe-separated text file of CFDI read into gMaestra records through CLS_ImportTxtFileBAL, then archived.</summary>
 Public Class CLS_ImportTxtFileBALTests
+    Implements IClassFixture(Of SqlServerFixture) ' CONFIG, which the business layer reads, is set by the fixture
     Private ReadOnly m_Dir As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
     Private Const Linea33 As String = "|3.3|I|15|A|UUID-1|Ingreso|2021-03-04T10:25:00|Emisora SA|Receptora SA|EMI010101AAA|REC020202BBB|2021-03-04|03|PUE|MXN|1|$1000.50|160|$1160.50|1|N01|O|04|x|"
 
