@@ -57,6 +57,7 @@ Public Class CLS_CertificadoBALTests
         Assert.Equal({"eFact_Certificados", "eFact_Certificados", "Certificados de sello digital de la compañía"}, {oStructure.BookName, oStructure.Book.Name, oStructure.Book.Description})
         Assert.Equal("SerialNumber: Número de serie", oStructure.Template.Fields.Select(Function(f) f.FieldName & ": " & f.Description).ElementAt(1))
         Assert.DoesNotContain(oStructure.Template.Fields, Function(f) f.Description = "" OrElse f.Documentation = "")
+        Assert.Equal("4.0.8.3", oStructure.Template.Version)
     End Sub
 
     <Fact>
