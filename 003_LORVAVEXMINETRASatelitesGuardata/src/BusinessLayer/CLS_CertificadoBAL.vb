@@ -313,7 +313,7 @@ Public Class CLS_CertificadoBAL
     End Sub
     Public Function GetCertificateBookStructure(ByVal _AssemblyName As String) As CLS_BookStructure
         Try
-            Dim bookName As String = String.Format(Msg_CertificadoBookName, CLS_CertificadoDAO.BookName)
+            Dim bookName As String = Msg_CertificadoBookName
             Dim bookInfo As New CLS_BookInfo
             With bookInfo
                 .ActualFolio = 1

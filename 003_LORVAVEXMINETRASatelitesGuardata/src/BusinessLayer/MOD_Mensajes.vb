@@ -15,8 +15,8 @@ Namespace BusinessLayer
         Public Const Error_AuxiliarNoPudoRestaurarseDeBase As String = "{0}"
         Public Const Msg_CertificadoRevoked As String = "CertificadoRevocado.cer"
         Public Const Msg_NoCompania As String = "No se ha capturado la información de la compañía."
-        ''' <summary>Nombre del libro de certificados: {0} el nombre de libro de CLS_CertificadoDAO.</summary>
-        Public Const Msg_CertificadoBookName As String = "{0}"
+        ''' <summary>Nombre del libro de certificados, el de CLS_CertificadoDAO (sin marcas, así sirve formateado o tal cual).</summary>
+        Public Const Msg_CertificadoBookName As String = DataLayer.CLS_CertificadoDAO.BookName
         Public Const Msg_AuxiliaryBkDescription As String = "Certificados de sello digital de la compañía"
         Public Const Msg_Description As String = "Certificado"
         Public Const Msg_SpecificDocDescription As String = "Archivo del certificado de sello digital (.cer)."
