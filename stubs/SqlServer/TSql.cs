@@ -18,6 +18,7 @@ static class TSql
         (@"\b0x([0-9A-F]*)\b", "X'$1'"),
         (@"\(\s*MAX\s*\)", ""),
         (@"(\[[^\]\['\r\n]*?)Ñ", "$1ñ"), // identifiers are case-insensitive in SQL Server, beyond ASCII too: [AÑO] is the column Año
+        (@"\s+SET\s+(FMTONLY|NO_BROWSETABLE)\s+OFF\s*$", ""), // SqlClient's KeyInfo wrapper ends the SELECT's line with these
         (@"^TRUNCATE\s+TABLE\b", "DELETE FROM"),
         (@"^ALTER\s+TABLE\s+(\S+)\s+ALTER\s+COLUMN\s+(\S+)\s.*$", "SELECT $2 FROM $1 WHERE 0"), // SQLite keeps no column sizes: the column need only exist
         (@"^DELETE\s+(\w+)\s+FROM\s+\1\b", "DELETE FROM $1"),

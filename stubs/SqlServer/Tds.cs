@@ -19,6 +19,7 @@ sealed class Session
     readonly string dir;
     SqliteConnection db;
     string dbName;
+    bool browse; // SET NO_BROWSETABLE ON in this batch: the client asks for each column's base table and key (CommandBehavior.KeyInfo)
     int packetSize = 4096, nextSize = 4096, packetId;
 
     public Session(TcpClient c, string dataDir) { client = c; net = c.GetStream(); dir = dataDir; }
@@ -292,9 +293,11 @@ sealed class Session
                 return cmd;
             }
             var list = TSql.Split(sql);
+            browse = false;
             for (int i = 0; i < list.Count; i++)
             {
                 start = w.S.Length;
+                browse |= Regex.IsMatch(list[i], @"^SET\s+NO_BROWSETABLE\s+ON\b", RegexOptions.IgnoreCase);
                 if (TSql.If(list[i], dbName) is var (test, body))
                 {
                     using var t = Command(test);
@@ -334,7 +337,8 @@ sealed class Session
         {
             try { decl[i] = r.GetDataTypeName(i).ToUpperInvariant(); } catch (InvalidOperationException) { decl[i] = ""; }
         }
-        var schema = decl.Any(d => Regex.IsMatch(d, "DECIMAL|NUMERIC")) ? r.GetSchemaTable() : null;
+        var schema = browse || decl.Any(d => Regex.IsMatch(d, "DECIMAL|NUMERIC")) ? r.GetSchemaTable() : null;
+        bool Flag(int i, string c) => schema.Rows[i][c] is true;
         var rows = new List<object[]>();
         while (r.Read()) { var a = new object[n]; r.GetValues(a); rows.Add(a); }
         var kinds = new K[n];
@@ -362,7 +366,7 @@ sealed class Session
             if (k == K.Str && vals.Any(x => Convert.ToString(x, CultureInfo.InvariantCulture).Length > 4000)) k = K.Max;
             if (k == K.Dec) scales[i] = d.Contains("MONEY") ? 4 : Scale(schema.Rows[i]);
             kinds[i] = k;
-            w.I32(0); w.U16(1);
+            w.I32(0); w.U16(!browse ? 1 : Flag(i, "IsAutoIncrement") ? 0x11 : 0x05); // nullable; in browse mode identity or read/write
             switch (k)
             {
                 case K.Int1: case K.Int2: case K.Int4: case K.Int8: w.B(0x26); w.B(Size(k)); break;
@@ -375,6 +379,24 @@ sealed class Session
                 default: w.B(0xE7); w.U16(k == K.Max ? 0xFFFF : 8000); w.Raw(Collation); break;
             }
             w.BStr(r.GetName(i));
+        }
+        if (browse)
+        {
+            // TABNAME (the tables by number) and COLINFO (each column's table number, key and base name)
+            var tables = Enumerable.Range(0, n).Select(i => schema.Rows[i]["BaseTableName"] as string).Where(t => !string.IsNullOrEmpty(t)).Distinct().ToList();
+            var body = new W();
+            foreach (var t in tables) { body.B(1); body.U16(t.Length); body.Raw(Encoding.Unicode.GetBytes(t)); }
+            w.B(0xA4); w.U16((int)body.S.Length); w.Raw(body.S.ToArray());
+            body = new W();
+            for (int i = 0; i < n; i++)
+            {
+                int t = tables.IndexOf(schema.Rows[i]["BaseTableName"] as string) + 1;
+                string bc = schema.Rows[i]["BaseColumnName"] as string ?? "";
+                bool other = t > 0 && bc != r.GetName(i);
+                body.B(i + 1); body.B(t); body.B((t == 0 ? 0x04 : 0) | (Flag(i, "IsKey") ? 0x08 : 0) | (other ? 0x20 : 0));
+                if (other) body.BStr(bc);
+            }
+            w.B(0xA5); w.U16((int)body.S.Length); w.Raw(body.S.ToArray());
         }
         foreach (var row in rows)
         {

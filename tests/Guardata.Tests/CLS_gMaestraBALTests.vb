@@ -69,6 +69,18 @@ Public Class CLS_gMaestraBALTests
     End Sub
 
     <Fact>
+    Public Sub ImportarFenreVik_WithoutItsStagingTableSaysSo_WithItEmptiesItBeforeReadingOracle()
+        Dim oBal As New CLS_gMaestraBAL
+        Dim Importar = Function(Tabla As String) oBal.ImportarFenreVikGuardata(20330101, 20330131, "localhost", "tcp", "1521", "XE", "FENREVIK", "u", "p", "Proveedores", "PCK", "F_PROV", "", 0, "", 0, "", Tabla, "EMI010101AAA")
+        Assert.Equal("No se encontró la tabla de trabajo indicada", Importar("StagingFenreVik"))
+
+        oDb.Execute("CREATE TABLE StagingFenreVik (Id INT IDENTITY(1,1) PRIMARY KEY, UUID NVARCHAR(60) NULL)")
+        oDb.Execute("INSERT INTO StagingFenreVik (UUID) VALUES ('viejo')")
+        Assert.Contains("ORA-12541", Importar("StagingFenreVik")) ' no Oracle server here
+        Assert.Equal(0, CInt(oDb.Execute("SELECT COUNT(*) FROM StagingFenreVik")))
+    End Sub
+
+    <Fact>
     Public Sub ReportSave_InsertsThenUpdatesTheReportAndReplacesItsQuestions()
         Dim oReportBAL As New CLS_ReportBAL
         Dim oReport As New CLS_ReportInfo With {.Name = "B1_Reporte", .Description = "Prueba", .ReportType = CLS_ReportInfo.eReportType.CrossTab, .SQLStatement = "SELECT 1"}
