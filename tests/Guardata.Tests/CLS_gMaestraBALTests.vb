@@ -81,6 +81,11 @@ Public Class CLS_gMaestraBALTests
     End Sub
 
     <Fact>
+    Public Sub IsExist_FindsNoStoredProcedureTheDatabaseLacks()
+        Assert.False(New CLS_gMaestraBAL().IsExist("GetEntradasSalidas"))
+    End Sub
+
+    <Fact>
     Public Sub ReportSave_InsertsThenUpdatesTheReportAndReplacesItsQuestions()
         Dim oReportBAL As New CLS_ReportBAL
         Dim oReport As New CLS_ReportInfo With {.Name = "B1_Reporte", .Description = "Prueba", .ReportType = CLS_ReportInfo.eReportType.CrossTab, .SQLStatement = "SELECT 1"}
