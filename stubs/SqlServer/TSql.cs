@@ -103,7 +103,7 @@ static class TSql
         {
             if (s[i] == '\'') quoted = !quoted;
             else if (!quoted && s[i] is '(' or ')') depth += s[i] == '(' ? 1 : -1;
-            else if (!quoted && depth == 0 && char.IsLetter(s[i]) && !char.IsLetterOrDigit(s[i - 1]) && s[i - 1] != '_'
+            else if (!quoted && depth == 0 && char.IsLetter(s[i]) && !(char.IsLetterOrDigit(s[i - 1]) || s[i - 1] is '_' or '@' or '[' or '.')
                      && Regex.Match(s[i..], @"^[A-Za-z]+").Value.ToUpperInvariant() is var w && Array.IndexOf(Starts, w) >= 0)
             {
                 var body = Regex.Match(s[i..], @"^BEGIN\b(.*)\bEND\s*;?\s*$", I);
