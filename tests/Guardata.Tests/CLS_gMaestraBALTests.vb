@@ -62,10 +62,26 @@ Public Class CLS_gMaestraBALTests
             .Mes = "Marzo", .Año = 2033, .FechaTimbrado = New Date(2033, 3, i, 23, 0, 0)}, oCampos)).ToArray
 
         Assert.Equal({iIds(0), iIds(1)}, oBal.GetEntityObjectsByFechas(New Date(2033, 3, 1), New Date(2033, 3, 2), oCampos).Select(Function(i) i.ID).ToArray)
-        oDb.Execute("IF OBJECT_ID('CONFIGS') IS NULL CREATE TABLE CONFIGS (SystemKey NVARCHAR(100), Value NVARCHAR(100), Active BIT)") ' the system's settings book, where the schema lacks it
         LORVAVEX.PROCNASA.GLOBAL.gUsuario = New LORVAVEX.PROCNASA.BusinessLayer.CLS_USUARIO With {.Iniciales = "A"}
         ' the cancelled list's filters name the origin column as a table (Origen.Sucursal, Origen.Folio): it stops there
         Assert.Contains("Origen.Sucursal", Assert.Throws(Of Exception)(Function() oBal.GetCancelledEntityObjectsbyMesAño("4", 2033, False, oCampos, "'Clientes'")).Message)
+    End Sub
+
+    <Fact>
+    Public Sub ImportarFenreVik_WithoutItsStagingTableSaysSo_WithItEmptiesItBeforeReadingOracle()
+        Dim oBal As New CLS_gMaestraBAL
+        Dim Importar = Function(Tabla As String) oBal.ImportarFenreVikGuardata(20330101, 20330131, "localhost", "tcp", "1521", "XE", "FENREVIK", "u", "p", "Proveedores", "PCK", "F_PROV", "", 0, "", 0, "", Tabla, "EMI010101AAA")
+        Assert.Equal("No se encontró la tabla de trabajo indicada", Importar("StagingFenreVik"))
+
+        oDb.Execute("CREATE TABLE StagingFenreVik (Id INT IDENTITY(1,1) PRIMARY KEY, UUID NVARCHAR(60) NULL)")
+        oDb.Execute("INSERT INTO StagingFenreVik (UUID) VALUES ('viejo')")
+        Assert.Contains("ORA-12541", Importar("StagingFenreVik")) ' no Oracle server here
+        Assert.Equal(0, CInt(oDb.Execute("SELECT COUNT(*) FROM StagingFenreVik")))
+    End Sub
+
+    <Fact>
+    Public Sub IsExist_FindsNoStoredProcedureTheDatabaseLacks()
+        Assert.False(New CLS_gMaestraBAL().IsExist("GetEntradasSalidas"))
     End Sub
 
     <Fact>
