@@ -73,11 +73,15 @@ Public Class CLS_ComprobanteBALTests
 
     <Fact>
     Public Sub GetComprobantesEmitidosTable_ReadsTheClientsRowsOfTheIssuedBooksByDate()
-        oDb.Execute("CREATE TABLE Comprobante_2031_08 (Id INT IDENTITY(1,1) PRIMARY KEY, ReceptorRfc NVARCHAR(13), InvoiceDate DATETIME)")
-        oDb.Execute("INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'Comprobante_2031_08', N'Comprobante_2031_08', N'Id'), (N'ComprobanteXLibro', N'SinTabla', N'Id')")
+        For Each sMes In {"2031_08", "2031_09"}
+            oDb.Execute("CREATE TABLE Comprobante_" & sMes & " (Id INT IDENTITY(1,1) PRIMARY KEY, ReceptorRfc NVARCHAR(13), InvoiceDate DATETIME)")
+            oDb.Execute("INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'Comprobante_" & sMes & "', N'Comprobante_" & sMes & "', N'Id')")
+        Next
+        oDb.Execute("INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'ComprobanteXLibro', N'SinTabla', N'Id')")
+        oDb.Execute("INSERT INTO Comprobante_2031_09 (ReceptorRfc, InvoiceDate) VALUES ('CLI010101AAA', '2031-09-01')")
         oDb.Execute("INSERT INTO Comprobante_2031_08 (ReceptorRfc, InvoiceDate) VALUES ('CLI010101AAA', '2031-08-09'), ('OTR010101AAA', '2031-08-01'), ('CLI010101AAA', '2031-08-02')")
         Dim dt As DataTable = New CLS_ComprobanteBAL().GetComprobantesEmitidosTable("CLI010101AAA")
-        Assert.Equal({New Date(2031, 8, 2), New Date(2031, 8, 9)}, dt.Rows.Cast(Of DataRow).Select(Function(r) CDate(r("InvoiceDate"))))
+        Assert.Equal({New Date(2031, 8, 2), New Date(2031, 8, 9), New Date(2031, 9, 1)}, dt.Rows.Cast(Of DataRow).Select(Function(r) CDate(r("InvoiceDate"))))
     End Sub
 
     Private Sub Libro(ByVal Nombre As String, ByVal Columnas As IEnumerable(Of String))

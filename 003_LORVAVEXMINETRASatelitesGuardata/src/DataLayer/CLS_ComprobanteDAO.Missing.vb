@@ -102,7 +102,7 @@ Namespace DataLayer
         Public Const CONST_FORMATO_FECHA_COMPLETA As String = "yyyy-MM-ddTHH:mm:ss.fff"
         Public Const CONST_PARAMETROS_INCORRECTOS As String = "Parámetros incorrectos"
         Public Const CONST_NO_EXISTE_LIBRO_COMPROBANTE_NOMBRE As String = "No existe el libro de comprobantes {0}"
-        Public Const CONST_SQL_UNION As String = "UNION"
+        Public Const CONST_SQL_UNION As String = "UNION "
         ''' <summary>Condición de FindBy; la búsqueda cierra la lista con 1 = 1.</summary>
         Public Const CONST_SQL_CONDICION_AND As String = "[{0}] = '{1}' AND "
         Public Const CONST_SQL_BUSQUEDA As String = "SELECT * FROM [{0}] {1} 1 = 1"
