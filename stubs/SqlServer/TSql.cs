@@ -24,7 +24,7 @@ static class TSql
         (@"^DELETE\s+(\w+)\s+FROM\s+\1\b", "DELETE FROM $1"),
         (@"(\bLIKE\s+'[^']*?)\[([_%])\]([^']*')", "$1\\$2$3 ESCAPE '\\'"), // [_] is a plain _ in a LIKE pattern
         (@"\bWITH\s*\(\s*NOLOCK\s*\)", ""),
-        (@"\bCONVERT\s*\(\s*DATE\s*,\s*([\w.\[\]]+)\s*\)(\s+BETWEEN\s+)'(\d{4})(\d\d)(\d\d)'\s+AND\s+'(\d{4})(\d\d)(\d\d)'", "date($1)$2'$3-$4-$5' AND '$6-$7-$8'"), // SQL Server reads 'yyyyMMdd' as a date there
+        (@"(\s+BETWEEN\s+)'(\d{4})(\d\d)(\d\d)'\s+AND\s+'(\d{4})(\d\d)(\d\d)'", "$1'$2-$3-$4' AND '$5-$6-$7'"), // SQL Server reads 'yyyyMMdd' as a date against a date
         (@"\bCONVERT\s*\(\s*DATE\s*,\s*([\w.\[\]]+)\s*\)", "date($1)"),
         (@"\bsys\.databases\b", "(SELECT value AS name FROM json_each(databases()))"),
         (@"\bsys\.tables\b", "(SELECT object_id, name FROM sys.objects WHERE type = 'U')"),
