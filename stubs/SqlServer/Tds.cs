@@ -18,6 +18,8 @@ sealed class Session
     readonly NetworkStream net;
     readonly string dir;
     SqliteConnection db;
+    string dbName;
+    bool browse; // SET NO_BROWSETABLE ON in this batch: the client asks for each column's base table and key (CommandBehavior.KeyInfo)
     int packetSize = 4096, nextSize = 4096, packetId;
 
     public Session(TcpClient c, string dataDir) { client = c; net = c.GetStream(); dir = dataDir; }
@@ -26,6 +28,7 @@ sealed class Session
     {
         var c = new SqliteConnection(new SqliteConnectionStringBuilder { DataSource = Path.Combine(dir, name + ".db"), Pooling = false }.ToString());
         c.Open();
+        c.CreateFunction("databases", () => System.Text.Json.JsonSerializer.Serialize(Directory.GetFiles(dir, "*.db").Select(Path.GetFileNameWithoutExtension).Order()));
         using var k = c.CreateCommand();
         k.CommandText = "PRAGMA journal_mode=WAL";
         k.ExecuteNonQuery();
@@ -124,7 +127,7 @@ sealed class Session
         string Field(int at) => Encoding.Unicode.GetString(m, BitConverter.ToUInt16(m, at), BitConverter.ToUInt16(m, at + 2) * 2);
         string name = Field(68);
         if (name.Length == 0) name = "master";
-        db = Open(dir, name);
+        db = Open(dir, dbName = name);
         int size = Math.Clamp(BitConverter.ToInt32(m, 8), 512, 32767);
         w.Env(1, [.. BV(name), .. BV("master")]);
         w.Env(7, [5, .. Collation, 0]);
@@ -149,7 +152,8 @@ sealed class Session
     {
         int type = BitConverter.ToUInt16(m, BitConverter.ToInt32(m, 0));
         var id = BitConverter.GetBytes(Interlocked.Increment(ref tranIds));
-        if (type == 5) { Exec("BEGIN IMMEDIATE"); w.Env(8, [8, .. id, 0]); }
+        // deferred: as on SQL Server, a transaction that has written nothing blocks no other connection
+        if (type == 5) { Exec("BEGIN"); w.Env(8, [8, .. id, 0]); }
         else if (type == 7 || type == 8)
         {
             if (SQLitePCL.raw.sqlite3_get_autocommit(db.Handle) == 0) Exec(type == 7 ? "COMMIT" : "ROLLBACK");
@@ -271,12 +275,9 @@ sealed class Session
         long start = w.S.Length;
         try
         {
-            foreach (var st in TSql.Split(sql))
+            SqliteCommand Command(string q)
             {
-                var q = TSql.Translate(st);
-                if (q == null) continue;
-                start = w.S.Length;
-                using var cmd = db.CreateCommand();
+                var cmd = db.CreateCommand();
                 cmd.CommandText = q;
                 foreach (Match m in Regex.Matches(q, @"@\w+"))
                     if (pars != null && pars.TryGetValue(m.Value, out var v) && !cmd.Parameters.Contains(m.Value))
@@ -289,6 +290,23 @@ sealed class Session
                             decimal d => (double)d,
                             _ => v,
                         });
+                return cmd;
+            }
+            var list = TSql.Split(sql);
+            browse = false;
+            for (int i = 0; i < list.Count; i++)
+            {
+                start = w.S.Length;
+                browse |= Regex.IsMatch(list[i], @"^SET\s+NO_BROWSETABLE\s+ON\b", RegexOptions.IgnoreCase);
+                if (TSql.If(list[i], dbName) is var (test, body))
+                {
+                    using var t = Command(test);
+                    if (Convert.ToInt64(t.ExecuteScalar()) == 1) list.InsertRange(i + 1, TSql.Split(body));
+                    continue;
+                }
+                var q = TSql.Translate(list[i], dbName);
+                if (q == null) continue;
+                using var cmd = Command(q);
                 if (Regex.IsMatch(q, @"^(INSERT|UPDATE|DELETE)\b", RegexOptions.IgnoreCase) && !Regex.IsMatch(q, @"\bRETURNING\b", RegexOptions.IgnoreCase))
                     w.Done(tok, More | Count, 0, cmd.ExecuteNonQuery());
                 else
@@ -319,7 +337,8 @@ sealed class Session
         {
             try { decl[i] = r.GetDataTypeName(i).ToUpperInvariant(); } catch (InvalidOperationException) { decl[i] = ""; }
         }
-        var schema = decl.Any(d => Regex.IsMatch(d, "DECIMAL|NUMERIC")) ? r.GetSchemaTable() : null;
+        var schema = browse || decl.Any(d => Regex.IsMatch(d, "DECIMAL|NUMERIC")) ? r.GetSchemaTable() : null;
+        bool Flag(int i, string c) => schema.Rows[i][c] is true;
         var rows = new List<object[]>();
         while (r.Read()) { var a = new object[n]; r.GetValues(a); rows.Add(a); }
         var kinds = new K[n];
@@ -347,7 +366,7 @@ sealed class Session
             if (k == K.Str && vals.Any(x => Convert.ToString(x, CultureInfo.InvariantCulture).Length > 4000)) k = K.Max;
             if (k == K.Dec) scales[i] = d.Contains("MONEY") ? 4 : Scale(schema.Rows[i]);
             kinds[i] = k;
-            w.I32(0); w.U16(1);
+            w.I32(0); w.U16(!browse ? 1 : Flag(i, "IsAutoIncrement") ? 0x11 : 0x05); // nullable; in browse mode identity or read/write
             switch (k)
             {
                 case K.Int1: case K.Int2: case K.Int4: case K.Int8: w.B(0x26); w.B(Size(k)); break;
@@ -360,6 +379,24 @@ sealed class Session
                 default: w.B(0xE7); w.U16(k == K.Max ? 0xFFFF : 8000); w.Raw(Collation); break;
             }
             w.BStr(r.GetName(i));
+        }
+        if (browse)
+        {
+            // TABNAME (the tables by number) and COLINFO (each column's table number, key and base name)
+            var tables = Enumerable.Range(0, n).Select(i => schema.Rows[i]["BaseTableName"] as string).Where(t => !string.IsNullOrEmpty(t)).Distinct().ToList();
+            var body = new W();
+            foreach (var t in tables) { body.B(1); body.U16(t.Length); body.Raw(Encoding.Unicode.GetBytes(t)); }
+            w.B(0xA4); w.U16((int)body.S.Length); w.Raw(body.S.ToArray());
+            body = new W();
+            for (int i = 0; i < n; i++)
+            {
+                int t = tables.IndexOf(schema.Rows[i]["BaseTableName"] as string) + 1;
+                string bc = schema.Rows[i]["BaseColumnName"] as string ?? "";
+                bool other = t > 0 && bc != r.GetName(i);
+                body.B(i + 1); body.B(t); body.B((t == 0 ? 0x04 : 0) | (Flag(i, "IsKey") ? 0x08 : 0) | (other ? 0x20 : 0));
+                if (other) body.BStr(bc);
+            }
+            w.B(0xA5); w.U16((int)body.S.Length); w.Raw(body.S.ToArray());
         }
         foreach (var row in rows)
         {

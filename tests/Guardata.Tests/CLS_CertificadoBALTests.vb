@@ -57,6 +57,7 @@ Public Class CLS_CertificadoBALTests
         Assert.Equal({"eFact_Certificados", "eFact_Certificados", "Certificados de sello digital de la compañía"}, {oStructure.BookName, oStructure.Book.Name, oStructure.Book.Description})
         Assert.Equal("SerialNumber: Número de serie", oStructure.Template.Fields.Select(Function(f) f.FieldName & ": " & f.Description).ElementAt(1))
         Assert.DoesNotContain(oStructure.Template.Fields, Function(f) f.Description = "" OrElse f.Documentation = "")
+        Assert.Equal("4.0.8.3", oStructure.Template.Version)
     End Sub
 
     <Fact>
@@ -98,12 +99,6 @@ Public Class CLS_CertificadoBALTests
         Assert.EndsWith("<br/>El certificado con número de serie 30001000000500003416 vence en 30 días.", Text.Encoding.UTF8.GetString(Convert.FromBase64String(sMail.Substring(sMail.IndexOf("base64") + 6))))
         Assert.Equal(1L, CLng(oDb.Execute("SELECT COUNT(*) FROM eBook_ProjectVariables WHERE ProgramName = N'GuarData' AND SectionName = N'Certificados' AND VariableName = N'AvisoVencimientoCertificado'")))
         Assert.False(New CLS_CertificadoBAL().NotifyCertificateExpiration(oCert, oCfg))
-    End Sub
-
-    <Fact>
-    Public Sub GetCertificateBookStructure_TemplateCarriesTheBooksTemplateVersion()
-        LORVAVEX.PROCNASA.GLOBAL.gUsuario = New LORVAVEX.PROCNASA.BusinessLayer.CLS_USUARIO With {.Login = "ana"}
-        Assert.Equal("4.0.8.3", New CLS_CertificadoBAL().GetCertificateBookStructure("Guardata").Template.Version)
     End Sub
 
     ''' <summary>A self-signed X.509 v1 certificate (DER) with the RFC in its subject (OID 2.5.4.45), as the SAT's CSDs carry it.</summary>

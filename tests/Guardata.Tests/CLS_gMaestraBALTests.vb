@@ -55,6 +55,37 @@ Public Class CLS_gMaestraBALTests
     End Sub
 
     <Fact>
+    Public Sub ByFechas_ReadsTheRowsOfTheStampDays_CancelledListStopsAtItsFilters()
+        Dim oBal As New CLS_gMaestraBAL
+        Dim oCampos As CLS_gMaestraInfo.FieldNames = oBal.gMaestraDAL.FieldName
+        Dim iIds As Integer() = {1, 2, 3}.Select(Function(i) oBal.gMaestraDAL.Insert(New CLS_gMaestraInfo With {.uuid = "F3F3F3F3-0000-4000-8000-00000000000" & i, .Origen = "Clientes",
+            .Mes = "Marzo", .Año = 2033, .FechaTimbrado = New Date(2033, 3, i, 23, 0, 0)}, oCampos)).ToArray
+
+        Assert.Equal({iIds(0), iIds(1)}, oBal.GetEntityObjectsByFechas(New Date(2033, 3, 1), New Date(2033, 3, 2), oCampos).Select(Function(i) i.ID).ToArray)
+        Assert.Equal({iIds(0), iIds(1)}, oBal.GetEntityObjectsByFechas2(New Date(2033, 3, 1), New Date(2033, 3, 3), oCampos).Select(Function(i) i.ID).ToArray)
+        LORVAVEX.PROCNASA.GLOBAL.gUsuario = New LORVAVEX.PROCNASA.BusinessLayer.CLS_USUARIO With {.Iniciales = "A"}
+        ' the cancelled list's filters name the origin column as a table (Origen.Sucursal, Origen.Folio): it stops there
+        Assert.Contains("Origen.Sucursal", Assert.Throws(Of Exception)(Function() oBal.GetCancelledEntityObjectsbyMesAño("4", 2033, False, oCampos, "'Clientes'")).Message)
+    End Sub
+
+    <Fact>
+    Public Sub ImportarFenreVik_WithoutItsStagingTableSaysSo_WithItEmptiesItBeforeReadingOracle()
+        Dim oBal As New CLS_gMaestraBAL
+        Dim Importar = Function(Tabla As String) oBal.ImportarFenreVikGuardata(20330101, 20330131, "localhost", "tcp", "1521", "XE", "FENREVIK", "u", "p", "Proveedores", "PCK", "F_PROV", "", 0, "", 0, "", Tabla, "EMI010101AAA")
+        Assert.Equal("No se encontró la tabla de trabajo indicada", Importar("StagingFenreVik"))
+
+        oDb.Execute("CREATE TABLE StagingFenreVik (Id INT IDENTITY(1,1) PRIMARY KEY, UUID NVARCHAR(60) NULL)")
+        oDb.Execute("INSERT INTO StagingFenreVik (UUID) VALUES ('viejo')")
+        Assert.Contains("ORA-12541", Importar("StagingFenreVik")) ' no Oracle server here
+        Assert.Equal(0, CInt(oDb.Execute("SELECT COUNT(*) FROM StagingFenreVik")))
+    End Sub
+
+    <Fact>
+    Public Sub IsExist_FindsNoStoredProcedureTheDatabaseLacks()
+        Assert.False(New CLS_gMaestraBAL().IsExist("GetEntradasSalidas"))
+    End Sub
+
+    <Fact>
     Public Sub ReportSave_InsertsThenUpdatesTheReportAndReplacesItsQuestions()
         Dim oReportBAL As New CLS_ReportBAL
         Dim oReport As New CLS_ReportInfo With {.Name = "B1_Reporte", .Description = "Prueba", .ReportType = CLS_ReportInfo.eReportType.CrossTab, .SQLStatement = "SELECT 1"}
@@ -100,7 +131,7 @@ Public Class CLS_gMaestraBALTests
         Assert.Equal("A-105-4100", oBal.GetMaestraOutputFileName(New CLS_gMaestraInfo With {.ID = iId, .uuid = "C3C3"}, "<<SERIE>>-<<FOLIO>>-<<PRIMERCUENTAMAYOR>>"))
 
         Assert.Equal("", oBal.getVersionAud_Sucursal())
-        oBal.UpdateVersionAud_Suc("7")
-        Assert.Equal("7", oBal.getVersionAud_Sucursal())
+        oBal.UpdateVersionAud_Suc("3.10.2")
+        Assert.Equal("3.10.2", oBal.getVersionAud_Sucursal())
     End Sub
 End Class

@@ -94,16 +94,4 @@ Public Class CLS_gMaestraDALTests
         Assert.Equal({"11", "12", "13"}, lMes.Select(Function(i) i.Folio).ToArray)
         Assert.Empty(oDal.GetEntityObjectsbyMesAño_MISATIX("Abril", 2030, False, oDal.FieldName))
     End Sub
-
-    <Fact>
-    Public Sub UpdateVersionAud_Suc_StoresADottedVersion()
-        Dim oDal As New CLS_gMaestraDAL
-        ' tGEN_AUDITOR_CONT is made here where the schema lacks it.
-        If CInt(SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_NAME = 'tGEN_AUDITOR_CONT'", oDal.ConnectionString)) = 0 Then
-            SqlHelper.ExecuteNonQuery("CREATE TABLE tGEN_AUDITOR_CONT ([Version] NVARCHAR(20) NULL)", oDal.ConnectionString)
-        End If
-        SqlHelper.ExecuteNonQuery("INSERT INTO tGEN_AUDITOR_CONT ([Version]) VALUES ('1.0')", oDal.ConnectionString)
-        oDal.UpdateVersionAud_Suc("3.10.2")
-        Assert.Equal("3.10.2", oDal.getVersionAud_Sucursal())
-    End Sub
 End Class
