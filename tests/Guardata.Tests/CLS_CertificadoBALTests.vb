@@ -55,7 +55,9 @@ Public Class CLS_CertificadoBALTests
         LORVAVEX.PROCNASA.GLOBAL.gUsuario = New LORVAVEX.PROCNASA.BusinessLayer.CLS_USUARIO With {.Login = "ana"}
         Dim oStructure = oBal.GetCertificateBookStructure("Guardata")
         Assert.Equal({"eFact_Certificados", "eFact_Certificados", "Certificados de sello digital de la compañía"}, {oStructure.BookName, oStructure.Book.Name, oStructure.Book.Description})
-        Assert.Equal("SerialNumber: Número de serie", oStructure.Template.Fields.Select(Function(f) f.FieldName & ": " & f.Description).ElementAt(1))
+        Assert.Equal({"SerialNumber: Número de serie", "ValidTo: Vigente hasta: Fecha de fin de la vigencia del certificado."},
+                     {oStructure.Template.Fields.Select(Function(f) f.FieldName & ": " & f.Description).ElementAt(1),
+                      oStructure.Template.Fields.Where(Function(f) f.FieldName = "ValidTo").Select(Function(f) f.FieldName & ": " & f.Description & ": " & f.Documentation).Single})
         Assert.DoesNotContain(oStructure.Template.Fields, Function(f) f.Description = "" OrElse f.Documentation = "")
         Assert.Equal("4.0.8.3", oStructure.Template.Version)
     End Sub

@@ -360,7 +360,7 @@ Public Class CLS_CertificadoBAL
             objTemplateField.Coord_X = 5
             objTemplateField.Coord_Y = 45
             objTemplateField.Description = Msg_ValidFrom
-            objTemplateField.Documentation = Msg_SpecificDocValidTo
+            objTemplateField.Documentation = Msg_SpecificDocValidFrom
             objTemplateField.FieldName = Msg_FieldNameValidFrom
             objTemplateField.FieldType = TYP_DATETIME
             objTemplateField.isMandatory = True
@@ -375,7 +375,7 @@ Public Class CLS_CertificadoBAL
             objTemplateField.Coord_X = 5
             objTemplateField.Coord_Y = 65
             objTemplateField.Description = Msg_ValidTo
-            objTemplateField.Documentation = Msg_SpecificDocValidFrom
+            objTemplateField.Documentation = Msg_SpecificDocValidTo
             objTemplateField.FieldName = Msg_FieldNameValidTo
             objTemplateField.FieldType = TYP_BOOLEAN
             objTemplateField.isMandatory = True
