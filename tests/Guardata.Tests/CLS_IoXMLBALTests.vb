@@ -62,9 +62,11 @@ Public Class CLS_IoXMLBALTests
                               "<Impuestos><Traslados><Traslado impuesto=""IVA"" tasa=""16.00"" importe=""16.00""/></Traslados></Impuestos>{2}</Comprobante>", sNs, sVersion, sComplemento))
                           Return sFile
                       End Function
-        Dim o32 As CLS_gComprobanteInfo = CLS_IoXMLBAL.CreategComprobanteObject(Archivo("http://www.sat.gob.mx/cfd/3", "3.2",
+        Dim s32 As String = Archivo("http://www.sat.gob.mx/cfd/3", "3.2",
             "<Complemento><tfd:TimbreFiscalDigital xmlns:tfd=""http://www.sat.gob.mx/TimbreFiscalDigital"" version=""1.0"" UUID=""CD34AB12-0000-4000-8000-00000000ABCD"" " &
-            "FechaTimbrado=""2012-05-06T07:10:00"" selloCFD=""SELLOCFD"" noCertificadoSAT=""00001000000100000000"" selloSAT=""SELLOSAT""/></Complemento>"), 7, "3.2")
+            "FechaTimbrado=""2012-05-06T07:10:00"" selloCFD=""SELLOCFD"" noCertificadoSAT=""00001000000100000000"" selloSAT=""SELLOSAT""/></Complemento>")
+        Dim o32 As CLS_gComprobanteInfo = CLS_IoXMLBAL.CreategComprobanteObject(s32, 7, "3.2")
+        Assert.Equal("IVA|16", String.Join("|", Assert.Single(CLS_IoXMLBAL.ImpuestosTrasladosComprobante(s32, 7, "3.2")).impuesto, CLS_IoXMLBAL.ImpuestosTrasladosComprobante(s32, 7, "3.2")(0).importe))
         Assert.Equal({"CD34AB12-0000-4000-8000-00000000ABCD", "00001000000100000000", "EMI010101AAA", "Pieza"}, {o32.UUID, o32.NoCertificadoSAT, o32.EmisorRFC, Assert.Single(o32.Detalle).Descripcion})
         Assert.Equal(New Date(2012, 5, 6, 7, 10, 0), o32.FechaTimbrado)
         Dim o22 As CLS_gComprobanteInfo = CLS_IoXMLBAL.CreategComprobanteObject(Archivo("http://www.sat.gob.mx/cfd/2", "2.2", ""), 7, "2.2")
