@@ -111,15 +111,4 @@ Public Class CLS_ComprobanteBALTests
         Assert.True(oBal.ExisteComprobante(Factura("3.2", "", "EMI010101AAA"), "eFact_Cfds_203108"))
         Assert.False(oBal.ExisteComprobante(Factura("3.2", "", "OTR010101AAA"), "eFact_Cfds_203108"))
     End Sub
-
-    <Fact>
-    Public Sub DaoInsertThenUpdate_WriteTheSameMonthlyBook()
-        Libro("eFact_Cfds_203107", GetType(CLS_ComprobanteDAO).GetFields().Where(Function(f) f.Name.StartsWith("C_FIELD_VALUE_")).Select(Function(f) CStr(f.GetValue(Nothing))))
-        Dim oDao As New CLS_ComprobanteDAO
-        Dim oInfo As New CLS_ComprobanteInfo With {.CFDXML = "<cfdi:Comprobante/>", .FolioSeries = "A", .FolioNumber = "106", .InvoiceDate = New Date(2031, 7, 15), .Total = 116}
-        oInfo.Id = oDao.Insert(oInfo, CType(Nothing, CLS_SqlCommandWithTransaction))
-        oInfo.Total = 232
-        Assert.Equal(oInfo.Id, oDao.Update(oInfo, CType(Nothing, CLS_SqlCommandWithTransaction)))
-        Assert.Equal(232D, CDec(oDb.Execute("SELECT Total FROM eFact_Cfds_203107 WHERE Id = @Id", New SqlClient.SqlParameter("@Id", oInfo.Id))))
-    End Sub
 End Class

@@ -1,5 +1,6 @@
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.DataLayer
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
+Imports LORVAVEX.PROCNASA.DataAccess
 
 ''' <summary>CLS_ComprobanteDAO: its column list, which every look-up of the invoice books selects, and issued invoices in the monthly eFact_Cfds_YYYYMM books.</summary>
 Public Class CLS_ComprobanteDAOTests
@@ -11,20 +12,21 @@ Public Class CLS_ComprobanteDAOTests
         oDb = Db
     End Sub
 
+    ' CLS_ComprobanteBAL.Save inserts an invoice and then updates it: both in the monthly book of its date.
     <Fact>
-    Public Sub Insert_WritesTheInvoiceIntoTheBookOfItsMonth()
-        Const sColumnas As String = "CertificateSerialNumber CFDXML DigitalSeal FolioApprovalNumber FolioNumber FolioApprovalYear FolioSeries OriginalString Version Email InvoiceDate " &
-            "OperationType SerieId OperationBookId OperationId ReceptorRfc ReceptorName ReceptorResponse SubTotal Descuento TasaIVA Iva IvaRetenido IsrRetenido Total IsCancelled IsSent " &
-            "NumeroControl NumeroOrden NumeroRemision Pedimento FechaPedimento Aduana IsPaid IsProgramado UUID FechaTimbrado EmisorClave EmisorRFC EmisorName Moneda Paridad ClaveCliente " &
-            "Departamento IsInGuardata IsValid IsCancelledInGuardata PSECFDI EstatusRelacion Sucursal TotalEnLetras CertificadoSAT TimbreDigital LugarExpedicion EstadoPagado " &
-            "EstatusCancelacion PSECFDICAN FolioCancelacion IDCliente AgrupacionId"
-        oDb.Execute("CREATE TABLE eFact_Cfds_203108 (Id INT IDENTITY(1,1) PRIMARY KEY, " & String.Join(", ", sColumnas.Split(" "c).Select(Function(c) c & " NVARCHAR(MAX) NULL")) & ")")
+    Public Sub InsertThenUpdate_WriteTheSameInvoiceInTheBookOfItsMonth()
+        Dim sColumnas = GetType(CLS_ComprobanteDAO).GetFields().Where(Function(f) f.Name.StartsWith("C_FIELD_VALUE_")).Select(Function(f) "[" & CStr(f.GetValue(Nothing)) & "] NVARCHAR(MAX) NULL")
+        oDb.Execute("CREATE TABLE eFact_Cfds_203108 (Id INT IDENTITY(1,1) PRIMARY KEY, " & String.Join(", ", sColumnas) & ")")
         oDb.Execute("INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'eFact_Cfds_203108', N'eFact_Cfds_203108', N'Id')")
 
-        Dim oInfo As New CLS_ComprobanteInfo With {.CFDXML = "basura<?xml version=""1.0""?><cfdi/>", .InvoiceDate = New Date(2031, 8, 5), .ReceptorRfc = "CLI010101AAA"}
-        Dim iId As Integer = New CLS_ComprobanteDAO().Insert(oInfo)
+        Dim oDao As New CLS_ComprobanteDAO
+        Dim oInfo As New CLS_ComprobanteInfo With {.CFDXML = "basura<?xml version=""1.0""?><cfdi/>", .InvoiceDate = New Date(2031, 8, 5), .ReceptorRfc = "CLI010101AAA", .Total = 116}
+        Dim iId As Integer = oDao.Insert(oInfo)
         Assert.Equal(iId, oInfo.Id)
         Assert.Equal({"CLI010101AAA", "<?xml version=""1.0""?><cfdi/>"}, {CStr(oDb.Execute("SELECT ReceptorRfc FROM eFact_Cfds_203108 WHERE Id = " & iId)), CStr(oDb.Execute("SELECT CFDXML FROM eFact_Cfds_203108 WHERE Id = " & iId))})
+        oInfo.Total = 232
+        Assert.Equal(iId, oDao.Update(oInfo, CType(Nothing, CLS_SqlCommandWithTransaction)))
+        Assert.Equal(232D, CDec(oDb.Execute("SELECT Total FROM eFact_Cfds_203108 WHERE Id = " & iId)))
     End Sub
 
     <Fact>
