@@ -76,18 +76,26 @@ static class TSql
         return s;
     }
 
+    // The positions of s, from 'from' on, that stand outside quotes and parentheses.
+    static IEnumerable<int> TopLevel(string s, int from)
+    {
+        int depth = 0;
+        bool quoted = false;
+        for (int i = from; i < s.Length; i++)
+        {
+            if (s[i] == '\'') quoted = !quoted;
+            else if (!quoted && s[i] is '(' or ')') depth += s[i] == '(' ? 1 : -1;
+            else if (!quoted && depth == 0) yield return i;
+        }
+    }
+
     // Splits a function's arguments at the commas outside parentheses and quotes.
     static List<string> Args(string s)
     {
         var list = new List<string>();
-        int depth = 0, from = 0;
-        bool quoted = false;
-        for (int i = 0; i < s.Length; i++)
-        {
-            if (s[i] == '\'') quoted = !quoted;
-            else if (!quoted && s[i] is '(' or ')') depth += s[i] == '(' ? 1 : -1;
-            else if (!quoted && depth == 0 && s[i] == ',') { list.Add(s[from..i]); from = i + 1; }
-        }
+        int from = 0;
+        foreach (var i in TopLevel(s, 0))
+            if (s[i] == ',') { list.Add(s[from..i]); from = i + 1; }
         list.Add(s[from..]);
         return list;
     }
@@ -97,19 +105,13 @@ static class TSql
     {
         var m = Regex.Match(s, @"^IF\b", I);
         if (!m.Success) return null;
-        int depth = 0;
-        bool quoted = false;
-        for (int i = m.Length; i < s.Length; i++)
-        {
-            if (s[i] == '\'') quoted = !quoted;
-            else if (!quoted && s[i] is '(' or ')') depth += s[i] == '(' ? 1 : -1;
-            else if (!quoted && depth == 0 && char.IsLetter(s[i]) && !(char.IsLetterOrDigit(s[i - 1]) || s[i - 1] is '_' or '@' or '[' or '.')
-                     && Regex.Match(s[i..], @"^[A-Za-z]+").Value.ToUpperInvariant() is var w && Array.IndexOf(Starts, w) >= 0)
+        foreach (var i in TopLevel(s, m.Length))
+            if (char.IsLetter(s[i]) && !(char.IsLetterOrDigit(s[i - 1]) || s[i - 1] is '_' or '@' or '[' or '.')
+                && Regex.Match(s[i..], @"^[A-Za-z]+").Value.ToUpperInvariant() is var w && Array.IndexOf(Starts, w) >= 0)
             {
                 var body = Regex.Match(s[i..], @"^BEGIN\b(.*)\bEND\s*;?\s*$", I);
                 return ("SELECT CASE WHEN " + Translate(s[m.Length..i], db) + " THEN 1 ELSE 0 END", body.Success ? body.Groups[1].Value : s[i..]);
             }
-        }
         return null;
     }
 
