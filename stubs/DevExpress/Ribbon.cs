@@ -136,8 +136,8 @@ namespace DevExpress.Utils
 
     public class Images : List<Image>
     {
-        private readonly Dictionary<int, string> keys = new Dictionary<int, string>();
-        public void SetKeyName(int index, string name) { keys[index] = name; }
+        /// <summary>The designer names each image; nothing here looks an image up by name.</summary>
+        public void SetKeyName(int index, string name) { }
     }
 }
 
