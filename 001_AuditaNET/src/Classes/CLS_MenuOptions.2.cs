@@ -1483,14 +1483,15 @@ namespace AuditaNET.Classes
                 case "ANRL":
                     AuditaNET.Forms.Utilerias.xANU340010 xANU340010Frm = new AuditaNET.Forms.Utilerias.xANU340010();
                     xANU340010Frm.isAuto = false;
-                    // Count is read before the null check on the next condition, so this option
-                    // expects a non-null list. Only "1" sets isAuto.
-                    if (m_ParameterList.Count > 0)
+                    // Only "1" sets isAuto.
+                    if (m_ParameterList != null && m_ParameterList.Count > 0)
                         xANU340010Frm.isAuto = m_ParameterList[0].ToString() == "1";
 
                     if (m_ParameterList != null && m_ParameterList.Count > 1)
                         if (int.Parse(base.ParameterList[1].ToString()) > 0)
                             VerifySelectProject(base.ParameterList[1].ToString());
+
+                    performForm(xANU340010Frm);
                     break;
                 case "TEST2":
 
