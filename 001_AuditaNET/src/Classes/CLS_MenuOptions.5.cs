@@ -195,7 +195,7 @@ namespace AuditaNET.Classes
                     // Obtiene los procesos del subconjunto
                     // de lo contrario, no se mostraran en la interfaz de
                     // del CLS_I_Subset.
-                    if (Info.Processes != null)
+                    if (Info.Processes == null)
                         Info.Processes = SubsetBal.GetSubsetProcessList(Info.Id);
 
                     LORVAVEX.MINETRA.WinForms.eBOOK.Forms.xEBC560013 subsetForm = new LORVAVEX.MINETRA.WinForms.eBOOK.Forms.xEBC560013(Info);
@@ -779,9 +779,9 @@ namespace AuditaNET.Classes
             }
 
 
-            catch
+            catch (Exception exp)
             {
-
+                MessageBox.Show(exp.Message);
             }
         }
 
