@@ -283,9 +283,9 @@ namespace AuditaNET.Classes
                     //Limpiamos la bitácora de comprobantes antiguos.
                     CLS_Bitacora_BAL lobjCLS_Bitacora_BAL = new CLS_Bitacora_BAL();
                     // The cutoff is today at midnight minus DiasAntiguedad days, so 30 cleans from
-                    // 30 days back. This method takes no absolute value, unlike
-                    // performBitacoraCleaningAlert.
-                    lobjCLS_Bitacora_BAL.CleanOldFromDate(DateTime.Now.Date.AddDays(-(lobjGeneral.DiasAntiguedad)));
+                    // 30 days back. As in performBitacoraCleaningAlert, the absolute value is
+                    // taken, so -30 gives the same cutoff.
+                    lobjCLS_Bitacora_BAL.CleanOldFromDate(DateTime.Now.Date.AddDays(-(Math.Abs(lobjGeneral.DiasAntiguedad))));
                     
                     CLS_AlertasConfigBAL lobjCLS_AlertasConfigBAL = new CLS_AlertasConfigBAL();
                     // Once cleaned, the alert is switched off (Activo = 0) so it stops being
