@@ -407,7 +407,7 @@ CREATE TABLE ComplementosPagosTraslado (
     OperacionId INT NULL
 )
 GO
--- gMaestra se busca también como eBook_gMaestra (CLS_gMaestraDAL.8) y MAESTRAS (CLS_gMaestraDAL.13).
+-- gMaestra se busca también como eBook_gMaestra (CLS_gMaestraDAL.Insert(info)) y MAESTRAS (CLS_gMaestraDAL.Update(info, Transaction)).
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'gMaestra', N'gMaestra', N'ID')
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'eBook_gMaestra', N'gMaestra', N'ID')
 INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'MAESTRAS', N'gMaestra', N'ID')

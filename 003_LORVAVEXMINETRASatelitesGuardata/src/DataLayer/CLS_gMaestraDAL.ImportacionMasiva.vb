@@ -1,7 +1,7 @@
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
 
 Namespace DataLayer
-    ''' <summary>Miembros de CLS_gMaestraDAL que usa la importación masiva (CLS_IoXMLBAL.11 y .12): impuestos del comprobante y el contador de la bitácora.</summary>
+    ''' <summary>Miembros de CLS_gMaestraDAL que usa la importación masiva (CLS_IoXMLBAL.ImportarXMLBULK e ImportarXMLBULKAndStatus): impuestos del comprobante y el contador de la bitácora.</summary>
     Partial Public Class CLS_gMaestraDAL
 
         ''' <summary>Contador de la bitácora en la carga por lotes, como los demás Id*.</summary>
