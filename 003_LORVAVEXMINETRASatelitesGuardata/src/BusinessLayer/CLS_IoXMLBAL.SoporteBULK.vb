@@ -3,7 +3,7 @@ Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
 Imports LORVAVEX.PROCNASA.DataAccess
 
 Namespace BusinessLayer
-    ''' <summary>Miembros de CLS_IoXMLBAL que usa la importación masiva (partes .11 y .12): descuentos del comprobante y estatus ante el SAT.</summary>
+    ''' <summary>Miembros de CLS_IoXMLBAL que usa la importación masiva (ImportarXMLBULK e ImportarXMLBULKAndStatus): descuentos del comprobante y estatus ante el SAT.</summary>
     Partial Public Class CLS_IoXMLBAL
 
         ''' <summary>El descuento del CFDI 3.3/4.0 (GetDescuentoZalrevik) en pesos: por el tipo de cambio cuando la moneda es USD.</summary>
@@ -71,9 +71,9 @@ Namespace BusinessLayer
         End Property
 
         ''' <summary>
-        ''' Columnas del renglón de importación en el orden en que la importación con estatus (parte .12) las lee por
+        ''' Columnas del renglón de importación en el orden en que la importación con estatus (ImportarXMLBULKAndStatus) las lee por
         ''' posición: 1 mensaje, 5 estatus, 10 ruta del XML, 12 RFC de la empresa, 13 y 16 fecha y estatus ante el SAT,
-        ''' 17 estructura; luego las que leen por nombre la parte .11 y CreategMaestraObject.
+        ''' 17 estructura; luego las que leen por nombre ImportarXMLBULK y CreategMaestraObject.
         ''' </summary>
         Private Shared ReadOnly ColumnasImportacion() As String = {ColumnasComprobante.NOMBRE, ColumnasComprobante.MESSAGE_ERROR, ColumnasComprobante.VERSION, "uuid",
             ColumnasComprobante.FOLIO, ColumnasComprobante.STATUS, ColumnasComprobante.SERIE, ColumnasComprobante.FISCAL_EMISOR, ColumnasComprobante.FISCAL_RECEPTOR,

@@ -10,7 +10,7 @@ Namespace BusinessLayer
         Public Const CampoMensaje As String = ColumnasComprobante.MESSAGE_ERROR
         Public Const CampoVersion As String = ColumnasComprobante.VERSION
         Public Const CampoUUID As String = "uuid"
-        ''' <summary>La estructura de libros adicionales del archivo (la parte .11 la lee como "Estructura").</summary>
+        ''' <summary>La estructura de libros adicionales del archivo (ImportarXMLBULK la lee como "Estructura").</summary>
         Public Const CampoMensajeEstatus As String = "Estructura"
         ''' <summary>La ruta del XML: la que se borra y la que se pasa a FillAdditionalBooks.</summary>
         Public Const CadenaOriginal As String = ColumnasComprobante.ARCHIVO
