@@ -52,7 +52,7 @@ Partial Public Class CLS_gMaestraBALTests
     End Sub
 End Class
 
-''' <summary>CLS_gMaestraBAL.4 and .7: status change, SAT page, book schema.</summary>
+''' <summary>CLS_gMaestraBAL's status change, SAT page and book schema.</summary>
 Partial Public Class CLS_gMaestraBALTests
 
     <Fact>

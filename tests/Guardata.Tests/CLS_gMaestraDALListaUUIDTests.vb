@@ -3,7 +3,7 @@ Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.DataLayer
 Imports LORVAVEX.PROCNASA.DataAccess
 
 ''' <summary>The batch-import members of CLS_gMaestraDAL: UUID look-ups and the books list.</summary>
-Public Class CLS_gMaestraDALB3Tests
+Public Class CLS_gMaestraDALListaUUIDTests
     Implements IClassFixture(Of SqlServerFixture)
 
     Public Sub New(ByVal Db As SqlServerFixture)
