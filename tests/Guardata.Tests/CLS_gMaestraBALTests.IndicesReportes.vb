@@ -85,6 +85,6 @@ Partial Public Class CLS_gMaestraBALTests
         Assert.Equal({0, 0}, {dtE.Rows.Count, dtD.Rows.Count})
         Assert.True(dtE.Columns.Contains("IdgMaestra") AndAlso Not dtE.Columns.Contains("ComprobanteId"))
         Assert.True(dtD.Columns.Contains("ComprobanteId") AndAlso Not dtD.Columns.Contains("IdgMaestra"))
-        Assert.ThrowsAny(Of Exception)(Function() oBal.GetTableSchemaG("NoExisteC2", "E"))
+        Assert.ThrowsAny(Of Exception)(Function() oBal.GetTableSchemaG("NoExisteLibro", "E"))
     End Sub
 End Class
