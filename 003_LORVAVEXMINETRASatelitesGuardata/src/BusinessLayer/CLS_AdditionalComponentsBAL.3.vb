@@ -55,7 +55,7 @@ Partial Public Class CLS_AdditionalComponentsBAL
             For Each v_eProductSupplier_gv_tf In LoTemplateObject.Fields
                 If feFields.Contains(v_eProductSupplier_gv_tf.FieldName) Then
                     TagValue = v_eProductSupplier_gv_tf.FieldName
-                    Select Case CStr(TagValue)
+                    Select Case TagValue
 
                         Case CLS_TemplateFields.eProductSupplier.Code
                             ' Fields are stacked 20 units apart starting at Y = 5 (5, 25, 45 …

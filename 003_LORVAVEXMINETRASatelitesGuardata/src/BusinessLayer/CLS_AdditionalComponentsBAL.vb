@@ -196,10 +196,10 @@ Namespace BusinessLayer
                     Dim conValue As [String]() = New [String]() {"P_Id", "RFC", "Domicilio FISCAL 1", "Subtotal", "Total", "Impuestos Trasladados Total IVA", "SerieFolio"}
 
                     For Each fld As CLS_Template_Fields In .Fields
-                        If conValue.Contains(CStr(fld.FieldName)) = True Then
+                        If conValue.Contains(fld.FieldName) = True Then
                             ' Each field sits 20 units below the previous one, from Y 5 to Y 125,
                             ' and its tab index follows the order of the list, 1 to 7.
-                            Select Case CStr(fld.FieldName)
+                            Select Case fld.FieldName
                                 Case "P_Id"
                                     fld.Coord_Y = 5
                                     fld.TabIndex = 1
@@ -244,7 +244,7 @@ Namespace BusinessLayer
 
                             ' P_Id and the fiscal address are shown but cannot be edited in the
                             ' view.
-                            If CStr(fld.FieldName) = "P_Id" OrElse CStr(fld.FieldName) = "Domicilio FISCAL 1" Then
+                            If fld.FieldName = "P_Id" OrElse fld.FieldName = "Domicilio FISCAL 1" Then
                                 fld.Read_Only = True
                             End If
                         Else

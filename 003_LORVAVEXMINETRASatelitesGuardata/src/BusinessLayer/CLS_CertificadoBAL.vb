@@ -453,7 +453,7 @@ Public Class CLS_CertificadoBAL
                     )
                 Dim lastfd As Date
                 If Not pvInfo Is Nothing Then
-                    lastfd = CDate(New Date(pvInfo.FechaValue.Year, pvInfo.FechaValue.Month, pvInfo.FechaValue.Day))
+                    lastfd = New Date(pvInfo.FechaValue.Year, pvInfo.FechaValue.Month, pvInfo.FechaValue.Day)
                 End If
                 If pvInfo Is Nothing OrElse lastfd <> New Date(Now.Year, Now.Month, Now.Day) Then
                     Try

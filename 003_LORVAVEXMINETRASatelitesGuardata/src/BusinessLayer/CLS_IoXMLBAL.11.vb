@@ -115,7 +115,7 @@ Namespace BusinessLayer
                                         ' at 2000 stops at iU = 500. The progress event above
                                         ' fires before this check.
                                         If i + iU = Files.Count Then Exit For
-                                        Dim fInfo = DirectCast(Files.Item(i + iU), IO.FileInfo)
+                                        Dim fInfo = Files.Item(i + iU)
 
                                         ' A file whose UUID cannot be read is only counted in
                                         ' ErrorCount. It gets no row, no UI update and no detail
@@ -321,7 +321,7 @@ Namespace BusinessLayer
                                                         Dim uuidBase As String = MaestraInf.uuid
                                                         For i_C As Integer = 0 To PagoList.Count - 1 Step 1
                                                             Dim list As List(Of CLS_Pago) = New List(Of CLS_Pago)
-                                                            list.Add(DirectCast(PagoList(i_C), CLS_Pago))
+                                                            list.Add(PagoList(i_C))
                                                             If i_C > 0 Then
                                                                 MaestraInf.uuid = String.Format("{0}|{1}", uuidBase, i_C.ToString())
                                                                 FactInf.UUID = String.Format("{0}|{1}", uuidBase, i_C.ToString())

@@ -78,7 +78,7 @@ Namespace BusinessLayer
                     End If
 
 
-                    .NoCertificadoSAT = CStr(ds.Tables("TimbreFiscalDigital").Rows(0)("NoCertificadoSAT").ToString)
+                    .NoCertificadoSAT = ds.Tables("TimbreFiscalDigital").Rows(0)("NoCertificadoSAT").ToString
                     .Confirmacion = Comprobante.Confirmacion
 
                     .CfdiRelacionadoTipoRelacion = Comprobante.CfdiRelacionados.TipoRelacion
@@ -102,12 +102,12 @@ Namespace BusinessLayer
                     .ReceptorResidenciafiscal = Comprobante.Receptor.ResidenciaFiscal
                     .ReceptorNumregidtrib = Comprobante.Receptor.NumRegIdTrib
                     .ReceptorUsoCFDI = Comprobante.Receptor.UsoCFDI
-                    .SelloCFD = CStr(ds.Tables("TimbreFiscalDigital").Rows(0)("SelloCFD").ToString)
-                    .SelloSAT = CStr(ds.Tables("TimbreFiscalDigital").Rows(0)("SelloSAT").ToString)
+                    .SelloCFD = ds.Tables("TimbreFiscalDigital").Rows(0)("SelloCFD").ToString
+                    .SelloSAT = ds.Tables("TimbreFiscalDigital").Rows(0)("SelloSAT").ToString
                     .Serie = Comprobante.Serie
                     .Subtotal = Comprobante.Subtotal
                     .Total = Comprobante.Total
-                    .UUID = CStr(ds.Tables("TimbreFiscalDigital").Rows(0)("UUID").ToString)
+                    .UUID = ds.Tables("TimbreFiscalDigital").Rows(0)("UUID").ToString
                     .Detalle = GetConceptos3_3(ds)
 
                 End With

@@ -84,8 +84,8 @@ Namespace DataLayer
                     ' stored value instead of overwriting it.
                     If .FechaTimbrado > #1/1/1950# Then FieldsValues.Add(New CLS_FieldValues("FechaTimbrado", CStr(.FechaTimbrado), ModEnums.FieldType.Date))
                     FieldsValues.Add(New CLS_FieldValues("EmisorClave", .EmisorClave, ModEnums.FieldType.None))
-                    FieldsValues.Add(New CLS_FieldValues("EmisorRFC", CStr(.EmisorRFC), ModEnums.FieldType.None))
-                    FieldsValues.Add(New CLS_FieldValues("EmisorNombre", CStr(.EmisorName), ModEnums.FieldType.None))
+                    FieldsValues.Add(New CLS_FieldValues("EmisorRFC", .EmisorRFC, ModEnums.FieldType.None))
+                    FieldsValues.Add(New CLS_FieldValues("EmisorNombre", .EmisorName, ModEnums.FieldType.None))
                     FieldsValues.Add(New CLS_FieldValues("Moneda", .Moneda, ModEnums.FieldType.None))
                     FieldsValues.Add(New CLS_FieldValues("Paridad", CStr(.Paridad), ModEnums.FieldType.Int))
                     FieldsValues.Add(New CLS_FieldValues("ClienteClave", .ClaveCliente, ModEnums.FieldType.None))

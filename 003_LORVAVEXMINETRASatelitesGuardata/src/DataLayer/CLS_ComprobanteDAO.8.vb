@@ -119,7 +119,7 @@ Namespace DataLayer
                 ' The issuer RFC must match as well as the UUID. Quotes in both values are doubled
                 ' so they stay inside their literals.
                 Dim strSQL As String = String.Format("Select * from {0} Where UUID='{1}' and EmisorRFC='{2}'", _
-                                                     HBookName, Replace(ComprobanteInfo.UUID, "'", "''"), Replace(CStr(ComprobanteInfo.EmisorRFC), "'", "''"))
+                                                     HBookName, Replace(ComprobanteInfo.UUID, "'", "''"), Replace(ComprobanteInfo.EmisorRFC, "'", "''"))
 
                 ' Unlike the other lookups, this query has no Cancelado filter, so a cancelled
                 ' invoice can be returned.
@@ -282,12 +282,12 @@ Namespace DataLayer
                             sbComprobantes.Append(String.Format(CONST_SQL_CONDICION_AND, "ClaveEmisor", sqlEscape(.EmisorClave)))
                         End If
 
-                        If String.Compare(CStr(ComprobanteInfo.EmisorRFC), CStr(Clon.EmisorRFC), True) <> 0 Then
-                            sbComprobantes.Append(String.Format(CONST_SQL_CONDICION_AND, "EmisorRFC", sqlEscape(CStr(.EmisorRFC))))
+                        If String.Compare(ComprobanteInfo.EmisorRFC, Clon.EmisorRFC, True) <> 0 Then
+                            sbComprobantes.Append(String.Format(CONST_SQL_CONDICION_AND, "EmisorRFC", sqlEscape(.EmisorRFC)))
                         End If
 
-                        If String.Compare(CStr(ComprobanteInfo.EmisorName), CStr(Clon.EmisorName), True) <> 0 Then
-                            sbComprobantes.Append(String.Format(CONST_SQL_CONDICION_AND, "EmisorName", sqlEscape(CStr(.EmisorName))))
+                        If String.Compare(ComprobanteInfo.EmisorName, Clon.EmisorName, True) <> 0 Then
+                            sbComprobantes.Append(String.Format(CONST_SQL_CONDICION_AND, "EmisorName", sqlEscape(.EmisorName)))
                         End If
 
                         If String.Compare(ComprobanteInfo.Moneda, Clon.Moneda, True) <> 0 Then
