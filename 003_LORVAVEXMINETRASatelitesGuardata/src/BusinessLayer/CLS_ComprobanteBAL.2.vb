@@ -225,13 +225,13 @@ Namespace BusinessLayer
 
                                 ' The placeholder is built from the table name and the column
                                 ' name, so two tables may share a column name without clashing.
-                                Dim GetVariable As String = String.Format(s.a(538305661), currentDatatable.TableName.ToString, currentColumn.ColumnName.ToString)
+                                Dim GetVariable As String = String.Format(s.a(538305661), currentDatatable.TableName, currentColumn.ColumnName)
                                 ' Only row 0 is read, and any further rows are ignored.
                                 ' DBNull.ToString() gives an empty string, so null fields erase
                                 ' their placeholder.
                                 Dim GetValue As String = currentDatatable.Rows(0)(currentColumn.ColumnName).ToString()
 
-                                StringVariable = StringVariable.Replace(GetVariable.ToString().Trim, GetValue.ToString)
+                                StringVariable = StringVariable.Replace(GetVariable.Trim, GetValue)
 
                             End If
 

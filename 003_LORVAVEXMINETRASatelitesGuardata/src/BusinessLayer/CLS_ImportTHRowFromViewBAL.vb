@@ -457,7 +457,7 @@ Public Class CLS_ImportTHRowFromViewBAL
 
                     If (IsNumeric(Val(SafeValue))) Then
                         ''Return decimal value
-                        Return New Decimal(Val(SafeValue.ToString().Trim()))
+                        Return New Decimal(Val(SafeValue.Trim()))
                     End If
 
                     Throw New Exception(String.Format("The value at position {0} is not of numeric type", Position))

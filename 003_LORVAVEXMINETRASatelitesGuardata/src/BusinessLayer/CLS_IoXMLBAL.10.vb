@@ -55,10 +55,10 @@ Partial Public Class CLS_IoXMLBAL
                         ' The match is a case-insensitive substring test on the qualified name, so
                         ' prefixed names and any longer name containing the tag text also match.
                         ' Only direct children of the root are scanned.
-                        If InStr(xPago.Name.ToString.ToUpper, My.Resources.CDFXMLNODOTAG_PAGO10.ToUpper) > 0 Then
+                        If InStr(xPago.Name.ToUpper, My.Resources.CDFXMLNODOTAG_PAGO10.ToUpper) > 0 Then
                             If xPago.HasChildNodes Then
                                 For Each xConceptos In xPago.ChildNodes
-                                    If InStr(xConceptos.Name.ToString.ToUpper, My.Resources.CDFXMLNODOTAG_DOCTORELACIONADO.ToUpper) > 0 Or InStr(xConceptos.Name.ToString.ToUpper, My.Resources.CDFXMLNODOTAG_DOCTORELACIONADO10.ToUpper) > 0 Then
+                                    If InStr(xConceptos.Name.ToUpper, My.Resources.CDFXMLNODOTAG_DOCTORELACIONADO.ToUpper) > 0 Or InStr(xConceptos.Name.ToUpper, My.Resources.CDFXMLNODOTAG_DOCTORELACIONADO10.ToUpper) > 0 Then
                                         Return True
                                     Else
                                         xPago.RemoveChild(xConceptos)
@@ -67,13 +67,13 @@ Partial Public Class CLS_IoXMLBAL
                             End If
                         End If
 
-                        If InStr(xPago.Name.ToString.ToUpper, My.Resources.CDFXMLNODOTAG_PAGOS.ToUpper) > 0 Then
+                        If InStr(xPago.Name.ToUpper, My.Resources.CDFXMLNODOTAG_PAGOS.ToUpper) > 0 Then
                             If xPago.HasChildNodes Then
                                 For Each xConcepto In xPago.ChildNodes
-                                    If InStr(xConcepto.Name.ToString.ToUpper, My.Resources.CDFXMLNODOTAG_PAGO10.ToUpper) > 0 Then
+                                    If InStr(xConcepto.Name.ToUpper, My.Resources.CDFXMLNODOTAG_PAGO10.ToUpper) > 0 Then
                                         If xConcepto.HasChildNodes Then
                                             For Each xImpuestosTrasladados In xConcepto.ChildNodes
-                                                If InStr(xImpuestosTrasladados.Name.ToString.ToUpper, My.Resources.CDFXMLNODOTAG_DOCTORELACIONADO.ToUpper) > 0 Then
+                                                If InStr(xImpuestosTrasladados.Name.ToUpper, My.Resources.CDFXMLNODOTAG_DOCTORELACIONADO.ToUpper) > 0 Then
                                                     xConcepto.RemoveChild(xImpuestosTrasladados)
                                                 End If
                                             Next
@@ -141,7 +141,7 @@ Partial Public Class CLS_IoXMLBAL
                 With xmlDocumentNode
                     For Each xRecepcionPago In .ChildNodes
 
-                        If InStr(xRecepcionPago.Name.ToString.ToUpper, My.Resources.CDFXMLNODOTAG_PAGO10.ToUpper) > 0 Then
+                        If InStr(xRecepcionPago.Name.ToUpper, My.Resources.CDFXMLNODOTAG_PAGO10.ToUpper) > 0 Then
                             If xRecepcionPago.HasChildNodes Then
                                 xconceptoscount = xRecepcionPago.ChildNodes.Count
                                 ' The inner pass runs as many times as the node had children when
@@ -151,10 +151,10 @@ Partial Public Class CLS_IoXMLBAL
                                         ' Because this is a substring test, "PAGO10:PAGOS"
                                         ' contains "PAGO10:PAGO", so a Pagos child also triggers
                                         ' the early return.
-                                        If InStr(xConceptos.Name.ToString.ToUpper, My.Resources.CDFXMLNODOTAG_PAGO10.ToUpper) > 0 Or InStr(xConceptos.Name.ToString.ToUpper, "pago10:pago".ToUpper) > 0 Then
+                                        If InStr(xConceptos.Name.ToUpper, My.Resources.CDFXMLNODOTAG_PAGO10.ToUpper) > 0 Or InStr(xConceptos.Name.ToUpper, "pago10:pago".ToUpper) > 0 Then
                                             Return True
                                         Else
-                                            If Not (InStr(xConceptos.Name.ToString.ToUpper, "pago10:Pagos".ToUpper) > 0 Or InStr(xConceptos.Name.ToString.ToUpper, My.Resources.CDFXMLNodoTag_TimbreFiscal.ToUpper) > 0) Then
+                                            If Not (InStr(xConceptos.Name.ToUpper, "pago10:Pagos".ToUpper) > 0 Or InStr(xConceptos.Name.ToUpper, My.Resources.CDFXMLNodoTag_TimbreFiscal.ToUpper) > 0) Then
                                                 xRecepcionPago.RemoveChild(xConceptos)
                                             End If
                                         End If
@@ -164,15 +164,15 @@ Partial Public Class CLS_IoXMLBAL
                             End If
                         End If
 
-                        If InStr(xRecepcionPago.Name.ToString.ToUpper, My.Resources.CDFXMLNODOTAG_PAGOS.ToUpper) > 0 Then
+                        If InStr(xRecepcionPago.Name.ToUpper, My.Resources.CDFXMLNODOTAG_PAGOS.ToUpper) > 0 Then
                             If xRecepcionPago.HasChildNodes Then
                                 For Each xConcepto In xRecepcionPago.ChildNodes
-                                    If InStr(xConcepto.Name.ToString.ToUpper, My.Resources.CDFXMLNODOTAG_PAGO10.ToUpper) > 0 Then
+                                    If InStr(xConcepto.Name.ToUpper, My.Resources.CDFXMLNODOTAG_PAGO10.ToUpper) > 0 Then
                                         If xConcepto.HasChildNodes Then
                                             For Each xImpuestosTrasladados In xConcepto.ChildNodes
                                                 ' Both the resource tag and the literal prefixed
                                                 ' name are accepted for the related-document node.
-                                                If InStr(xImpuestosTrasladados.Name.ToString.ToUpper, My.Resources.CDFXMLNODOTAG_DOCTORELACIONADO.ToUpper) > 0 Or InStr(xImpuestosTrasladados.Name.ToString.ToUpper, "pago10:doctoRelacionado".ToUpper) > 0 Then
+                                                If InStr(xImpuestosTrasladados.Name.ToUpper, My.Resources.CDFXMLNODOTAG_DOCTORELACIONADO.ToUpper) > 0 Or InStr(xImpuestosTrasladados.Name.ToUpper, "pago10:doctoRelacionado".ToUpper) > 0 Then
                                                     xConcepto.RemoveChild(xImpuestosTrasladados)
                                                 End If
                                             Next

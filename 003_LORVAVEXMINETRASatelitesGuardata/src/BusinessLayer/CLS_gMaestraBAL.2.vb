@@ -390,7 +390,7 @@ Namespace BusinessLayer
                             DataValue = DataValue.Replace("-", "")
                         End If
 
-                        FileName = FileName.Replace(KeyName.ToString.Trim.ToUpper, DataValue.ToString.Trim)
+                        FileName = FileName.Replace(KeyName.Trim.ToUpper, DataValue.Trim)
                     Next
 
                     Return FileName

@@ -111,10 +111,10 @@ Namespace DataLayer
 		Public Function GetDBTable(BookName As String, Fields As String, Optional Filters As String = "") As DataTable
 			Try
 				Dim cls_maestra As New eBOOK.DataLayer.CLS_MAESTRA With {.ConnectionString = ConnectionString}
-				Dim TableName As String = cls_maestra.GetHeaderTableName(BookName.ToString.Trim)
+				Dim TableName As String = cls_maestra.GetHeaderTableName(BookName.Trim)
 				Dim FiltersStr As String = String.Empty
-				If (Not String.IsNullOrEmpty(Filters.ToString.Trim)) Then FiltersStr = String.Format(s.a(538204369), Filters)
-				Return SqlHelper.ExecuteDatatable(String.Format(s.a(538204366), Fields.ToString.Trim, TableName.ToString.Trim, FiltersStr), ConnectionString)
+				If (Not String.IsNullOrEmpty(Filters.Trim)) Then FiltersStr = String.Format(s.a(538204369), Filters)
+				Return SqlHelper.ExecuteDatatable(String.Format(s.a(538204366), Fields.Trim, TableName.Trim, FiltersStr), ConnectionString)
 			Catch ex As Exception
 				Return Nothing
 			End Try

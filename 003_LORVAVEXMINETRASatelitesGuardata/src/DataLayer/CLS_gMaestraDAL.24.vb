@@ -152,11 +152,11 @@ Partial Public Class CLS_gMaestraDAL
                 adapetrGasO.Fill(ds, sSelect)
                 dtGastos = ds.Tables(0)
             Catch ex As Exception
-                MessageBox.Show(ex.Message.ToString())
+                MessageBox.Show(ex.Message)
                 dtGastos = Nothing
             End Try
         Catch ex As Exception
-            MessageBox.Show(ex.Message.ToString())
+            MessageBox.Show(ex.Message)
             dtGastos = Nothing
         End Try
 
@@ -297,7 +297,7 @@ Partial Public Class CLS_gMaestraDAL
             ImportarFenreVikGuardataTest = ds.Tables(0)
         Catch ex As Exception
             conn.Close()
-            MessageBox.Show(ex.Message.ToString())
+            MessageBox.Show(ex.Message)
             ImportarFenreVikGuardataTest = Nothing
         End Try
     End Function
