@@ -432,8 +432,7 @@ Namespace BusinessLayer
         ''' </summary>
         Public Function GetPagos(FechaInicio As Date, FechaFin As Date, ByVal TypeDate As Boolean, ByVal Filter As String) As DataTable
             Try
-                Dim dt As DataTable = _ComplementoPagosDAL.GetPagos(FechaInicio, FechaFin, TypeDate, Filter)
-                Return dt
+                Return _ComplementoPagosDAL.GetPagos(FechaInicio, FechaFin, TypeDate, Filter)
             Catch ex As Exception
                 Throw New Exception(String.Format(Assembly.c.s.a(538305444), ex.Message))
             End Try

@@ -46,8 +46,7 @@ Namespace BusinessLayer
             Try
                 ' Uses the stored DAO without creating one, so a method that assigns
                 ' m_ComprobanteDAO must run first on this instance.
-                Dim dt As DataTable = m_ComprobanteDAO.GetAllComprobantesTable
-                Return dt
+                Return m_ComprobanteDAO.GetAllComprobantesTable
             Catch ex As Exception
                 Throw ex
             End Try

@@ -273,8 +273,7 @@ Partial Public Class CLS_ComprobanteBAL
     Public Function ReconstruirPrefactura(BookID As Integer, ValorUnitario As Decimal, NoIdentificacion As String, NUMDOC As Integer)
         Try
             m_ComprobanteDAO = New DataLayer.CLS_ComprobanteDAO
-            Dim Resulatdo = m_ComprobanteDAO.ReconstruirPrefactura(BookID, ValorUnitario, NoIdentificacion, NUMDOC)
-            Return Resulatdo
+            Return m_ComprobanteDAO.ReconstruirPrefactura(BookID, ValorUnitario, NoIdentificacion, NUMDOC)
         Catch
             Throw
         End Try
@@ -283,8 +282,7 @@ Partial Public Class CLS_ComprobanteBAL
     Public Function GetCresfact06(NumControl As String, BookId As Integer, SeriesFolios As String) As String
         Try
             m_ComprobanteDAO = New DataLayer.CLS_ComprobanteDAO
-            Dim Resultado = m_ComprobanteDAO.GetCresfact06(NumControl, BookId, SeriesFolios)
-            Return Resultado
+            Return m_ComprobanteDAO.GetCresfact06(NumControl, BookId, SeriesFolios)
         Catch ex As Exception
 
             Throw New Exception(String.Format("Ocurrio un error al recuperar las cantidades, Causa:{0}", ex.Message))
@@ -355,8 +353,7 @@ Partial Public Class CLS_ComprobanteBAL
 
     Public Function GetXml(ComprobanteInfo As CLS_ComprobanteInfo) As String
         Try
-            Dim result As String = m_ComprobanteDAO.GetXml(ComprobanteInfo)
-            Return result
+            Return m_ComprobanteDAO.GetXml(ComprobanteInfo)
         Catch ex As Exception
             Throw New Exception(String.Format("Error al consultar el XMl, Detalle:{0}", ex.Message))
         End Try
@@ -364,8 +361,7 @@ Partial Public Class CLS_ComprobanteBAL
 
     Public Function GetXml(UUID As String, BookId As Integer) As String
         Try
-            Dim result As String = m_ComprobanteDAO.GetXml(UUID, BookId)
-            Return result
+            Return m_ComprobanteDAO.GetXml(UUID, BookId)
         Catch ex As Exception
             Throw New Exception(String.Format("Error al consultar el XMl, Detalle:{0}", ex.Message))
         End Try
@@ -373,8 +369,7 @@ Partial Public Class CLS_ComprobanteBAL
 
     Public Function GetXml(UUID As String) As String
         Try
-            Dim result As String = m_ComprobanteDAO.GetXml(UUID)
-            Return result
+            Return m_ComprobanteDAO.GetXml(UUID)
         Catch ex As Exception
             Throw New Exception(String.Format("Error al consultar el XMl, Detalle:{0}", ex.Message))
         End Try
@@ -382,8 +377,7 @@ Partial Public Class CLS_ComprobanteBAL
 
     Public Function GetXmlAcuseCancelado(ComprobanteInfo As CLS_ComprobanteInfo) As String
         Try
-            Dim result As String = m_ComprobanteDAO.GetXmlAcuseCancelado(ComprobanteInfo)
-            Return result
+            Return m_ComprobanteDAO.GetXmlAcuseCancelado(ComprobanteInfo)
         Catch ex As Exception
             Throw New Exception(String.Format("Error al consultar el XMl del acuse de cancelado, Detalle:{0}", ex.Message))
         End Try
@@ -391,8 +385,7 @@ Partial Public Class CLS_ComprobanteBAL
 
     Public Function GetXmlAcuseCancelado(UUID As String, BookId As Integer) As String
         Try
-            Dim result As String = m_ComprobanteDAO.GetXmlAcuseCancelado(UUID, BookId)
-            Return result
+            Return m_ComprobanteDAO.GetXmlAcuseCancelado(UUID, BookId)
         Catch ex As Exception
             Throw New Exception(String.Format("Error al consultar el XMl del acuse de cancelado, Detalle:{0}", ex.Message))
         End Try
@@ -400,8 +393,7 @@ Partial Public Class CLS_ComprobanteBAL
 
     Public Function GetXmlAcuseCancelado(UUID As String) As String
         Try
-            Dim result As String = m_ComprobanteDAO.GetXmlAcuseCancelado(UUID)
-            Return result
+            Return m_ComprobanteDAO.GetXmlAcuseCancelado(UUID)
         Catch ex As Exception
             Throw New Exception(String.Format("Error al consultar el XMl del acuse de cancelado, Detalle:{0}", ex.Message))
         End Try
@@ -409,8 +401,7 @@ Partial Public Class CLS_ComprobanteBAL
 
     Public Function GetAyudaPagosCancelados(RFCCliente As String) As DataTable
         Try
-            Dim result As DataTable = m_ComprobanteDAO.GetAyudaPagosCancelados(RFCCliente)
-            Return result
+            Return m_ComprobanteDAO.GetAyudaPagosCancelados(RFCCliente)
         Catch
         End Try
     End Function

@@ -18,8 +18,7 @@ Partial Public Class CLS_gMaestraBAL
 
     Public Overridable Function GetEntityObjects() As List(Of CLS_gMaestraInfo)
         Try
-            Dim entityObjectList As List(Of CLS_gMaestraInfo) = fp.GetEntityObjects()
-            Return entityObjectList
+            Return fp.GetEntityObjects()
         Catch ex As System.Exception
             Throw New System.Exception(ex.Message)
         End Try
@@ -28,8 +27,7 @@ Partial Public Class CLS_gMaestraBAL
 
     Public Function GetEntityObjectsByUUID(ByVal UUID As String) As CLS_gMaestraInfo
         Try
-            Dim entityObjectList As CLS_gMaestraInfo = fp.GetEntityObjectsByUUID(UUID)
-            Return entityObjectList
+            Return fp.GetEntityObjectsByUUID(UUID)
         Catch ex As System.Exception
             Throw New System.Exception(ex.Message)
         End Try
@@ -37,16 +35,14 @@ Partial Public Class CLS_gMaestraBAL
 
     Public Function GetEntityObjectByUUID(ByVal UUID As String, ByVal conn As String) As CLS_gMaestraInfo
         Try
-            Dim entityObjectList As CLS_gMaestraInfo = fp.GetEntityObjectsByUUID(UUID, conn)
-            Return entityObjectList
+            Return fp.GetEntityObjectsByUUID(UUID, conn)
         Catch ex As System.Exception
             Throw New System.Exception(ex.Message)
         End Try
     End Function
     Public Function GetEntityObjectsByUUID(ByVal UUID As String, ByVal conn As String) As CLS_gMaestraInfo
         Try
-            Dim entityObjectList As CLS_gMaestraInfo = fp.GetEntityObjectsByUUID(UUID, conn)
-            Return entityObjectList
+            Return fp.GetEntityObjectsByUUID(UUID, conn)
         Catch ex As System.Exception
             Throw New System.Exception(ex.Message)
         End Try
@@ -63,8 +59,7 @@ Partial Public Class CLS_gMaestraBAL
     ''' </summary>
     Public Function GetEntityObjectsbyMesAño_MISATIX(ByVal Mes As String, ByVal Anio As Integer, ByVal IncludeXML As Boolean, ByVal FieldName As CLS_gMaestraInfo.FieldNames, Optional Origen As String = "Clientes,Proveedores,Recibos de Nómina") As List(Of CLS_gMaestraInfo)
         Try
-            Dim entityObjectList As List(Of CLS_gMaestraInfo) = gMaestraDAL.GetEntityObjectsbyMesAño_MISATIX(Mes, Anio, IncludeXML, FieldName, Origen)
-            Return entityObjectList
+            Return gMaestraDAL.GetEntityObjectsbyMesAño_MISATIX(Mes, Anio, IncludeXML, FieldName, Origen)
         Catch ex As System.Exception
             Throw New System.Exception(ex.Message)
         End Try
@@ -72,8 +67,7 @@ Partial Public Class CLS_gMaestraBAL
 
     Public Function GetEntityObjectsByUUID(ByVal UUID As String, ByVal FieldName As CLS_gMaestraInfo.FieldNames) As CLS_gMaestraInfo
         Try
-            Dim entityObjectList As CLS_gMaestraInfo = gMaestraDAL.GetEntityObjectsByUUID(UUID, FieldName)
-            Return entityObjectList
+            Return gMaestraDAL.GetEntityObjectsByUUID(UUID, FieldName)
         Catch ex As System.Exception
             Throw New System.Exception(ex.Message)
         End Try
@@ -103,8 +97,7 @@ Partial Public Class CLS_gMaestraBAL
 
     Public Function GetEntityObjectsbyMesAñoDt(ByVal Mes As String, ByVal Anio As Integer) As DataTable
         Try
-            Dim Dt As DataTable = fp.GetEntityObjectsbyMesAñoDt(Mes, Anio)
-            Return Dt
+            Return fp.GetEntityObjectsbyMesAñoDt(Mes, Anio)
         Catch ex As System.Exception
             Throw New System.Exception(ex.Message)
         End Try
@@ -112,8 +105,7 @@ Partial Public Class CLS_gMaestraBAL
 
     Public Function GetEntityObjectsbyMesAñoDt(ByVal Mes As String, ByVal Anio As Integer, ByVal FieldName As CLS_gMaestraInfo.FieldNames) As DataTable
         Try
-            Dim Dt As DataTable = gMaestraDAL.GetEntityObjectsbyMesAñoDt(Mes, Anio, FieldName)
-            Return Dt
+            Return gMaestraDAL.GetEntityObjectsbyMesAñoDt(Mes, Anio, FieldName)
         Catch ex As System.Exception
             Throw New System.Exception(ex.Message)
         End Try

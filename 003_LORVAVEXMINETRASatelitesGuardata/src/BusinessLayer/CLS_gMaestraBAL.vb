@@ -582,8 +582,7 @@ Partial Public Class CLS_gMaestraBAL
 
     Public Function GetTaxes(ByVal FechaInicial As Date, ByVal FechaFinal As Date) As DataTable
         Try
-            Dim dt As DataTable = gMaestraDAL.GetTaxes(FechaInicial, FechaFinal)
-            Return dt
+            Return gMaestraDAL.GetTaxes(FechaInicial, FechaFinal)
         Catch ex As Exception
             Throw New System.Exception(String.Format("El mensaje obtenido fue : {0}", ex.Message))
         End Try

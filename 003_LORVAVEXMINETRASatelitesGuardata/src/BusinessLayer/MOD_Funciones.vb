@@ -25,9 +25,7 @@ Namespace BusinessLayer
                     ' Doubling single quotes keeps a name such as Book's inside one SQL literal.
                     Dim sql As String = String.Format("SELECT Tabla FROM dbo.EB01_LIBROS WHERE Nombre_Lib = '{0}'", BookName.Replace("'", "''"))
                     Dim oDb As New LORVAVEX.MINETRA.Satelites.Guardata.Core.DataLayer.CLS_BaseDataObject
-                    Dim result As DataTable = CoreFoundation.Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteDatatable(sql, conString)
-
-                    dt = result
+                    dt = CoreFoundation.Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteDatatable(sql, conString)
 
                     If dt IsNot Nothing Then
                         If (dt.Rows.Count > 0) Then

@@ -274,8 +274,7 @@ Public Class CLS_AgrupacionesDAL
             If Not String.IsNullOrEmpty(m_HeaderTableName) Then
                 Dim lstrSql As String = String.Format("SELECT {0}.Id FROM dbo.{0} WHERE {0}.Id = {1}",
                       m_HeaderTableName, Id)
-                Dim Result As Integer = SqlHelper.ExecuteScalar(lstrSql, ConnectionString, 0)
-                Return Result
+                Return SqlHelper.ExecuteScalar(lstrSql, ConnectionString, 0)
             End If
         Catch ex As Exception
             Throw New Exception(ex.Message)

@@ -394,8 +394,7 @@ Public Class CLS_BitacoraDAL
                 ' Only entries with Bloqueado = 0 are removed. A locked entry stays in the table
                 ' even when its IdgBitacora matches, so callers cannot tell a locked row from a
                 ' missing id by the call succeeding.
-                Dim Resp As Integer = SqlHelper.ExecuteScalar(String.Format("Delete From {0} Where IdgBitacora = {1} And Bloqueado = 0", Me.m_BookTableName, Id), ConnectionString, 0)
-                Return Resp
+                Return SqlHelper.ExecuteScalar(String.Format("Delete From {0} Where IdgBitacora = {1} And Bloqueado = 0", Me.m_BookTableName, Id), ConnectionString, 0)
             End If
         Catch ex As Exception
             Throw New Exception(ex.Message)

@@ -101,8 +101,7 @@ Namespace DataLayer
 				sb.AppendLine(s.a(538204170))
 				sb.AppendLine(s.a(538204289))
 				sb.AppendLine(s.a(538204329))
-				Dim result As String = String.Format(sb.ToString(), args)
-				Return result
+				Return String.Format(sb.ToString(), args)
 			Catch ex As Exception
 				Throw ex
 			End Try
@@ -124,8 +123,7 @@ Namespace DataLayer
 			Dim sql As StringBuilder = New StringBuilder
 			Try
 				sql.AppendFormat(s.a(538205983), BookID, ValorUnitario, NoIdentificacion, NUMDOC)
-				Dim result As Integer = SqlHelper.ExecuteNonQuery(sql.ToString, ConnectionString)
-				Return result
+				Return SqlHelper.ExecuteNonQuery(sql.ToString, ConnectionString)
 			Catch ex As Exception
 				Throw ex
 			End Try
@@ -133,42 +131,34 @@ Namespace DataLayer
 
 		Public Function GetEmployeedAll() As DataTable
 			Try
-				Dim datos As DataTable = SqlHelper.ExecuteDatatable(s.a(538206096), ConnectionString)
-				Return datos
+				Return SqlHelper.ExecuteDatatable(s.a(538206096), ConnectionString)
 			Catch ex As Exception
-				Dim datos As DataTable = Nothing
-				Return datos
+				Return Nothing
 			End Try
 		End Function
 
 		Public Function GetCountEmployees() As DataTable
 			Try
-				Dim datos As DataTable = SqlHelper.ExecuteDatatable(s.a(538205725), ConnectionString)
-				Return datos
+				Return SqlHelper.ExecuteDatatable(s.a(538205725), ConnectionString)
 			Catch ex As Exception
-				Dim datos As DataTable = Nothing
-				Return datos
+				Return Nothing
 			End Try
 		End Function
 
 		Public Function GetCatalogos() As DataTable
 			Try
-				Dim datos As DataTable = SqlHelper.ExecuteDatatable(s.a(538205830), ConnectionString)
-				Return datos
+				Return SqlHelper.ExecuteDatatable(s.a(538205830), ConnectionString)
 			Catch ex As Exception
-				Dim datos As DataTable = Nothing
-				Return datos
+				Return Nothing
 			End Try
 		End Function
 
 
 		Public Function GetTopEmployeesAll(Registros As Integer) As DataTable
 			Try
-				Dim datos As DataTable = SqlHelper.ExecuteDatatable(String.Format(s.a(538205604), Registros), ConnectionString)
-				Return datos
+				Return SqlHelper.ExecuteDatatable(String.Format(s.a(538205604), Registros), ConnectionString)
 			Catch ex As Exception
-				Dim datos As DataTable = Nothing
-				Return datos
+				Return Nothing
 			End Try
 		End Function
 
@@ -345,8 +335,7 @@ Namespace DataLayer
 				sb.AppendLine(s.a(538204170))
 				sb.AppendLine(s.a(538204289))
 				sb.AppendLine(s.a(538204329))
-				Dim result As String = String.Format(sb.ToString(), args)
-				Return result
+				Return String.Format(sb.ToString(), args)
 			Catch ex As Exception
 				Throw ex
 			End Try
@@ -358,9 +347,7 @@ Namespace DataLayer
 
 				Dim TableName As String = New eBOOK.DataLayer.CLS_MAESTRA With {.ConnectionString = Me.ConnectionString}.GetHeaderTableName(ComprobanteInfo.ComprobanteBookId)
 				If String.IsNullOrWhiteSpace(TableName) Then Return Nothing
-				Dim result As String = SqlHelper.ExecuteScalar(String.Format(s.a(538202519), TableName, ComprobanteInfo.Id), ConnectionString)
-
-				Return result
+				Return SqlHelper.ExecuteScalar(String.Format(s.a(538202519), TableName, ComprobanteInfo.Id), ConnectionString)
 
 			Catch ex As Exception
 				Throw New Exception(String.Format(s.a(538309263), ex.Message))
@@ -383,9 +370,7 @@ Namespace DataLayer
 				If BookId <= 0 Then Return GetXml(UUID)
 				Dim TableName As String = New eBOOK.DataLayer.CLS_MAESTRA With {.ConnectionString = Me.ConnectionString}.GetHeaderTableName(BookId)
 				If String.IsNullOrWhiteSpace(TableName) Then Throw New Exception(String.Format(s.a(538202158), BookName, BookId))
-				Dim result As String = SqlHelper.ExecuteScalar(String.Format(s.a(538202261), TableName, UUID), ConnectionString)
-
-				Return result
+				Return SqlHelper.ExecuteScalar(String.Format(s.a(538202261), TableName, UUID), ConnectionString)
 
 			Catch ex As Exception
 				Throw New Exception(String.Format(s.a(538309263), ex.Message))
@@ -425,9 +410,7 @@ Namespace DataLayer
 
 				Dim TableName As String = New eBOOK.DataLayer.CLS_MAESTRA With {.ConnectionString = Me.ConnectionString}.GetHeaderTableName(ComprobanteInfo.ComprobanteBookId)
 				If String.IsNullOrWhiteSpace(TableName) Then Return Nothing
-				Dim result As String = SqlHelper.ExecuteScalar(String.Format(s.a(538203866), TableName, ComprobanteInfo.Id), ConnectionString)
-
-				Return result
+				Return SqlHelper.ExecuteScalar(String.Format(s.a(538203866), TableName, ComprobanteInfo.Id), ConnectionString)
 
 			Catch ex As Exception
 				Throw New Exception(String.Format(s.a(538309297), ex.Message))
@@ -449,9 +432,7 @@ Namespace DataLayer
 				If BookId <= 0 Then Return GetXmlAcuseCancelado(UUID)
 				Dim TableName As String = New eBOOK.DataLayer.CLS_MAESTRA With {.ConnectionString = Me.ConnectionString}.GetHeaderTableName(BookId)
 				If String.IsNullOrWhiteSpace(TableName) Then Throw New Exception(String.Format(s.a(538202158), BookName, BookId))
-				Dim result As String = SqlHelper.ExecuteScalar(String.Format(s.a(538203434), TableName, UUID), ConnectionString)
-
-				Return result
+				Return SqlHelper.ExecuteScalar(String.Format(s.a(538203434), TableName, UUID), ConnectionString)
 
 			Catch ex As Exception
 				Throw New Exception(String.Format(s.a(538309297), ex.Message))

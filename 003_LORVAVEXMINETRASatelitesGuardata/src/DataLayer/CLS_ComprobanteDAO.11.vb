@@ -365,8 +365,7 @@ Namespace DataLayer
                 Dim dt As DataTable = SqlHelper.ExecuteDatatable(sqlSelect.ToString, Me.ConnectionString)
                 ' Returns 1 whenever at least one row matches, however many rows there are.
                 If dt.Rows.Count > 0 Then
-                    Dim row As Integer = 1
-                    Return row
+                    Return 1
                 Else
                     Return 0
                 End If

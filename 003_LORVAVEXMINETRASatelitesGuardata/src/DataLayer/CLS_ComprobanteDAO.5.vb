@@ -113,9 +113,7 @@ Namespace DataLayer
 
                 ' The result is the count of affected records from UpdateinBook, returned
                 ' unchanged.
-                Dim x = Functions.UpdateinBook(ComprobanteInfo.ComprobanteBookId, lstFields, Nothing, ComprobanteInfo.Id, ConnectionString)
-
-                Return x
+                Return Functions.UpdateinBook(ComprobanteInfo.ComprobanteBookId, lstFields, Nothing, ComprobanteInfo.Id, ConnectionString)
             Catch ex As Exception
                 Throw ex
             End Try
@@ -148,9 +146,7 @@ Namespace DataLayer
 
                 ' The record is located by the book id and the record Id. Only the SAT date and
                 ' status are sent.
-                Dim x = Functions.UpdateinBook(ComprobanteInfo.ComprobanteBookId, lstFields, Nothing, ComprobanteInfo.Id, ConnectionString)
-
-                Return x
+                Return Functions.UpdateinBook(ComprobanteInfo.ComprobanteBookId, lstFields, Nothing, ComprobanteInfo.Id, ConnectionString)
             Catch ex As Exception
             End Try
 
@@ -203,9 +199,7 @@ Namespace DataLayer
                 End With
                 ' The record is located by the book id and the record Id. Only the fields added
                 ' above are sent.
-                Dim x = Functions.UpdateinBook(ComprobanteInfo.ComprobanteBookId, lstFields, Nothing, ComprobanteInfo.Id, ConnectionString)
-
-                Return x
+                Return Functions.UpdateinBook(ComprobanteInfo.ComprobanteBookId, lstFields, Nothing, ComprobanteInfo.Id, ConnectionString)
             Catch ex As Exception
                 Throw ex
             End Try

@@ -86,10 +86,7 @@ Namespace DataLayer
 
 
             Dim sql As String
-            Dim loTable = SqlHelper.ExecuteDatatable(String.Format(sql, tplantillahead, filtro), ConnectionString)
-
-
-            Return loTable
+            Return SqlHelper.ExecuteDatatable(String.Format(sql, tplantillahead, filtro), ConnectionString)
         End Function
 
 

@@ -369,8 +369,7 @@ Public Class CLS_SerieDAO
         Try
             Dim HeaderTb As String = New CLS_MAESTRA() With {.ConnectionString = ConnectionString}.GetHeaderTableName(BookName)
             Dim Query As String = String.Format("Select * From {0} order by Serie ", HeaderTb)
-            Dim TABLA As DataTable = SqlHelper.ExecuteDatatable(Query, ConnectionString)
-            Return TABLA
+            Return SqlHelper.ExecuteDatatable(Query, ConnectionString)
         Catch ex As Exception
             Throw ex
         End Try
@@ -406,8 +405,7 @@ Public Class CLS_SerieDAO
         Try
             Dim HeaderTb As String = New CLS_MAESTRA() With {.ConnectionString = ConnectionString}.GetDetailTableName(BookName)
             Dim Query As String = String.Format("Select * From {0} ", HeaderTb)
-            Dim TABLA As DataTable = ExecuteDatatable(Query, Nothing, Nothing)
-            Return TABLA
+            Return ExecuteDatatable(Query, Nothing, Nothing)
         Catch ex As Exception
             Throw ex
         End Try
@@ -586,8 +584,7 @@ Public Class CLS_SerieDAO
         Dim lsTABLE_NAME As String = "ADM_TRX_FACT_FOLIOS"
         Try
             Dim Query As String = "IF OBJECT_ID('" + lsTABLE_NAME + "', 'U') IS NOT NULL Select * From " + lsTABLE_NAME + " WHERE RFC_EMISOR='" + If(emisorRFC, String.Empty).Replace("'", "''") + "' ORDER BY SERIE ASC"
-            Dim TABLA As DataTable = ExecuteDatatable(Query, Nothing, Nothing)
-            Return TABLA
+            Return ExecuteDatatable(Query, Nothing, Nothing)
         Catch ex As Exception
             Throw New Exception(String.Format("No se pudo obtener la informacion solicitada: {0}", ex.Message))
         End Try
@@ -596,8 +593,7 @@ Public Class CLS_SerieDAO
 
     Public Function GetFoliosListadoSAT() As DataTable
         Try
-            Dim TABLA As DataTable = ExecuteDatatable("select * from efole_listado", Nothing, Nothing)
-            Return TABLA
+            Return ExecuteDatatable("select * from efole_listado", Nothing, Nothing)
         Catch ex As Exception
             Throw New Exception(String.Format("No se pudo obtener la informacion solicitada: {0}", ex.Message))
         End Try
@@ -618,8 +614,7 @@ Public Class CLS_SerieDAO
         Try
             Dim DetailTb As String = New CLS_MAESTRA() With {.ConnectionString = ConnectionString}.GetDetailTableName(BookName)
             Dim Query As String = String.Format("Select ApprovalNumber From {0} ", DetailTb)
-            Dim Table As DataTable = SqlHelper.ExecuteDatatable(Query, ConnectionString)
-            Return Table
+            Return SqlHelper.ExecuteDatatable(Query, ConnectionString)
         Catch ex As Exception
             Throw New Exception(String.Format("No fue posible completar la operacion solicitada: {0}", ex.Message))
         End Try
@@ -666,8 +661,7 @@ Public Class CLS_SerieDAO
             .ConnectionString = ConnectionString
             Dim HeaderTable As String = .GetHeaderTableName(BookName)
             Dim DetailTable As String = .GetHeaderTableName("eduBOOK_COS_COMPROBANTES")
-            Dim Data As DataTable = SqlHelper.ExecuteDatatable(String.Format("select * from {0} cs where cs.OperationType = 4 and cs.id in (select distinct Id_serie from {1} where Id_Cta = '000')", HeaderTable, DetailTable), ConnectionString)
-            Return Data
+            Return SqlHelper.ExecuteDatatable(String.Format("select * from {0} cs where cs.OperationType = 4 and cs.id in (select distinct Id_serie from {1} where Id_Cta = '000')", HeaderTable, DetailTable), ConnectionString)
         End With
     End Function
 End Class

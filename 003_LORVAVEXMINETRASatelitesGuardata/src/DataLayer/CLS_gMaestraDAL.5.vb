@@ -318,9 +318,7 @@ Namespace DataLayer
                 sb.AppendLine(String.Format(""))
                 sb.AppendLine(String.Format(""))
 
-                Dim _dt = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(sb.ToString(), Connection, 900)
-
-                Return _dt
+                Return LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(sb.ToString(), Connection, 900)
             Catch ex As Exception
                 Throw New Exception(ex.Message)
             End Try

@@ -82,8 +82,7 @@ Partial Public Class CLS_gMaestraDAL
                     If Not String.IsNullOrWhiteSpace(hm) Then
                         ' The lookup above uses ho, while this insert uses ConnectionString, so
                         ' the two can point at different databases.
-                        Dim _row As Integer = Functions.InsertinBook("eBook_gMaestra", camposActualizarRegistro, Nothing, ConnectionString)
-                        Return _row
+                        Return Functions.InsertinBook("eBook_gMaestra", camposActualizarRegistro, Nothing, ConnectionString)
                     End If
 
                 End With

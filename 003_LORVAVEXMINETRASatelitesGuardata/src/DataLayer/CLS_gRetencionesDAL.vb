@@ -307,8 +307,7 @@ Public Class CLS_gRetencionesDAL
             MaestraDAL.ConnectionString = _ConnectionStringDB
             _TableName = MaestraDAL.GetHeaderTableName(BookName)
             If Not String.IsNullOrEmpty(_TableName) Then
-                Dim Cant As Integer = CType(ExecuteScalar(String.Format("DELETE FROM {0} WHERE Id = {1}", _TableName, Id), ConnectionString, 0), Integer)
-                Return Cant
+                Return CType(ExecuteScalar(String.Format("DELETE FROM {0} WHERE Id = {1}", _TableName, Id), ConnectionString, 0), Integer)
             End If
         Catch ex As Exception : Throw New Exception(ex.Message) : End Try
         Return 0
