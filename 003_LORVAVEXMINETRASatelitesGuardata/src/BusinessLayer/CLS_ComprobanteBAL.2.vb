@@ -482,7 +482,7 @@ Namespace BusinessLayer
 
         Private Function GetClaveTipoComprobante(ByVal tipoComprobante As String) As String
             Dim catTipoComprobanteDAL = New CLS_TipoComprobanteBAL()
-            Dim tipoComprobanteInfo As New CLS_TipoComprobanteInfo
+            Dim tipoComprobanteInfo As CLS_TipoComprobanteInfo
             Dim tipoComprobante1 As LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.TypeCFD
 
             ' A non-numeric tipoComprobante makes CInt throw here.

@@ -100,7 +100,7 @@ Partial Public Class CLS_IoXMLBAL
 
     Private Function isEmitido(t As cfdv3_2.Comprobante) As Boolean
         Dim CompaniaBAL As CLS_ComConBAL = New CLS_ComConBAL
-        Dim companias As List(Of CLS_CompConInfo) = New List(Of CLS_CompConInfo)
+        Dim companias As List(Of CLS_CompConInfo)
 
         ' A preset CompanyList is used as given. Only when it is Nothing are the companies loaded
         ' through CLS_ComConBAL, once per call.
@@ -125,7 +125,7 @@ Partial Public Class CLS_IoXMLBAL
 
     Private Function isEmitido(t As cfdv2_2.Comprobante) As Boolean
         Dim CompaniaBAL As CLS_ComConBAL = New CLS_ComConBAL
-        Dim companias As List(Of CLS_CompConInfo) = New List(Of CLS_CompConInfo)
+        Dim companias As List(Of CLS_CompConInfo)
 
         ' Unlike the 3.2 and 3.3 overloads, this always loads the companies and ignores
         ' CompanyList.
@@ -146,7 +146,7 @@ Partial Public Class CLS_IoXMLBAL
 
     Private Function isEmitido(t As cfdv3_3.Comprobante) As Boolean
         Dim CompaniaBAL As CLS_ComConBAL = New CLS_ComConBAL
-        Dim companias As List(Of CLS_CompConInfo) = New List(Of CLS_CompConInfo)
+        Dim companias As List(Of CLS_CompConInfo)
 
         companias = If(Me.CompanyList IsNot Nothing, Me.CompanyList, CompaniaBAL.GetEntityObjects())
 
@@ -167,7 +167,7 @@ Partial Public Class CLS_IoXMLBAL
     Private Function isRecibido(t As cfdv3_2.Comprobante) As Boolean
 
         Dim CompaniaBAL As CLS_ComConBAL = New CLS_ComConBAL
-        Dim companias As List(Of CLS_CompConInfo) = New List(Of CLS_CompConInfo)
+        Dim companias As List(Of CLS_CompConInfo)
 
         companias = If(Me.CompanyList IsNot Nothing, Me.CompanyList, CompaniaBAL.GetEntityObjects())
 
@@ -187,7 +187,7 @@ Partial Public Class CLS_IoXMLBAL
     Private Function isRecibido(t As cfdv2_2.Comprobante) As Boolean
 
         Dim CompaniaBAL As CLS_ComConBAL = New CLS_ComConBAL
-        Dim companias As List(Of CLS_CompConInfo) = New List(Of CLS_CompConInfo)
+        Dim companias As List(Of CLS_CompConInfo)
 
         ' Always loads the companies, even when CompanyList is set.
         companias = CompaniaBAL.GetEntityObjects()
@@ -208,7 +208,7 @@ Partial Public Class CLS_IoXMLBAL
     Private Function isRecibido(t As cfdv3_3.Comprobante) As Boolean
 
         Dim CompaniaBAL As CLS_ComConBAL = New CLS_ComConBAL
-        Dim companias As List(Of CLS_CompConInfo) = New List(Of CLS_CompConInfo)
+        Dim companias As List(Of CLS_CompConInfo)
 
         companias = If(Me.CompanyList IsNot Nothing, Me.CompanyList, CompaniaBAL.GetEntityObjects())
 

@@ -267,8 +267,7 @@ Partial Public Class CLS_gMaestraBAL
             Dim balTabEst As New CLS_HELP
             Dim regTabEst As New CLS_TabEstInfo
             regTabEst.Description = DictionaryGuardata.FacturasPagosProveedores
-            Dim TabsEst As List(Of CLS_TabEstInfo) = New List(Of CLS_TabEstInfo)
-            TabsEst = balTabEst.FindBy(regTabEst)
+            Dim TabsEst As List(Of CLS_TabEstInfo) = balTabEst.FindBy(regTabEst)
             If TabsEst IsNot Nothing AndAlso TabsEst.Count > 0 Then
                 ' When several entries share the description, the first one is used.
                 TabEstId = TabsEst(0).Id
@@ -395,10 +394,7 @@ Partial Public Class CLS_gMaestraBAL
     ''' </summary>
     Public Function GetOrCreateReporteComprobantesConPagoLineal() As Integer
         Dim balReportes As New CLS_ReportBAL
-        Dim reg As New CLS_ReportInfo
-
-        Dim reg1 As CLS_ReportInfo = balReportes.GetReport(MyDic.Reporte_Comprobantes_de_Pago)
-        reg = reg1
+        Dim reg As CLS_ReportInfo = balReportes.GetReport(MyDic.Reporte_Comprobantes_de_Pago)
 
         If Equals(reg, Nothing) Then
             CreateReportComprobantes_de_Pago()

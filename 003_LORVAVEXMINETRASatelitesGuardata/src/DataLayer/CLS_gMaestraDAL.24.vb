@@ -110,8 +110,6 @@ Partial Public Class CLS_gMaestraDAL
         Dim ds As DataSet
         ds = New DataSet
 
-        ds = New DataSet
-
         ' Used only as the name of the DataTable that Fill creates, for example
         ' "ACREEDOR_usr_14_5". The result is read by index 0, so the name never affects the
         ' lookup.
@@ -248,7 +246,6 @@ Partial Public Class CLS_gMaestraDAL
                                            MultiEmpresa As Integer, LicenciaM As String, Id_proyecto As Integer, ConexionStringNuevo As String, TablaActiva As String, RFC_Empresa As String) As DataTable
 
         Dim ds As DataSet
-        ds = New DataSet
         ds = New DataSet
 
         ' An empty argument keeps the ConnectionString the instance already has.
