@@ -227,7 +227,7 @@ Partial Public Class CLS_ComprobanteBAL
         Try
             ' SecurityProtocol is process-wide, so this setting also applies to every later
             ' connection the application opens, not just this query.
-            ServicePointManager.SecurityProtocol = CType(3072, SecurityProtocolType)
+            ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
 
             Dim clientE As New ConsultaCFDI.ConsultaCFDIServiceClient
 

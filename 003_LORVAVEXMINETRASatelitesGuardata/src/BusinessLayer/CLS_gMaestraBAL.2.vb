@@ -60,7 +60,7 @@ Namespace BusinessLayer
 
             '---Primero buscar que no exista el documento
             Dim ReportName As String =
-                If(Satellite = 0, "Nomina Clientes Excel RFC", "Nomina Proveedores Excel RFC")
+                If(Satellite = gSatelliteType.Guardata_Clientes, "Nomina Clientes Excel RFC", "Nomina Proveedores Excel RFC")
 
             ' The report is found by its display name. Changing ReportName therefore creates a
             ' second report instead of updating the existing one.
@@ -78,7 +78,7 @@ Namespace BusinessLayer
             eBookReport.Description =
                 String.Format(
                     "Se utiliza para consultar los recibos de nómina de los {0}",
-                    If(Satellite = 0, "Clientes", "Proveedores"))
+                    If(Satellite = gSatelliteType.Guardata_Clientes, "Clientes", "Proveedores"))
             eBookReport.ReportType = CoreFoundation.eBook.EntityObjects.CLS_ReportInfo.eReportType.ADO
             eBookReport.SQLStatement = SQLStatement
 
@@ -148,7 +148,7 @@ Namespace BusinessLayer
 
             '---Primero buscar que no exista el documento
             Dim ReportName As String =
-                If(Satellite = 0, "Nomina Clientes Satelite", "Nomina Proveedores Satelite")
+                If(Satellite = gSatelliteType.Guardata_Clientes, "Nomina Clientes Satelite", "Nomina Proveedores Satelite")
             eBookReport = eReportBAL.GetReport(ReportName)
             If eBookReport Is Nothing OrElse eBookReport.Id <= 0 Then
                 eBookReport = New CoreFoundation.eBook.EntityObjects.CLS_ReportInfo
@@ -158,7 +158,7 @@ Namespace BusinessLayer
             eBookReport.Description =
                 String.Format(
                     "Se utiliza para consultar los recibos de nómina de los {0}",
-                    If(Satellite = 0, "Clientes", "Proveedores"))
+                    If(Satellite = gSatelliteType.Guardata_Clientes, "Clientes", "Proveedores"))
             eBookReport.ReportType = CoreFoundation.eBook.EntityObjects.CLS_ReportInfo.eReportType.ADO
             eBookReport.SQLStatement = SQLStatement
 
