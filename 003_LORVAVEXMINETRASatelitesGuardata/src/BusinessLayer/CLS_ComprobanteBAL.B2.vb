@@ -1,5 +1,5 @@
 Namespace BusinessLayer
-    ''' <summary>Miembros de CLS_ComprobanteBAL que sus otras partes llaman y el repositorio no trae.</summary>
+    ''' <summary>Consultas de folio repetido y de UUID único en el libro del mes de una fecha.</summary>
     Partial Public Class CLS_ComprobanteBAL
         ''' <summary>True si el folio ya está en el libro del mes de Fecha.</summary>
         Public Function FolioRepetidoMensual(ByVal FolioNumber As String, ByVal Fecha As Date) As Boolean

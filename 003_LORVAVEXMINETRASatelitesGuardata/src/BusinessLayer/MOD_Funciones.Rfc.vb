@@ -1,6 +1,4 @@
 Namespace BusinessLayer
-    ' ParseRfcString sits in its own part of the module, so the entity objects that read RFCs
-    ' through it build without the rest of MOD_Funciones.
     Partial Public Module MOD_Funciones
 
         ''' <summary>

@@ -134,7 +134,6 @@ Namespace DataLayer
         ''' </summary>
         ''' <param name="Id">OperacionId del Libro CLS_gCFDIRelacionado a eliminar</param>
         ''' <returns>Número de registros afectados</returns>
-        ''' <remarks>Tarea 728-Revision-Compras</remarks>
         Public Function DeleteByOperacionId(ByVal Id As Integer) As Integer
             Dim result As Integer
             Dim Name As String = String.Empty
