@@ -5,7 +5,7 @@ Imports LORVAVEX.PROCNASA.DataAccess
 ''' <summary>CLS_gMaestraBAL's tables by month and UUID, agrupaciones, pólizas and Delete.</summary>
 Partial Public Class CLS_gMaestraBALTests
 
-    Private Shared Function AltaB5(ByVal oBal As CLS_gMaestraBAL, ByVal UUID As String, ByVal Origen As String, ByVal Agrupacion As Integer, Optional ByVal Mes As String = "Agosto") As Integer
+    Private Shared Function AltaConAgrupacion(ByVal oBal As CLS_gMaestraBAL, ByVal UUID As String, ByVal Origen As String, ByVal Agrupacion As Integer, Optional ByVal Mes As String = "Agosto") As Integer
         Dim oInfo As New CLS_gMaestraInfo With {.uuid = UUID, .Origen = Origen, .Mes = Mes, .Año = 2032, .FechaTimbrado = New Date(2032, 8, 1), .XML = "<cfdi " & UUID & "/>", .AgrupacionId = Agrupacion}
         Return oBal.gMaestraDAL.Insert(oInfo, oBal.gMaestraDAL.FieldName)
     End Function
@@ -13,8 +13,8 @@ Partial Public Class CLS_gMaestraBALTests
     <Fact>
     Public Sub Tables_ReadTheRowsOfTheirMonthOrUUIDAndOrigin()
         Dim oBal As New CLS_gMaestraBAL
-        Dim iId1 As Integer = AltaB5(oBal, "B5B5B5B5-0000-4000-8000-000000000001", "Clientes", 0)
-        Dim iId2 As Integer = AltaB5(oBal, "B5B5B5B5-0000-4000-8000-000000000002", "Proveedores", 0)
+        Dim iId1 As Integer = AltaConAgrupacion(oBal, "B5B5B5B5-0000-4000-8000-000000000001", "Clientes", 0)
+        Dim iId2 As Integer = AltaConAgrupacion(oBal, "B5B5B5B5-0000-4000-8000-000000000002", "Proveedores", 0)
 
         Dim dt As DataTable = oBal.GetEntityObjectsbyMesAño2Dt("Agosto", 2032, False, oBal.gMaestraDAL.FieldName, "'Clientes','Proveedores'")
         Assert.Equal({CLng(iId1), CLng(iId2)}, dt.Rows.Cast(Of DataRow).Select(Function(r) CLng(r("ID"))).ToArray)
@@ -27,8 +27,8 @@ Partial Public Class CLS_gMaestraBALTests
     <Fact>
     Public Sub Agrupaciones_MoveTheirRowsAndPolizasAndDeleteChangeOnlyTheirIds()
         Dim oBal As New CLS_gMaestraBAL
-        Dim iId1 As Integer = AltaB5(oBal, "B5B5B5B5-0000-4000-8000-000000000011", "Clientes", 551, "Septiembre")
-        Dim iId2 As Integer = AltaB5(oBal, "B5B5B5B5-0000-4000-8000-000000000012", "Clientes", 552, "Septiembre")
+        Dim iId1 As Integer = AltaConAgrupacion(oBal, "B5B5B5B5-0000-4000-8000-000000000011", "Clientes", 551, "Septiembre")
+        Dim iId2 As Integer = AltaConAgrupacion(oBal, "B5B5B5B5-0000-4000-8000-000000000012", "Clientes", 552, "Septiembre")
         Assert.True(oBal.ExistenFacturas(551))
         Assert.False(oBal.ExistenFacturas(553))
         Using oTran As New CLS_SqlCommandWithTransaction(LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)

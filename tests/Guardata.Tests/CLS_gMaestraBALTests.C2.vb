@@ -5,7 +5,7 @@ Imports LORVAVEX.PROCNASA.DataAccess
 ''' <summary>CLS_gMaestraBAL's cancellation on the satellite, maestra indexes and the automatic reports' queries.</summary>
 Partial Public Class CLS_gMaestraBALTests
 
-    Private Shared Function AltaC2(ByVal oBal As CLS_gMaestraBAL, ByVal UUID As String, ByVal Origen As String, ByVal RFC As String, ByVal Total As Double) As Integer
+    Private Shared Function AltaConRfcYTotal(ByVal oBal As CLS_gMaestraBAL, ByVal UUID As String, ByVal Origen As String, ByVal RFC As String, ByVal Total As Double) As Integer
         Dim oInfo As New CLS_gMaestraInfo With {.uuid = UUID, .Origen = Origen, .RFCEmisor = RFC, .RFCReceptor = RFC, .Mes = "Mayo", .Año = 2041, .FechaTimbrado = New Date(2041, 5, 1), .Total = Total}
         Return oBal.gMaestraDAL.Insert(oInfo, oBal.gMaestraDAL.FieldName)
     End Function
@@ -19,8 +19,8 @@ Partial Public Class CLS_gMaestraBALTests
     <Fact>
     Public Sub CancelOnSatellite_MarksOnlyItsUUID()
         Dim oBal As New CLS_gMaestraBAL
-        Dim iId1 As Integer = AltaC2(oBal, "C2C2C2C2-0000-4000-8000-000000000001", "OtroC2", "AAA010101AAA", 1)
-        Dim iId2 As Integer = AltaC2(oBal, "C2C2C2C2-0000-4000-8000-000000000002", "OtroC2", "AAA010101AAA", 1)
+        Dim iId1 As Integer = AltaConRfcYTotal(oBal, "C2C2C2C2-0000-4000-8000-000000000001", "OtroC2", "AAA010101AAA", 1)
+        Dim iId2 As Integer = AltaConRfcYTotal(oBal, "C2C2C2C2-0000-4000-8000-000000000002", "OtroC2", "AAA010101AAA", 1)
         Dim oInfo As New CLS_gMaestraInfo With {.uuid = "C2C2C2C2-0000-4000-8000-000000000001", .FechaCancelacion = New Date(2041, 5, 9), .AcuseCancelado = "acuse"}
         Assert.True(oBal.CancelOnSatellite(oInfo, oBal.gMaestraDAL.FieldName))
         Assert.Equal({"True|acuse|2041-05-09", "False||"}, {iId1, iId2}.Select(Function(i) String.Format("{0}|{1}|{2:yyyy-MM-dd}", CBool(oDb.Execute("SELECT ISNULL(Cancelado, 0) FROM gMaestra WHERE ID = " & i)),
@@ -32,10 +32,10 @@ Partial Public Class CLS_gMaestraBALTests
     <Fact>
     Public Sub ReportQueries_RankTheirOriginByTotalAndProduct()
         Dim oBal As New CLS_gMaestraBAL
-        AltaC2(oBal, "C2C2C2C2-0000-4000-8000-000000000011", "Clientes", "CLA010101AAA", 5)
-        AltaC2(oBal, "C2C2C2C2-0000-4000-8000-000000000012", "Clientes", "CLB010101AAA", 7)
-        AltaC2(oBal, "C2C2C2C2-0000-4000-8000-000000000013", "Clientes", "CLA010101AAA", 4)
-        Dim iId As Integer = AltaC2(oBal, "C2C2C2C2-0000-4000-8000-000000000014", "Proveedores", "PRO010101AAA", 100)
+        AltaConRfcYTotal(oBal, "C2C2C2C2-0000-4000-8000-000000000011", "Clientes", "CLA010101AAA", 5)
+        AltaConRfcYTotal(oBal, "C2C2C2C2-0000-4000-8000-000000000012", "Clientes", "CLB010101AAA", 7)
+        AltaConRfcYTotal(oBal, "C2C2C2C2-0000-4000-8000-000000000013", "Clientes", "CLA010101AAA", 4)
+        Dim iId As Integer = AltaConRfcYTotal(oBal, "C2C2C2C2-0000-4000-8000-000000000014", "Proveedores", "PRO010101AAA", 100)
         Assert.Equal({"CLA010101AAA||2|9", "CLB010101AAA||1|7"}, Filas(oBal.gMaestraDAL.GetReporteGetVentasCliente_100(0, Nothing, Nothing)))
 
         Dim iComp As Integer = CInt(oDb.Execute("INSERT INTO gComprobanteENC (IdgMaestra, UUID) VALUES (" & iId & ", 'C2C2C2C2-0000-4000-8000-000000000014'); SELECT CAST(SCOPE_IDENTITY() AS INT)"))
@@ -58,8 +58,8 @@ Partial Public Class CLS_gMaestraBALTests
     <Fact>
     Public Sub ActualizarFechaCambioEstatus_SavesTheStatusOfItsRowOnly()
         Dim oBal As New CLS_gMaestraBAL
-        Dim iId1 As Integer = AltaC2(oBal, "C2C2C2C2-0000-4000-8000-000000000021", "OtroC2", "AAA010101AAA", 1)
-        Dim iId2 As Integer = AltaC2(oBal, "C2C2C2C2-0000-4000-8000-000000000022", "OtroC2", "AAA010101AAA", 1)
+        Dim iId1 As Integer = AltaConRfcYTotal(oBal, "C2C2C2C2-0000-4000-8000-000000000021", "OtroC2", "AAA010101AAA", 1)
+        Dim iId2 As Integer = AltaConRfcYTotal(oBal, "C2C2C2C2-0000-4000-8000-000000000022", "OtroC2", "AAA010101AAA", 1)
         Assert.True(oBal.ActualizarFechaCambioEstatus(New CLS_gMaestraInfo With {.ID = iId1, .Cancelado = True, .Informacion = "Actualización de estatus a CANCELADO", .IsValid = True}))
         Assert.Equal({"True|Actualización de estatus a CANCELADO|True", "False||False"}, {iId1, iId2}.Select(Function(i) String.Format("{0}|{1}|{2}",
             CBool(oDb.Execute("SELECT ISNULL(Cancelado, 0) FROM gMaestra WHERE ID = " & i)), oDb.Execute("SELECT ISNULL(Informacion, '') FROM gMaestra WHERE ID = " & i),
