@@ -46,8 +46,7 @@ Namespace BusinessLayer
             Try
                 ' Uses the stored DAO without creating one, so a method that assigns
                 ' m_ComprobanteDAO must run first on this instance.
-                Dim dt As DataTable = m_ComprobanteDAO.GetAllComprobantesTable
-                Return dt
+                Return m_ComprobanteDAO.GetAllComprobantesTable
             Catch ex As Exception
                 Throw ex
             End Try
@@ -225,13 +224,13 @@ Namespace BusinessLayer
 
                                 ' The placeholder is built from the table name and the column
                                 ' name, so two tables may share a column name without clashing.
-                                Dim GetVariable As String = String.Format(s.a(538305661), currentDatatable.TableName.ToString, currentColumn.ColumnName.ToString)
+                                Dim GetVariable As String = String.Format(s.a(538305661), currentDatatable.TableName, currentColumn.ColumnName)
                                 ' Only row 0 is read, and any further rows are ignored.
                                 ' DBNull.ToString() gives an empty string, so null fields erase
                                 ' their placeholder.
                                 Dim GetValue As String = currentDatatable.Rows(0)(currentColumn.ColumnName).ToString()
 
-                                StringVariable = StringVariable.Replace(GetVariable.ToString().Trim, GetValue.ToString)
+                                StringVariable = StringVariable.Replace(GetVariable.Trim, GetValue)
 
                             End If
 
@@ -483,7 +482,7 @@ Namespace BusinessLayer
 
         Private Function GetClaveTipoComprobante(ByVal tipoComprobante As String) As String
             Dim catTipoComprobanteDAL = New CLS_TipoComprobanteBAL()
-            Dim tipoComprobanteInfo As New CLS_TipoComprobanteInfo
+            Dim tipoComprobanteInfo As CLS_TipoComprobanteInfo
             Dim tipoComprobante1 As LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.TypeCFD
 
             ' A non-numeric tipoComprobante makes CInt throw here.

@@ -110,8 +110,6 @@ Partial Public Class CLS_gMaestraDAL
         Dim ds As DataSet
         ds = New DataSet
 
-        ds = New DataSet
-
         ' Used only as the name of the DataTable that Fill creates, for example
         ' "ACREEDOR_usr_14_5". The result is read by index 0, so the name never affects the
         ' lookup.
@@ -152,11 +150,11 @@ Partial Public Class CLS_gMaestraDAL
                 adapetrGasO.Fill(ds, sSelect)
                 dtGastos = ds.Tables(0)
             Catch ex As Exception
-                MessageBox.Show(ex.Message.ToString())
+                MessageBox.Show(ex.Message)
                 dtGastos = Nothing
             End Try
         Catch ex As Exception
-            MessageBox.Show(ex.Message.ToString())
+            MessageBox.Show(ex.Message)
             dtGastos = Nothing
         End Try
 
@@ -249,7 +247,6 @@ Partial Public Class CLS_gMaestraDAL
 
         Dim ds As DataSet
         ds = New DataSet
-        ds = New DataSet
 
         ' An empty argument keeps the ConnectionString the instance already has.
         If String.IsNullOrEmpty(ConexionStringNuevo) = False Then ConnectionString = ConexionStringNuevo
@@ -297,7 +294,7 @@ Partial Public Class CLS_gMaestraDAL
             ImportarFenreVikGuardataTest = ds.Tables(0)
         Catch ex As Exception
             conn.Close()
-            MessageBox.Show(ex.Message.ToString())
+            MessageBox.Show(ex.Message)
             ImportarFenreVikGuardataTest = Nothing
         End Try
     End Function
