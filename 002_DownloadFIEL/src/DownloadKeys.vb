@@ -49,6 +49,9 @@ Public Class DownloadKeys
 
 
     Private Function DownloadCerKey(ByVal Fiel As CLS_FielTemporalInfo) As Boolean
+        Dim pathCer As String = Nothing
+        Dim pathKey As String = Nothing
+        Dim strFileNamePass As String = Nothing
         Try
 
             Dim RutaArchivos As String = PathTextBox.Text
@@ -74,7 +77,7 @@ Public Class DownloadKeys
 
             dataCertificado = FileFieldAttachmentBAL.GetFileData(BookInfo.Id, "E", Fiel.Id, "RutaCertificado")
 
-            Dim pathCer = IO.Path.Combine(RutaArchivos, nombreCertificado)
+            pathCer = IO.Path.Combine(RutaArchivos, nombreCertificado)
 
             If IO.File.Exists(pathCer) Then
                 IO.File.Delete(pathCer)
@@ -88,7 +91,7 @@ Public Class DownloadKeys
             nombreKey = FileFieldAttachmentBAL.GetFileName(BookInfo.Id, "E", Fiel.Id, "RutaKey")
             dataKey = FileFieldAttachmentBAL.GetFileData(BookInfo.Id, "E", Fiel.Id, "RutaKey")
 
-            Dim pathKey = IO.Path.Combine(RutaArchivos, nombreKey)
+            pathKey = IO.Path.Combine(RutaArchivos, nombreKey)
 
             If IO.File.Exists(pathKey) Then
                 IO.File.Delete(pathKey)
@@ -97,7 +100,7 @@ Public Class DownloadKeys
             CLS_FileAccess.WriteFile(pathKey, dataKey)
 
             '//Descargar el archivo con la clave
-            Dim strFileNamePass As String = IO.Path.Combine(RutaArchivos, String.Format("{0}.txt", Fiel.RFC))
+            strFileNamePass = IO.Path.Combine(RutaArchivos, String.Format("{0}.txt", Fiel.RFC))
 
             If IO.File.Exists(strFileNamePass) Then
                 IO.File.Delete(strFileNamePass)
@@ -106,8 +109,14 @@ Public Class DownloadKeys
             LORVAVEX.PROCNASA.BusinessLayer.CLS_FileAccess.WriteTextFile(strFileNamePass, Fiel.ClavePrivada)
 
             Return True
-        Catch
-            Return False
+        Catch ex As Exception
+            For Each ruta As String In {pathCer, pathKey, strFileNamePass}
+                Try
+                    If ruta IsNot Nothing AndAlso IO.File.Exists(ruta) Then IO.File.Delete(ruta)
+                Catch
+                End Try
+            Next
+            Throw New Exception(String.Format("No fue posible obtener los archivos necesarios para el inicio de sesión (.cer, .key): {0}", ex.Message), ex)
         End Try
     End Function
 End Class 'DownloadKeys
