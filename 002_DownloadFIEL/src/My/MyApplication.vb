@@ -32,7 +32,7 @@ Partial Friend Class MyApplication
 
                 If e.CommandLine.Count > 0 Then
 
-                    If CLS_USUARIO.ExistUsuario_(e.CommandLine.Item(0), e.CommandLine.Item(1)) Then
+                    If e.CommandLine.Count > 1 AndAlso CLS_USUARIO.ExistUsuario_(e.CommandLine.Item(0), e.CommandLine.Item(1)) Then
                         [GLOBAL].gUsuario = CLS_USUARIO.GetUsuaurioByLogin_(e.CommandLine.Item(0))
                     Else
                         MessageBox.Show("No existe el usuario", "Aviso", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -55,6 +55,7 @@ Partial Friend Class MyApplication
 
         Catch ex As Exception
             MessageBox.Show(String.Format("{0} ::: {1}", ex.TargetSite.Name, ex.Message))
+            e.Cancel = True
         End Try
     End Sub
 
