@@ -170,9 +170,14 @@ Namespace BusinessLayer
                     TButcket = Data.Tables(TableName)
                     If TableName.ToLower.Trim = "Concepto".ToLower Then
                         ' Only lines with Cantidad above 0 and Insertar = 'Si' are emitted, so
-                        ' both columns must exist. When no row matches, CopyToDataTable throws and
-                        ' the exception leaves this method.
-                        TablaWork = TButcket.Copy.Select(String.Format("{0} > 0 AND Insertar = '{1}'", "Cantidad", "Si")).CopyToDataTable
+                        ' both columns must exist. When no row matches, an empty table with the
+                        ' same columns is used and no lines are emitted.
+                        Dim SelectedRows() As DataRow = TButcket.Copy.Select(String.Format("{0} > 0 AND Insertar = '{1}'", "Cantidad", "Si"))
+                        If SelectedRows.Length > 0 Then
+                            TablaWork = SelectedRows.CopyToDataTable
+                        Else
+                            TablaWork = TButcket.Clone
+                        End If
                     Else
                         ' A copy is iterated because the loop below empties the live table on each
                         ' row.
@@ -388,7 +393,7 @@ Namespace BusinessLayer
                                     ' Cantidad. Example: 300 with Cantidad 3 and format "0.00"
                                     ' gives "100.00".
                                     If IsNumeric(Field.op) AndAlso FieldValue > 1 AndAlso i > 0 Then
-                                        Field.op = (CDbl(Field.op) / FieldValue).ToString(IIf(IFormat = String.Empty, "1", IFormat))
+                                        Field.op = (CDbl(Field.op) / FieldValue).ToString(IIf(IFormat = String.Empty, "G", IFormat))
                                         ListFields.Add(Field)
                                         GoTo EndWhile
                                     End If
@@ -735,14 +740,14 @@ EndWhile:
                     Dim AddendaNode As XmlNode = Me.GetAddendaNode(ComprobanteInfo.CFDXML)
                     If AddendaNode IsNot Nothing Then
                         Dim Parent As XmlNode = AddendaNode.ParentNode
-                        ' The owner document is the one parsed in GetAddendaNode, so the text
-                        ' written back contains "xsi-" where the input had "xsi:".
+                        ' The owner document is the one parsed in GetAddendaNode, so "xsi-" is
+                        ' turned back into "xsi:" in the text written back.
                         Dim Document As XmlDocument = Parent.OwnerDocument
                         Parent.RemoveChild(AddendaNode)
                         Dim MemoryMap As New System.IO.StringWriter
                         Dim XMLWriter As New XmlTextWriter(MemoryMap)
                         Document.WriteTo(XMLWriter)
-                        ComprobanteInfo.CFDXML = MemoryMap.ToString
+                        ComprobanteInfo.CFDXML = MemoryMap.ToString.Replace("xsi-", "xsi:")
                         Return True
                     End If
                 Else
