@@ -34,10 +34,10 @@ Namespace BusinessLayer
                         Dim Codes As New List(Of String)
                         For Each Concepto As cfdv3_2.ComprobanteConcepto In oComprobante.Conceptos
                             Dim noIdentificacion As String
-                            Concepto.noIdentificacion = Funciones.sqlEscape(Concepto.noIdentificacion)
+                            noIdentificacion = Funciones.sqlEscape(Concepto.noIdentificacion)
                             ' Lines with no code fall back to NO_IDENTIFICACION_DEFAULT. All such
                             ' lines share that one code and yield at most one row.
-                            noIdentificacion = If(String.IsNullOrEmpty(Concepto.noIdentificacion), NO_IDENTIFICACION_DEFAULT, Concepto.noIdentificacion)
+                            noIdentificacion = If(String.IsNullOrEmpty(noIdentificacion), NO_IDENTIFICACION_DEFAULT, noIdentificacion)
                             ' Each code is sent to FindByCodes only once, even when several
                             ' invoice lines repeat it.
                             If Not Codes.Contains(noIdentificacion) Then
@@ -56,7 +56,7 @@ Namespace BusinessLayer
                                 ' This check stops a code that appears on several lines from
                                 ' adding a second row. The unit, description and price of the
                                 ' first such line are kept.
-                                Dim DataRow = BookDataSet.HeaderTable.Select(CONCEPT_COL & Concepto.noIdentificacion & END_COL)
+                                Dim DataRow = BookDataSet.HeaderTable.Select(CONCEPT_COL & noIdentificacion & END_COL)
                                 If DataRow Is Nothing OrElse DataRow.Count <= 0 Then
                                     Dim row As Data.DataRow
                                     row = BookDataSet.HeaderTable.NewRow
@@ -85,8 +85,8 @@ Namespace BusinessLayer
 
                         For Each Concepto As cfdv3_3.ComprobanteConcepto In oComprobante.Conceptos
 
-                            Concepto.NoIdentificacion = Funciones.sqlEscape(Concepto.NoIdentificacion)
-                            Dim noIdentificacion As String = If(String.IsNullOrEmpty(Concepto.NoIdentificacion), NO_IDENTIFICACION_DEFAULT, Concepto.NoIdentificacion)
+                            Dim noIdentificacion As String = Funciones.sqlEscape(Concepto.NoIdentificacion)
+                            noIdentificacion = If(String.IsNullOrEmpty(noIdentificacion), NO_IDENTIFICACION_DEFAULT, noIdentificacion)
                             If Not Codes.Contains(noIdentificacion) Then
                                 Codes.Add(noIdentificacion)
                             End If
@@ -96,7 +96,7 @@ Namespace BusinessLayer
                             Concepto.NoIdentificacion = Funciones.sqlEscape(Concepto.NoIdentificacion)
                             Dim noIdentificacion As String = If(String.IsNullOrEmpty(Concepto.NoIdentificacion), NO_IDENTIFICACION_DEFAULT, Concepto.NoIdentificacion)
                             If Not Catalog.Exists(Function(Product As CLS_ProductInfo) Product.Code.ToUpper = noIdentificacion.ToUpper) Then
-                                Dim DataRow = BookDataSet.HeaderTable.Select(CONCEPT_COL & Concepto.NoIdentificacion & END_COL)
+                                Dim DataRow = BookDataSet.HeaderTable.Select(CONCEPT_COL & noIdentificacion & END_COL)
                                 If DataRow Is Nothing OrElse DataRow.Count <= 0 Then
                                     ' Concepts with this ClaveProdServ are never added. This
                                     ' filter exists only in the 3.3 path of this overload; the
@@ -159,7 +159,7 @@ Namespace BusinessLayer
                             ' A Nothing or empty result means the code is treated as new.
                             If Catalog Is Nothing OrElse Catalog.Count <= 0 Then
 
-                                Dim DataRow = BookDataSet.HeaderTable.Select(CONCEPT_COL & Concepto.noIdentificacion & END_COL)
+                                Dim DataRow = BookDataSet.HeaderTable.Select(CONCEPT_COL & NoIdentificacion & END_COL)
                                 If DataRow Is Nothing OrElse DataRow.Count <= 0 Then
                                     Dim row As Data.DataRow
                                     row = BookDataSet.HeaderTable.NewRow
@@ -199,7 +199,7 @@ Namespace BusinessLayer
 
                             If Catalog Is Nothing OrElse Catalog.Count <= 0 Then
 
-                                Dim DataRow = BookDataSet.HeaderTable.Select(CONCEPT_COL & Concepto.NoIdentificacion & END_COL)
+                                Dim DataRow = BookDataSet.HeaderTable.Select(CONCEPT_COL & NoIdentificacion & END_COL)
                                 If DataRow Is Nothing OrElse DataRow.Count <= 0 Then
                                     Dim row As Data.DataRow
                                     row = BookDataSet.HeaderTable.NewRow
