@@ -189,7 +189,6 @@ Partial Public Class CLS_AdditionalComponentsBAL
                         Dim lsTagValue As String = String.Empty
 
                         For Each fiConceptoFE As cfdv3_2.ComprobanteConcepto In fiCFD.Conceptos
-                            fiConceptoFE.noIdentificacion = Funciones.sqlEscape(fiConceptoFE.noIdentificacion)
                             ' A concept without an identifier is looked up and stored under code
                             ' "0". All such concepts of one invoice therefore share that code, and
                             ' only the first of them becomes a row.
@@ -215,12 +214,12 @@ Partial Public Class CLS_AdditionalComponentsBAL
                                 If drssearch Is Nothing OrElse drssearch.Count <= 0 Then
                                     Dim drProvee As DataRow
                                     drProvee = boCatalogos.HeaderTable.NewRow()
-                                    drProvee(CLS_TemplateFields.eProductSupplier.Code) = Funciones.sqlEscape(lsTagValue)
-                                    drProvee(CLS_TemplateFields.eProductSupplier.ComponentUnit) = Funciones.sqlEscape(fiConceptoFE.unidad)
-                                    drProvee(CLS_TemplateFields.eProductSupplier.FirstName) = Funciones.sqlEscape(fiConceptoFE.descripcion)
+                                    drProvee(CLS_TemplateFields.eProductSupplier.Code) = lsTagValue
+                                    drProvee(CLS_TemplateFields.eProductSupplier.ComponentUnit) = fiConceptoFE.unidad
+                                    drProvee(CLS_TemplateFields.eProductSupplier.FirstName) = fiConceptoFE.descripcion
                                     drProvee(CLS_TemplateFields.eProductSupplier.UnitPrice) = fiConceptoFE.valorUnitario
-                                    drProvee(CLS_TemplateFields.eProductSupplier.RFCProveedor) = Funciones.sqlEscape(fiCFD.Emisor.rfc)
-                                    drProvee(CLS_TemplateFields.eProductSupplier.Nombre) = Funciones.sqlEscape(fiCFD.Emisor.nombre)
+                                    drProvee(CLS_TemplateFields.eProductSupplier.RFCProveedor) = fiCFD.Emisor.rfc
+                                    drProvee(CLS_TemplateFields.eProductSupplier.Nombre) = fiCFD.Emisor.nombre
                                     boCatalogos.HeaderTable.Rows.Add(drProvee)
                                 End If
                             End If
@@ -241,11 +240,10 @@ Partial Public Class CLS_AdditionalComponentsBAL
                         Dim lsTagValue As String = String.Empty
                         Dim ficomponenteconcepto As cfdv3_3.ComprobanteConcepto
                         For Each ficomponenteconcepto In fiCFD.Conceptos
-                            ' In this branch the identifier is escaped once here, so the lookup,
-                            ' the in-table search and the stored code all use the escaped form.
+                            ' In this branch the identifier is used as read for the lookup and
+                            ' the stored code; only the in-table search literal escapes it.
                             ' Unit, description and issuer fields are stored as read from the
                             ' invoice.
-                            ficomponenteconcepto.NoIdentificacion = Funciones.sqlEscape(ficomponenteconcepto.NoIdentificacion)
                             If String.IsNullOrEmpty(ficomponenteconcepto.NoIdentificacion) Then
                                 ficomponenteconcepto.NoIdentificacion = "0"
                             End If
@@ -255,7 +253,7 @@ Partial Public Class CLS_AdditionalComponentsBAL
                             Dim lisProdSup As List(Of coreEntity.DefaultBooks.CLS_ProductInfo) = (New CoreFoundation.eBook.BusinessLayer.DefaultBooks.CLS_ProductSupplier With {.ConnectionString = ConnectionString}).FindBy(fQuery)
 
                             If lisProdSup Is Nothing OrElse lisProdSup.Count <= 0 Then
-                                Dim drssearch As DataRow() = boCatalogos.HeaderTable.Select(CLS_TemplateFields.eProductSupplier.Code & "='" & ficomponenteconcepto.NoIdentificacion & "' ")
+                                Dim drssearch As DataRow() = boCatalogos.HeaderTable.Select(CLS_TemplateFields.eProductSupplier.Code & "='" & Funciones.sqlEscape(ficomponenteconcepto.NoIdentificacion) & "' ")
                                 If drssearch Is Nothing OrElse drssearch.Count <= 0 Then
                                     Dim drProvee As DataRow
                                     drProvee = boCatalogos.HeaderTable.NewRow()
@@ -296,9 +294,9 @@ Partial Public Class CLS_AdditionalComponentsBAL
                         Dim lsTagValue As String = String.Empty
                         Dim fiComponenteConcepto As cfdv3_2.ComprobanteConcepto
                         For Each fiComponenteConcepto In fiCFD.Conceptos
-                            ' Here the identifier is used as read for the catalog lookup. The
-                            ' escaped form is what the in-table search compares and what is
-                            ' stored.
+                            ' Here the identifier is used as read for the catalog lookup and is
+                            ' stored as read. The escaped form is only what the in-table search
+                            ' literal uses.
                             If String.IsNullOrEmpty(fiComponenteConcepto.noIdentificacion) Then
                                 fiComponenteConcepto.noIdentificacion = "0"
                             End If
@@ -312,12 +310,12 @@ Partial Public Class CLS_AdditionalComponentsBAL
                                 If drssearch Is Nothing OrElse drssearch.Count <= 0 Then
                                     Dim drProvee As DataRow
                                     drProvee = boCatalogos.HeaderTable.NewRow()
-                                    drProvee(CLS_TemplateFields.eProductSupplier.Code) = Funciones.sqlEscape(lsTagValue)
-                                    drProvee(CLS_TemplateFields.eProductSupplier.ComponentUnit) = Funciones.sqlEscape(fiComponenteConcepto.unidad)
-                                    drProvee(CLS_TemplateFields.eProductSupplier.FirstName) = Funciones.sqlEscape(fiComponenteConcepto.descripcion)
+                                    drProvee(CLS_TemplateFields.eProductSupplier.Code) = lsTagValue
+                                    drProvee(CLS_TemplateFields.eProductSupplier.ComponentUnit) = fiComponenteConcepto.unidad
+                                    drProvee(CLS_TemplateFields.eProductSupplier.FirstName) = fiComponenteConcepto.descripcion
                                     drProvee(CLS_TemplateFields.eProductSupplier.UnitPrice) = fiComponenteConcepto.valorUnitario
-                                    drProvee(CLS_TemplateFields.eProductSupplier.RFCProveedor) = Funciones.sqlEscape(fiCFD.Emisor.rfc)
-                                    drProvee(CLS_TemplateFields.eProductSupplier.Nombre) = Funciones.sqlEscape(fiCFD.Emisor.nombre)
+                                    drProvee(CLS_TemplateFields.eProductSupplier.RFCProveedor) = fiCFD.Emisor.rfc
+                                    drProvee(CLS_TemplateFields.eProductSupplier.Nombre) = fiCFD.Emisor.nombre
                                     boCatalogos.HeaderTable.Rows.Add(drProvee)
                                 End If
                             End If
