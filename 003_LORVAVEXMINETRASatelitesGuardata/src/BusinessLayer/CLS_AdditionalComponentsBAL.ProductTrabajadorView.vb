@@ -58,7 +58,7 @@ Namespace BusinessLayer
                     TrabajadorBook.Id = InternalTemplate.Id
                 End If
 
-                Dim showFieldsParameter As String() = {s.a(538297783), s.a(538302751), s.a(538302633), s.a(538302686), s.a(538303326), s.a(538303301), s.a(538303339), s.a(538303388)}
+                Dim showFieldsParameter As String() = {s.a(538297783), s.a(538302751), s.a(538303210), s.a(538302633), s.a(538302686), s.a(538303326), s.a(538303301), s.a(538303339), s.a(538303388)}
 
                 For Each fields As CLS_Template_Fields In TrabajadorBook.Fields
                     Guardata_field = fields
