@@ -24,7 +24,7 @@ Namespace BusinessLayer
                 ' The receipt version is picked by a plain text search of the raw XML, not by
                 ' parsing its namespace. Only the lower-case and capitalised spellings are
                 ' matched. If the text holds neither, the function returns Nothing at the end.
-                If InStr(1, CFDXML, ".0/nomina") Or InStr(1, CFDXML, ".0/Nomina") Then
+                If (InStr(1, CFDXML, ".0/nomina") > 0 OrElse InStr(1, CFDXML, ".0/Nomina") > 0) AndAlso InStr(1, CFDXML, ".0/nomina12") = 0 AndAlso InStr(1, CFDXML, ".0/Nomina12") = 0 Then
                     Try
                         ' An empty path skips the Try body and falls through to Return Nothing.
                         If Not String.IsNullOrEmpty(XmlPath) Then
@@ -61,8 +61,7 @@ Namespace BusinessLayer
                                                 ' has no internal price.
                                                 dtRow_Product(DataModels.CFDConcept_InternalPrice) = Val(0)
                                                 ' The barcode marks the category the product came
-                                                ' from. The lookup above uses this same barcode, and
-                                                ' the merge method also keys on it.
+                                                ' from. The lookup above uses this same barcode.
                                                 dtRow_Product(DataModels.CFDConcept_Barcode) = Guardata_Product_Code
                                                 _BookDs.HeaderTable.Rows.Add(dtRow_Product)
                                             End If
@@ -280,13 +279,16 @@ Namespace BusinessLayer
                 Dim _BookDs As CoreFoundation.eBook.BusinessLayer.CLS_BookDataset = GetProductTrabajadorFromXML(XmlPath)
                 If _BookDs IsNot Nothing Then
                     If _BookDs.HeaderTable IsNot Nothing AndAlso _BookDs.HeaderTable.Rows.Count > 0 Then
+                        Dim _savedCount As Integer = _BookDs.HeaderTable.Rows.Count
                         _BookDs.Update()
+                        Return _savedCount
                     End If
                 End If
+                Return 0
             End Function
             ''' <summary>
-            ''' Merges the products of one receipt into the caller's dataset without saving. At most
-            ''' one new row is appended, or the whole extracted dataset is handed back when the
+            ''' Merges the products of one receipt into the caller's dataset without saving. Each
+            ''' new extracted row is appended, or the whole extracted dataset is handed back when the
             ''' target is empty.
             ''' </summary>
             Public Function SaveProductTrabajador(ByVal XmlPath As String, ByRef BookDataSet As CoreFoundation.eBook.BusinessLayer.CLS_BookDataset) As Boolean
@@ -295,21 +297,20 @@ Namespace BusinessLayer
                 ' replaced below.
                 If BookDataSet IsNot Nothing AndAlso BookDataSet.HeaderTable IsNot Nothing AndAlso BookDataSet.HeaderTable.Rows.Count > 0 Then
                     If _BookDs IsNot Nothing AndAlso _BookDs.HeaderTable IsNot Nothing AndAlso _BookDs.HeaderTable.Rows.Count > 0 Then
-                        Dim newRow As DataRow = BookDataSet.HeaderTable.NewRow()
-                        For Each _column As DataColumn In _BookDs.HeaderTable.Columns
-                            ' Only the first extracted row is copied, and only by column name.
-                            ' Every column of the extracted table must also exist in the target,
-                            ' or the assignment throws.
-                            newRow.Item(_column.ColumnName) = _BookDs.HeaderTable.Rows(0).Item(_column.ColumnName)
+                        For Each _sourceRow As DataRow In _BookDs.HeaderTable.Rows
+                            Dim newRow As DataRow = BookDataSet.HeaderTable.NewRow()
+                            For Each _column As DataColumn In _BookDs.HeaderTable.Columns
+                                ' Each extracted row is copied by column name.
+                                ' Every column of the extracted table must also exist in the target,
+                                ' or the assignment throws.
+                                newRow.Item(_column.ColumnName) = _sourceRow.Item(_column.ColumnName)
+                            Next
+                            ' The row is skipped if the target already has a row with the same Id.
+                            Dim NewProductDataRows() As DataRow = BookDataSet.HeaderTable.Select(DataModels.Id & "='" & newRow(DataModels.CFDConcept_ComponentId) & "'")
+                            If NewProductDataRows Is Nothing OrElse NewProductDataRows.Count < 1 Then
+                                BookDataSet.HeaderTable.Rows.Add(newRow)
+                            End If
                         Next
-                        ' The row is skipped if the target already has a row with the same Id, or
-                        ' any row at all whose barcode is the deduction, incapacity or overtime
-                        ' code. For example, if the target holds one deduction row, a new earning
-                        ' whose key is not in the target is still not added.
-                        Dim NewProductDataRows() As DataRow = BookDataSet.HeaderTable.Select(DataModels.Id & "='" & newRow(DataModels.CFDConcept_ComponentId) & "'" + " OR " + DataModels.CFDConcept_Barcode + " IN ('" + Guardata_Deduction_Product_Code + "','" + Guardata_Incapacity_Product_Code + "','" + Guardata_Extra_Hour_Product_Code + "')")
-                        If NewProductDataRows Is Nothing OrElse NewProductDataRows.Count < 1 Then
-                            BookDataSet.HeaderTable.Rows.Add(newRow)
-                        End If
                     End If
                 Else
                     ' When the target is Nothing or has no rows, it is replaced by the whole
