@@ -61,19 +61,23 @@ Namespace BusinessLayer
                             End If
                             Dim bkdTrabajadores As New CLS_BookDataset("TODOS.CP.CLIENTES", "NOMINATRABAJADORES", Nothing, ConnectionString)
                             Dim rowTrabajadores As DataRow = bkdTrabajadores.HeaderTable.NewRow
-                            rowTrabajadores.Item("DOMICILIO_FISCAL") = CfdiComprobante.Receptor.Domicilio.referencia
+                            If CfdiComprobante.Receptor.Domicilio IsNot Nothing Then
+                                rowTrabajadores.Item("DOMICILIO_FISCAL") = CfdiComprobante.Receptor.Domicilio.referencia
+                            End If
                             rowTrabajadores.Item("RFC") = CfdiComprobante.Receptor.rfc
                             rowTrabajadores.Item("RAZON_SOCIAL") = CfdiComprobante.Receptor.nombre
                             rowTrabajadores.Item("NOMBRE_FISCAL") = CfdiComprobante.Receptor.nombre
-                            rowTrabajadores.Item("CALLE") = CfdiComprobante.Receptor.Domicilio.calle
-                            rowTrabajadores.Item("NUMERO_EXTERIOR") = CfdiComprobante.Receptor.Domicilio.noExterior
-                            rowTrabajadores.Item("NUMERO_INTERIOR") = CfdiComprobante.Receptor.Domicilio.noInterior
-                            rowTrabajadores.Item("COLONIA") = CfdiComprobante.Receptor.Domicilio.colonia
-                            rowTrabajadores.Item("LOCALIDAD") = CfdiComprobante.Receptor.Domicilio.localidad
-                            rowTrabajadores.Item("MUNICIPIO") = CfdiComprobante.Receptor.Domicilio.municipio
-                            rowTrabajadores.Item("ESTADO") = CfdiComprobante.Receptor.Domicilio.estado
-                            rowTrabajadores.Item("PAIS") = CfdiComprobante.Receptor.Domicilio.pais
-                            rowTrabajadores.Item("CODIGO_POSTAL") = CfdiComprobante.Receptor.Domicilio.codigoPostal
+                            If CfdiComprobante.Receptor.Domicilio IsNot Nothing Then
+                                rowTrabajadores.Item("CALLE") = CfdiComprobante.Receptor.Domicilio.calle
+                                rowTrabajadores.Item("NUMERO_EXTERIOR") = CfdiComprobante.Receptor.Domicilio.noExterior
+                                rowTrabajadores.Item("NUMERO_INTERIOR") = CfdiComprobante.Receptor.Domicilio.noInterior
+                                rowTrabajadores.Item("COLONIA") = CfdiComprobante.Receptor.Domicilio.colonia
+                                rowTrabajadores.Item("LOCALIDAD") = CfdiComprobante.Receptor.Domicilio.localidad
+                                rowTrabajadores.Item("MUNICIPIO") = CfdiComprobante.Receptor.Domicilio.municipio
+                                rowTrabajadores.Item("ESTADO") = CfdiComprobante.Receptor.Domicilio.estado
+                                rowTrabajadores.Item("PAIS") = CfdiComprobante.Receptor.Domicilio.pais
+                                rowTrabajadores.Item("CODIGO_POSTAL") = CfdiComprobante.Receptor.Domicilio.codigoPostal
+                            End If
                             bkdTrabajadores.HeaderTable.Rows.Add(rowTrabajadores)
                             Return bkdTrabajadores
                         End If
@@ -324,8 +328,10 @@ Namespace BusinessLayer
                 If Books IsNot Nothing Then
                     If Books.HeaderTable IsNot Nothing AndAlso Books.HeaderTable.Rows.Count > 0 Then
                         Books.Update()
+                        Return Books.HeaderTable.Rows.Count
                     End If
                 End If
+                Return 0
             End Function
 
             ''' <summary>
@@ -346,7 +352,7 @@ Namespace BusinessLayer
                         Next
                         ' Batch de-duplication: the copied row is added only when no row already
                         ' in BookDataSet has the same NOMINATRABAJADORES.NUMEMPLEADO value.
-                        Dim rows As DataRow() = BookDataSet.HeaderTable.Select("NOMINATRABAJADORES.NUMEMPLEADO='" + rowEmployee("NOMINATRABAJADORES.NUMEMPLEADO") + "'")
+                        Dim rows As DataRow() = BookDataSet.HeaderTable.Select("[NOMINATRABAJADORES.NUMEMPLEADO]='" & Convert.ToString(rowEmployee("NOMINATRABAJADORES.NUMEMPLEADO")).Replace("'", "''") & "'")
                         If rows Is Nothing OrElse rows.Count < 1 Then BookDataSet.HeaderTable.Rows.Add(rowEmployee)
                     End If
                 Else
