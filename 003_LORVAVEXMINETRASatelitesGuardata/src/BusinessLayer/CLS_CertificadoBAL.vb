@@ -59,7 +59,7 @@ Public Class CLS_CertificadoBAL
     End Function
     Public Function Delete(ByVal CertificadoInfo As CLS_CertificadoInfo) As Integer
         Try
-            mobj = New CLS_CertificadoDAO
+            mobj = New CLS_CertificadoDAO With {.ConnectionString = mobj.ConnectionString}
 
             CertificadoInfo.Id = CertificadoInfo.Id * -1
             CertificadoInfo.Active = False
@@ -79,7 +79,7 @@ Public Class CLS_CertificadoBAL
 
     Public Function GetCertificado(ByVal IdCertificado As Integer) As CLS_CertificadoInfo
         Try
-            mobj = New CLS_CertificadoDAO
+            mobj = New CLS_CertificadoDAO With {.ConnectionString = mobj.ConnectionString}
 
             GetCertificado = mobj.GetCertificado(IdCertificado)
         Catch ex As Exception
@@ -89,7 +89,7 @@ Public Class CLS_CertificadoBAL
 
     Public Function GetCertificadosTable() As DataTable
         Try
-            mobj = New CLS_CertificadoDAO
+            mobj = New CLS_CertificadoDAO With {.ConnectionString = mobj.ConnectionString}
 
             GetCertificadosTable = mobj.GetCetificadosTable()
         Catch ex As Exception
@@ -99,7 +99,7 @@ Public Class CLS_CertificadoBAL
 
     Public Function GetCertificadosSATTable() As DataTable
         Try
-            mobj = New CLS_CertificadoDAO
+            mobj = New CLS_CertificadoDAO With {.ConnectionString = mobj.ConnectionString}
 
             GetCertificadosSATTable = mobj.GetListadoCertificatesSAT
         Catch ex As Exception
@@ -109,7 +109,7 @@ Public Class CLS_CertificadoBAL
 
     Private Function IsNewCertificateInfo(ByVal CertificateInfo As CLS_CertificadoInfo) As Boolean
         Try
-            mobj = New CLS_CertificadoDAO
+            mobj = New CLS_CertificadoDAO With {.ConnectionString = mobj.ConnectionString}
             Dim CertInfo As CLS_CertificadoInfo
 
             CertInfo = mobj.GetCertificadoBySerial(CertificateInfo.SerialNumber)
@@ -172,7 +172,7 @@ Public Class CLS_CertificadoBAL
 
             'CREATE BOOK
             sBookName = String.Format(Msg_CertificadoBookName, CLS_CertificadoDAO.BookName)
-            If Not New CLS_Book().ChkifBookExists(sBookName) Then
+            If Not New CLS_Book With {.ConnectionString = Me.ConnectionString}.ChkifBookExists(sBookName) Then
                 bookId = MOD_Funciones.CreateBook(sBookName, Msg_AuxiliaryBkDescription, True, False, 370, ConnectionString)
                 If bookId > 0 Then
                     Dim objBook As New CLS_CertificadoDAO
@@ -216,7 +216,7 @@ Public Class CLS_CertificadoBAL
                             Else
                                 res = "El Número de serie especificado no se encuentra vigente ante el SAT."
                             End If
-                        Else
+                        ElseIf String.IsNullOrEmpty(res) Then
                             res = "No se especificó número de serie válido."
                         End If
                     Next
@@ -347,7 +347,7 @@ Public Class CLS_CertificadoBAL
             objTemplateField.Description = Msg_CertNumber
             objTemplateField.Documentation = Msg_SpecificDocSerialNumber
             objTemplateField.FieldName = Msg_FieldNameCertNumber
-            objTemplateField.FieldType = TYP_DATETIME
+            objTemplateField.FieldType = TYP_STRING
             objTemplateField.isMandatory = True
             objTemplateField.Length = 0
             objTemplateField.Letter = String.Empty
@@ -377,10 +377,10 @@ Public Class CLS_CertificadoBAL
             objTemplateField.Description = Msg_ValidTo
             objTemplateField.Documentation = Msg_SpecificDocValidTo
             objTemplateField.FieldName = Msg_FieldNameValidTo
-            objTemplateField.FieldType = TYP_BOOLEAN
+            objTemplateField.FieldType = TYP_DATETIME
             objTemplateField.isMandatory = True
             objTemplateField.Length = 0
-            objTemplateField.Letter = Msg_YN
+            objTemplateField.Letter = String.Empty
             objTemplateField.Read_Only = False
             objTemplateField.SectionType = SEC_ENCABEZADO
             objTemplateField.TabIndex = 15

@@ -26,7 +26,6 @@ Namespace BusinessLayer
         Public Const Msg_SpecificDocValidFrom As String = "Fecha de inicio de la vigencia del certificado."
         Public Const Msg_ValidTo As String = "Vigente hasta"
         Public Const Msg_SpecificDocValidTo As String = "Fecha de fin de la vigencia del certificado."
-        Public Const Msg_YN As String = ""
         Public Const Msg_Auxiliaries As String = "Auxiliares"
         Public Const Msg_SpecificDocAuxiliaries As String = "Datos auxiliares del certificado."
         Public Const Msg_VigenteSAT As String = "Vigente"
