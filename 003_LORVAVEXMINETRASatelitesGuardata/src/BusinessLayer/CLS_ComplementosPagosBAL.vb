@@ -299,8 +299,8 @@ Namespace BusinessLayer
             Pago.Monto = Operation.TotalImporte
             Pago.IsGenerated = 0
             Pago.RFC = Operation.Receptor.RFC
-            Pago.ComprobanteId = Operation.CfdBookId
-            Pago.ComprobanteBookId = Operation.CfdId
+            Pago.ComprobanteId = Operation.CfdId
+            Pago.ComprobanteBookId = Operation.CfdBookId
 
             ' The payment row must be inserted first. The value Insert2 returns becomes the
             ' document's OperacionId, and that id is the only link between the two rows. Swapping
