@@ -296,8 +296,8 @@ Namespace BusinessLayer
         ''' returned object cannot be written to.
         ''' </summary>
         Public Function CreateMonthlySatReport(ByVal Data As DataTable, ByVal FileName As String, ByVal anio As Integer, ByVal mes As Integer) As StreamWriter
+            Dim oWrite As StreamWriter = Nothing
             Try
-                Dim oWrite As StreamWriter = Nothing
                 ' Opening by path creates the file, or overwrites an existing one.
                 oWrite = New StreamWriter(FileName)
 
@@ -399,6 +399,7 @@ Namespace BusinessLayer
                 Return oWrite
 
             Catch ex As Exception
+                If oWrite IsNot Nothing Then oWrite.Close()
                 Throw ex
             End Try
         End Function
