@@ -192,7 +192,7 @@ Namespace BusinessLayer
                             ' Doubling single quotes keeps each notice inside its SQL string
                             ' literal.
                             Dim sTmp As String = aCampoPedimento(iIndex).Replace("'", "''")
-                            sCampoPedimento = String.Format("{0}, '{1}'{2}", sCampoPedimento, IIf(sCampoPedimento = String.Empty, String.Empty, ","), sTmp)
+                            sCampoPedimento = String.Format("{0}{1}'{2}'", sCampoPedimento, IIf(sCampoPedimento = String.Empty, String.Empty, ","), sTmp)
                         Next
                         ' {1} fills the IN list, and the text from GetHeaderTableName is appended
                         ' after it as further SQL.
