@@ -115,7 +115,7 @@ Partial Public Class CLS_ComprobanteBAL
                 End If
             End If
 
-            ' Emisor gets the phone under both types, but Columna11 is added only for CFDI.
+            ' Emisor gets the phone column under both types, but Columna11 is added only for CFDI.
             If DsDatosFiscales.Tables("Emisor") IsNot Nothing Then
                 If DsDatosFiscales.Tables("Emisor").Rows.Count > 0 Then
                     If DsDatosFiscales.Tables("RazonSocial")(0).Item("TipoComprobanteP_ComprobantePDF") = ConfigMinetra.vTagCFDI_ComprobantePDF Then
@@ -131,7 +131,9 @@ Partial Public Class CLS_ComprobanteBAL
                         If Not DsDatosFiscales.Tables("Emisor").Columns.Contains("Telefono_ComprobantePDF") Then
                             DsDatosFiscales.Tables("Emisor").Columns.Add("Telefono_ComprobantePDF", Type.GetType("System.String"))
                         End If
-                        DsDatosFiscales.Tables("Emisor")(0).Item("Telefono_ComprobantePDF") = TelefonoEmisor
+                        If TelefonoEmisor <> String.Empty Then
+                            DsDatosFiscales.Tables("Emisor")(0).Item("Telefono_ComprobantePDF") = TelefonoEmisor
+                        End If
                     End If
                 End If
             End If
@@ -156,7 +158,7 @@ Partial Public Class CLS_ComprobanteBAL
                         DsDatosFiscales.Tables("Tabla04").Columns.Add("Columna13", Type.GetType("System.String"))
                     End If
                 End If
-            Else
+            ElseIf DsDatosFiscales.Tables("Tabla04") Is Nothing Then
                 ' Adds a table with no columns and no rows, so later lookups of Tabla04 by name
                 ' find one.
                 DsDatosFiscales.Tables.Add("Tabla04")
@@ -181,7 +183,7 @@ Partial Public Class CLS_ComprobanteBAL
                         DsDatosFiscales.Tables("Tabla05").Columns.Add("Columna17", Type.GetType("Tipo01"))
                     End If
                 End If
-            Else
+            ElseIf DsDatosFiscales.Tables("Tabla05") Is Nothing Then
                 DsDatosFiscales.Tables.Add("Tabla05")
             End If
 
