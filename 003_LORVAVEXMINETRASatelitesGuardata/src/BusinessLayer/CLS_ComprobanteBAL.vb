@@ -84,12 +84,13 @@ Namespace BusinessLayer
 #Region "Metodos Publicos"
 
         ''' <summary>
-        ''' Any exception is swallowed and the function returns 0.
+        ''' Any exception is rethrown to the caller.
         ''' </summary>
         Public Function UpdateEmail(ByVal ComprobanteInfo As CLS_ComprobanteInfo) As Integer
             Try
                 Return m_ComprobanteDAO.UpdateEmail(ComprobanteInfo)
             Catch ex As Exception
+                Throw ex
             End Try
         End Function
 
@@ -211,12 +212,12 @@ Namespace BusinessLayer
         Public Overloads Function Save(ByVal ComprobanteInfo As CLS_ComprobanteInfo, ByVal Book_Name As String, _
                                        ByVal Transaction As CLS_SqlCommandWithTransaction) As Integer
 
-            ' This DAO is created without copying the connection string, and the Transaction
-            ' argument is not passed to Insert or Update.
-            m_ComprobanteDAO = New CLS_ComprobanteDAO()
+            ' This DAO keeps the instance's connection string. The insert runs inside the
+            ' Transaction; the update by book name has no overload that takes one.
+            m_ComprobanteDAO = New CLS_ComprobanteDAO() With {.ConnectionString = Me.ConnectionString}
 
             If Not ExisteComprobante(ComprobanteInfo, Book_Name) Then
-                Return m_ComprobanteDAO.Insert(ComprobanteInfo, Book_Name)
+                Return m_ComprobanteDAO.Insert(ComprobanteInfo, Book_Name, Transaction)
             Else
                 Return m_ComprobanteDAO.Update(ComprobanteInfo, Book_Name)
             End If
@@ -238,13 +239,14 @@ Namespace BusinessLayer
 
         Public Function SetEstatusComprobante(ByVal ComprobanteInfo As CLS_ComprobanteInfo) As Integer
             Try
-                ' A null invoice, or any exception, returns 0 without reaching the DAO.
+                ' A null invoice returns 0 without reaching the DAO.
                 If ComprobanteInfo IsNot Nothing Then
                     Return Me.m_ComprobanteDAO.UpdateStatusComprobante(ComprobanteInfo)
                 Else
 
                 End If
             Catch ex As Exception
+                Throw ex
             End Try
         End Function
 
@@ -287,7 +289,7 @@ Namespace BusinessLayer
 
         Public Function PagaComprobante(ByVal ComprobanteInfo As CLS_ComprobanteInfo) As Integer
             Try
-                m_ComprobanteDAO = New CLS_ComprobanteDAO()
+                m_ComprobanteDAO = New CLS_ComprobanteDAO() With {.ConnectionString = Me.ConnectionString}
 
                 ' An unset PaidOn is stamped with the current local time, so both the invoice and
                 ' the linked operation get a payment date.
@@ -346,9 +348,9 @@ Namespace BusinessLayer
             Return Me.m_ComprobanteDAO.UpdateReferencia(Book_Name, Id, Comment)
         End Function
         Public Function GetComprobantesTableEx(ByVal Book_Name As String, ByVal Anio As Integer, ByVal Mes As Integer) As DataTable
-            ' The local variable shadows the field, so this query uses a fresh DAO without the
+            ' The local variable shadows the field, so this query uses a fresh DAO with the
             ' instance's connection string and leaves the field unchanged.
-            Dim m_ComprobanteDAO As New CLS_ComprobanteDAO()
+            Dim m_ComprobanteDAO As New CLS_ComprobanteDAO() With {.ConnectionString = Me.ConnectionString}
             Return m_ComprobanteDAO.GetComprobantesTableEx(Book_Name, Anio, Mes)
         End Function
 
