@@ -225,7 +225,7 @@ Namespace BusinessLayer
 								wProxy.Credentials = credentials
 								ws.Proxy = wProxy
 							End If
-							result = ws.ValidateSATRequirementsWebService(eCFDDirection, sProcessedDirectory, ImportStatusCFD, dtCFDIn)
+							result = ws.ValidateSATRequirementsDetallado(eCFDDirection, sProcessedDirectory, ImportStatusCFD, dtCFDIn)
 						End Using
 				End Select
 
