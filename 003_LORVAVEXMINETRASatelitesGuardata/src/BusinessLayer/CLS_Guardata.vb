@@ -29,10 +29,9 @@ Namespace BusinessLayer
                     ' the commit, so a failed install leaves the stored version as it was.
                     Dim vstrVersionLocal As String = oBALVersionLocal.getVersionAud_Sucursal()
 
-                    ' The catch block tests this shared property to decide whether to roll back,
-                    ' so it is set before the first structure step. A failure earlier than this
-                    ' line rolls back only if the property still holds a value from a previous
-                    ' run.
+                    ' The catch block tests this shared property, or the connections object
+                    ' itself, to decide whether to roll back, so it is set before the first
+                    ' structure step.
                     PROCNASA.DataAccess.SqlHelper.CHKConnections = oCHKConnections
                     ' The base structure step runs before every default data, index, procedure and
                     ' menu step below.
@@ -91,7 +90,7 @@ Namespace BusinessLayer
                 Return 1
             Catch ex As Exception
                 ' The new exception keeps only the message of the original one.
-                If Not PROCNASA.DataAccess.SqlHelper.CHKConnections Is Nothing Then oCHKConnections.CloseWithRollBack()
+                If Not PROCNASA.DataAccess.SqlHelper.CHKConnections Is Nothing OrElse Not oCHKConnections.GetType.GetProperties().All(Function(p) p.GetValue(oCHKConnections) Is Nothing) Then oCHKConnections.CloseWithRollBack()
                 Throw New Exception(ex.Message)
             Finally
                 ' Closes the wait form on success and on failure. The visibility check skips
@@ -869,8 +868,8 @@ Namespace BusinessLayer
                             companySQL = PROCNASA.DataAccess.SqlHelper.ExecuteDatatable("SELECT * FROM " & dataSource & " WHERE (Id = " & CStr(idCompany) & ")", PROCNASA.GLOBAL.CONFIG.SystemConnectionString.Trim())
 
                             If companySQL IsNot Nothing AndAlso companySQL.Rows.Count > 0 Then
-                                Dim razonSocial As String = companySQL(0).Item("RazonSocial")
-                                Dim idEntidadFiscal As Integer = companySQL(0).Item(BusinessLayer.DataTables.Fields.m_idEntidadFiscal)
+                                Dim razonSocial As String = companySQL.Rows(0).Item("RazonSocial")
+                                Dim idEntidadFiscal As Integer = companySQL.Rows(0).Item(BusinessLayer.DataTables.Fields.m_idEntidadFiscal)
                                 row(readField_FormatosImpresion_funcion) = GetDefaultFunctionPrint(razonSocial)
                                 row(readField_FormatosImpresion_idEmpresa) = idEntidadFiscal
                             End If
