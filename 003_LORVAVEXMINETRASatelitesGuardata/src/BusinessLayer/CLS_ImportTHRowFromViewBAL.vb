@@ -455,7 +455,7 @@ Public Class CLS_ImportTHRowFromViewBAL
                         SafeValue = SafeValue.Replace(",", String.Empty)
                     End If
 
-                    If (IsNumeric(Val(SafeValue))) Then
+                    If (String.IsNullOrWhiteSpace(SafeValue) OrElse IsNumeric(SafeValue)) Then
                         ''Return decimal value
                         Return New Decimal(Val(SafeValue.Trim()))
                     End If
