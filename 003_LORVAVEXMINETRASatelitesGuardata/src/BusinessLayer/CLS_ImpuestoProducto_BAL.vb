@@ -55,7 +55,7 @@ Namespace BusinessLayer
                 Return New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.CLS_BookStructure(AssemblyName, _BookInfo, _BookName, _Template)
 
             Catch ex As Exception
-                Throw New Exception(String.Format("No fue posible obtener la estructura del {0}"))
+                Throw New Exception(String.Format("No fue posible obtener la estructura del {0}, {1}", BookName, ex.Message))
             End Try
         End Function
 
