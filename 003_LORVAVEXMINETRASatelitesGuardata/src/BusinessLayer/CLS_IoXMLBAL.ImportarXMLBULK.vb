@@ -110,11 +110,11 @@ Namespace BusinessLayer
                                 For i As Integer = 0 To Files.Count - 1 Step 1000
                                     dtControlListaImport.Clear()
                                     For iU As Integer = 0 To 999
-                                        Callback.FireEvent(New BackgroundTask.CLS_BackgroundResponseInfo With {.StepCustom = "ConsultarNombreMaestro", .MssgGral = "Buscando Documento ", .MssgDet = String.Format("Documento {0} de {1}", iU + 1, Files.Count)})
                                         ' The last chunk can be shorter; with 2500 files the chunk
-                                        ' at 2000 stops at iU = 500. The progress event above
-                                        ' fires before this check.
+                                        ' at 2000 stops at iU = 500. The progress event below
+                                        ' fires after this check.
                                         If i + iU = Files.Count Then Exit For
+                                        Callback.FireEvent(New BackgroundTask.CLS_BackgroundResponseInfo With {.StepCustom = "ConsultarNombreMaestro", .MssgGral = "Buscando Documento ", .MssgDet = String.Format("Documento {0} de {1}", i + iU + 1, Files.Count)})
                                         Dim fInfo = Files.Item(i + iU)
 
                                         ' A file whose UUID cannot be read is only counted in
@@ -124,7 +124,7 @@ Namespace BusinessLayer
                                         If String.IsNullOrEmpty(UUIDArchivo) Then
                                             ErrorCount += 1
                                         Else
-                                            If Not sUUIDsIN.Contains("UUID") Then
+                                            If Not sUUIDsIN.Contains("'" & UUIDArchivo.Replace("'", "''") & "'") Then
                                                 Dim newrow2 As DataRow = dtControlListaImport.NewRow()
                                                 newrow2("Archivo") = fInfo.FullName
                                                 newrow2("UUID") = UUIDArchivo
@@ -139,6 +139,8 @@ Namespace BusinessLayer
                                                 Else
                                                     sUUIDsIN += ", '" & newrow2("UUID").ToString().Replace("'", "''") & "'"
                                                 End If
+                                            Else
+                                                ErrorCount += 1
                                             End If
                                         End If
 
@@ -218,6 +220,7 @@ Namespace BusinessLayer
                                             Alta.RFCEmpresa = dbInfo.Rfc
                                             Alta.UUID = CStr(sRow.Item("UUID"))
 
+                                            NewRowX = Nothing
                                             'Se obtienen los datos generales del XML que no tienen que ver con el contenido del comprobante
                                             NewRowX = GetXmlFileInfo(CFG.TipoFecha, CStr(sRow.Item("Archivo")), rutaError, MaestraTable, Nothing, False)
                                             ' Estructura is normalized so the Finally block treats
@@ -243,8 +246,8 @@ Namespace BusinessLayer
                                             End If
 
                                             ' When IsValid returns False, nothing below runs and
-                                            ' no exception is raised. Finally then sees an empty
-                                            ' message and records the file with status "1".
+                                            ' an exception is raised, so Finally records the file
+                                            ' as failed.
                                             Dim FileValid = IsValid(rutaArchivo)
 
                                             If FileValid Then
@@ -284,16 +287,16 @@ Namespace BusinessLayer
                                                 If Not String.IsNullOrEmpty(NewRowX.Item("Mensaje").ToString) Then Throw New Exception(NewRowX.Item("Mensaje").ToString)
 
                                                 'Obtenemos los impuestos de la factura a guardar
-                                                Dim TrasladosList As List(Of CLS_gTrasladosInfo) = If(Version = "3.2", MaestraDAL.GetImpuestosTrasladados32G(ComprInfX), MaestraDAL.GetImpuestosTrasladados33G(ComprInf))
-                                                Dim RetencionesList As List(Of CLS_gRetencionesInfo) = If(Version = "3.2", MaestraDAL.GetImpuestosRetenidos32G(ComprInfX), MaestraDAL.GetImpuestosRetenidos33G(ComprInf))
+                                                Dim TrasladosList As List(Of CLS_gTrasladosInfo) = If(Version = "3.3", MaestraDAL.GetImpuestosTrasladados33G(ComprInf), MaestraDAL.GetImpuestosTrasladados32G(ComprInfX))
+                                                Dim RetencionesList As List(Of CLS_gRetencionesInfo) = If(Version = "3.3", MaestraDAL.GetImpuestosRetenidos33G(ComprInf), MaestraDAL.GetImpuestosRetenidos32G(ComprInfX))
 
                                                 'Obtenemos los pagos ligados al comprobante a guardar
                                                 Dim PagoList As List(Of CLS_Pago) = If(Version = "3.3", MaestraDAL.GetPagosG(rutaArchivo), Nothing)
 
-                                                ' A 3.2 document is always built as a single set of
+                                                ' A document other than 3.3 is always built as a single set of
                                                 ' book rows. A non-empty return from BuildDataBooksG
                                                 ' is treated as an error.
-                                                If Version = "3.2" Then
+                                                If Version <> "3.3" Then
                                                     Dim Anticipos As String = TransInfo.BuildDataBooksG(MaestraInf, FactInf, TrasladosList, RetencionesList, PagoList, cms, String.Empty, Nothing, Nothing)
                                                     If Not String.IsNullOrEmpty(Anticipos) Then
                                                         Throw New Exception(Anticipos)
@@ -631,13 +634,13 @@ Namespace BusinessLayer
                                                                                                                                                      End Function).DataContent.Rows.Count - 1).BeginEdit()
 
                                                                     ' Each copied detail row is re-pointed through
-                                                                    ' IdRecibo to the new comprobante id, which is the
+                                                                    ' fk_id to the new comprobante id, which is the
                                                                     ' counter value before the increment below.
                                                                     TransInfo.BooksList.Find(Function(y As CLS_gMaestraDAL.GuardataBooks)
                                                                                                  Return y.Nodo = rpeDAL.BookDetailName
                                                                                              End Function).DataContent.Rows(TransInfo.BooksList.Find(Function(z As CLS_gMaestraDAL.GuardataBooks)
                                                                                                                                                          Return z.Nodo = rpeDAL.BookDetailName
-                                                                                                                                                     End Function).DataContent.Rows.Count - 1)("IdRecibo") = TransInfo.IdComprobante
+                                                                                                                                                     End Function).DataContent.Rows.Count - 1)("fk_id") = TransInfo.IdComprobante
 
                                                                     TransInfo.BooksList.Find(Function(y As CLS_gMaestraDAL.GuardataBooks)
                                                                                                  Return y.Nodo = rpeDAL.BookDetailName
@@ -740,6 +743,8 @@ Namespace BusinessLayer
                                                     XMLImportados &= String.Format(",{0}" & vbCrLf, NewRowX.Item("FileName"))
                                                 End If
 
+                                            Else
+                                                Throw New Exception("El XML no es válido")
                                             End If
 
                                         Catch ex As Exception
@@ -747,6 +752,10 @@ Namespace BusinessLayer
                                             ' text when empty, and escaped for SQL. A non-empty
                                             ' message is what Finally treats as failure.
                                             message = LORVAVEX.PROCNASA.Funciones.sqlEscape(Funciones.StringLimit(ex.Message, 100, "No es posible guardar el XML"))
+                                            If NewRowX Is Nothing Then
+                                                NewRowX = MaestraTable.NewRow()
+                                                NewRowX.Item("FileName") = IO.Path.GetFileName(CStr(sRow.Item("Archivo")))
+                                            End If
                                             NewRowX.Item("Mensaje") = message
 
                                         Finally
@@ -821,9 +830,9 @@ Namespace BusinessLayer
                                             ' zero-based position across the whole run. Otherwise
                                             ' row 0 is always updated.
                                             If ShowAll Then
-                                                Callback.FireEvent(New BackgroundTask.CLS_BackgroundResponseInfo With {.StepCustom = "ActualizarFilaTablaLista", .IntValue = FileNumber - 1, .StrValue = CStr(NewRowX.Item("Estatus")), .MssgGral = CStr(NewRowX.Item("Mensaje"))})
+                                                Callback.FireEvent(New BackgroundTask.CLS_BackgroundResponseInfo With {.StepCustom = "ActualizarFilaTablaLista", .IntValue = FileNumber - 1, .StrValue = NewRowX.Item("Estatus").ToString(), .MssgGral = CStr(NewRowX.Item("Mensaje"))})
                                             Else
-                                                Callback.FireEvent(New BackgroundTask.CLS_BackgroundResponseInfo With {.StepCustom = "ActualizarFilaTablaLista", .IntValue = 0, .StrValue = CStr(NewRowX.Item("Estatus")), .MssgGral = CStr(NewRowX.Item("Mensaje"))})
+                                                Callback.FireEvent(New BackgroundTask.CLS_BackgroundResponseInfo With {.StepCustom = "ActualizarFilaTablaLista", .IntValue = 0, .StrValue = NewRowX.Item("Estatus").ToString(), .MssgGral = CStr(NewRowX.Item("Mensaje"))})
                                             End If
                                         End Try
 
@@ -866,11 +875,11 @@ Namespace BusinessLayer
                     BitacoraInfo.details = BitacoraDetails
                     If Not BitacoraDetails Is Nothing Then
                         If BitacoraDetails.Count > 0 Then
-                            ' Files skipped for lacking a UUID have no detail entry, so they are
-                            ' not part of this count. For example, with 10 searched and 2 error
-                            ' details, NumImportados is 8.
-                            BitacoraInfo.NumError = BitacoraDetails.FindAll(Function(x As CLS_BitacoraMultiempresa_Info.detailsInfo) (x.Status = CFDLib.Constantes.cfd.ESTATUSERROR)).Count
-                            BitacoraInfo.NumImportados = BitacoraInfo.NumBuscados - BitacoraInfo.NumError
+                            ' Files skipped for lacking a UUID have no detail entry, so they
+                            ' count as errors. For example, with 10 searched and 8 successful
+                            ' details, NumError is 2.
+                            BitacoraInfo.NumImportados = BitacoraDetails.FindAll(Function(x As CLS_BitacoraMultiempresa_Info.detailsInfo) (x.Status <> CFDLib.Constantes.cfd.ESTATUSERROR)).Count
+                            BitacoraInfo.NumError = BitacoraInfo.NumBuscados - BitacoraInfo.NumImportados
                         End If
                     End If
 
@@ -878,7 +887,7 @@ Namespace BusinessLayer
 
                     ' The log is saved only when GuardarBitacora is set.
                     If GuardarBitacora Then
-                        Callback.FireEvent(New BackgroundTask.CLS_BackgroundResponseInfo With {.StepCustom = "ConsultarNombreMaestro", .MssgGral = "Guardando bitacora", .MssgDet = "dd/MM/yyy"})
+                        Callback.FireEvent(New BackgroundTask.CLS_BackgroundResponseInfo With {.StepCustom = "ConsultarNombreMaestro", .MssgGral = "Guardando bitacora", .MssgDet = Date.Now.ToString("dd/MM/yyyy")})
                         Dim Bitacora = New CLS_BitacoraMultiempresa_BAL()
                         Bitacora.Save(BitacoraInfo)
                     End If
