@@ -68,7 +68,7 @@ Namespace BusinessLayer
 
                 Dim dtMaestraSchema As DataTable = BookGuardata.GetTableSchemaG(gMaestraDT.BookName, ezConnector.ConnectionString)
                 Dim dtGC As DataTable = BookGuardata.GetTableSchemaG(gComprobanteDT.BookName, ezConnector.ConnectionString)
-                Dim dtGCD As DataTable = BookGuardata.GetTableSchemaG(gComprobanteDT.BookName, ezConnector.ConnectionString)
+                Dim dtGCD As DataTable = BookGuardata.GetTableSchemaG(gComprobanteDT.BookDetailName, ezConnector.ConnectionString)
                 Dim dtTax32Schema As DataTable = BookGuardata.GetTableSchemaG("gImpuestos32", ezConnector.ConnectionString)
                 Dim dtDocumentoRelacionadoSchema As DataTable = BookGuardata.GetTableSchemaG("gDocumentoRelacionado", ezConnector.ConnectionString)
                 Dim dtPagoPagoSchema As DataTable = BookGuardata.GetTableSchemaG("gPagoPago", ezConnector.ConnectionString)
@@ -91,7 +91,7 @@ Namespace BusinessLayer
                 If LORVAVEX.PROCNASA.[GLOBAL].CONFIG.CONN_STRING_LICENSE = "Activo" Then
                     dtStatus = BookGuardata.GetTableSchemaG("gEstatusSAT", ezConnector.ConnectionString)
                     dtTax32 = BookGuardata.GetTableSchemaG("gImpuestos32", ezConnector.ConnectionString)
-                    dtTaxRete32 = BookGuardata.GetTableSchemaG("gImpuestos32", ezConnector.ConnectionString)
+                    dtTaxRete32 = BookGuardata.GetTableSchemaG("gImpuestosRetenidos32", ezConnector.ConnectionString)
                 End If
                 Dim dtComplementoConceptos As DataTable = BookGuardata.GetTableSchemaG("gComplementoConceptos32", ezConnector.ConnectionString)
 
@@ -149,7 +149,7 @@ Namespace BusinessLayer
                                     If String.IsNullOrEmpty(UUIDArchivo) Then
                                         ContErrores += 1
                                     Else
-                                        If listadeUUIDS.Contains("uuID") = False Then
+                                        If listadeUUIDS.Contains("'" & UUIDArchivo.Replace("'", "''") & "'") = False Then
                                             Dim newRow As DataRow = dtErro.NewRow
                                             newRow("archivo") = pathXMLbase.FullName
                                             newRow("uuID") = UUIDArchivo
@@ -161,6 +161,8 @@ Namespace BusinessLayer
                                             Else
                                                 listadeUUIDS = listadeUUIDS & ", '" & newRow("uuID").ToString.Replace("'", "''") & "'"
                                             End If
+                                        Else
+                                            ContErrores += 1
                                         End If
                                     End If
                                     j += 1
@@ -294,7 +296,7 @@ Namespace BusinessLayer
 
                                                 tipoDocumento = XmlFileInfo("Version")
 
-                                                If tipoDocumento = "4.0" Then
+                                                If tipoDocumento = "3.3" OrElse tipoDocumento = "4.0" Then
                                                     comprobante_3_3 = cfdv3_3.Comprobante.LoadFromFile(nombreArchivo)
 
                                                     gmaestraObj = Me.CreategMaestraObject(XmlFileInfo)
@@ -323,14 +325,14 @@ Namespace BusinessLayer
                                                 'Se obtienen los impuestos trasladados y retenidos del xml.
                                                 impuestosTrasladados = If(tipoDocumento = "3.2", gMaestraDT.GetImpuestosTrasladados32G(comprobante_3_2), gMaestraDT.GetImpuestosTrasladados33G(comprobante_3_3))
                                                 impuestosRetenidos = If(tipoDocumento = "3.2", gMaestraDT.GetImpuestosRetenidos32G(comprobante_3_2), gMaestraDT.GetImpuestosRetenidos33G(comprobante_3_3))
-                                                pagos = If(tipoDocumento = "4.0", gMaestraDT.GetPagosG(nombreArchivo), Nothing)
+                                                pagos = If(tipoDocumento = "3.3" OrElse tipoDocumento = "4.0", gMaestraDT.GetPagosG(nombreArchivo), Nothing)
                                                 If tipoDocumento = "3.2" Then
                                                     Dim strBuild = BookGuardataDAL.BuildDataBooksG(gmaestraObj, gComprobanteInfoObj, impuestosTrasladados, impuestosRetenidos, pagos, ComplementoComercioExteriorList, String.Empty, Nothing, Nothing)
                                                     If Not String.IsNullOrEmpty(strBuild) Then
                                                         Throw New Exception(strBuild)
                                                     End If
                                                 End If
-                                                If tipoDocumento = "4.0" Then
+                                                If tipoDocumento = "3.3" OrElse tipoDocumento = "4.0" Then
                                                     If pagos.Count = 0 Then
                                                         Dim _strBuild = BookGuardataDAL.BuildDataBooksG(gmaestraObj, gComprobanteInfoObj, impuestosTrasladados, impuestosRetenidos, pagos, ComplementoComercioExteriorList, String.Empty, Nothing, Nothing)
                                                         If Not String.IsNullOrEmpty(_strBuild) Then
@@ -359,7 +361,7 @@ Namespace BusinessLayer
                                                 Dim cfd = New cfdv3_2.Comprobante()
                                                 Dim oNomena As New CFDLib.Entities.NominaEntity
                                                 If gmaestraObj.Origen = "Emitido" Then
-                                                    If (tipoDocumento = "4.0") Then
+                                                    If (tipoDocumento = "3.3" OrElse tipoDocumento = "4.0") Then
                                                         cfd.Complemento = New cfdv3_2.ComprobanteComplemento
                                                         cfd.Complemento.Any = comprobante_3_3.Complemento.Any
 
@@ -418,7 +420,7 @@ Namespace BusinessLayer
                                                     'Valida que exista la version 1.2 de nomina para realizar la lectura
                                                     Dim listbookDatasets As New List(Of CoreFoundation.eBook.BusinessLayer.CLS_BookDataset)
                                                     If Not dataSet Is Nothing AndAlso dataSet.Tables.Contains("Comprobante") AndAlso dataSet.Tables("Comprobante").Rows.Count > 0 AndAlso dataSet.Tables("Comprobante").Columns.Contains("Version") Then
-                                                        If dataSet.Tables("Comprobante").Rows(0)("Version").ToString = "egreso" Then
+                                                        If dataSet.Tables("Comprobante").Rows(0)("Version").ToString <> "3.2" Then
                                                             listbookDatasets = CLSRecibo.GetNomina12BookDataSet_List(nombreArchivo, cfd, gmaestraObj.uuid)
                                                         Else
                                                             Dim bookDataset As CoreFoundation.eBook.BusinessLayer.CLS_BookDataset = CLSRecibo.GetNominaBookDataSet(nombreArchivo, cfd, gmaestraObj.uuid)
@@ -458,8 +460,6 @@ Namespace BusinessLayer
                                                                 RowRecibo(31) = BookGuardataDAL.IdComprobante - If(IndexRecibo = 0, 1, 0)
 
                                                                 RowRecibo("cfd") = If(rowR.Table.Columns.Contains("cfd"), rowR("cfd"), DBNull.Value)
-                                                                RowRecibo(28) = If(rowR.Table.Columns.Contains("Version"), rowR("Version"), DBNull.Value)
-                                                                RowRecibo(31) = If(rowR.Table.Columns.Contains("Version"), rowR("Version"), DBNull.Value)
                                                                 RowRecibo(28) = If(rowR.Table.Columns.Contains("Serie"), rowR("Serie"), DBNull.Value)
                                                                 RowRecibo(62) = If(rowR.Table.Columns.Contains("NumProveedor"), rowR("NumProveedor"), DBNull.Value)
                                                                 RowRecibo(38) = If(rowR.Table.Columns.Contains("NumEmpleado"), rowR("NumEmpleado"), DBNull.Value)
@@ -679,6 +679,8 @@ Namespace BusinessLayer
                                                 AdditionalComponentsBAL.FillAdditionalBooks(CStr(XmlFileInfo(17)), CStr(XmlFileInfo(16)), ativarImportClient)
                                             Catch ex As Exception
                                                 XmlFileInfo(1) = ex.ToString
+                                                bitacoraDetailObj.Status = "Error"
+                                                bitacoraDetailObj.Mensaje = XmlFileInfo(1)
                                             End Try
                                         End If
 
