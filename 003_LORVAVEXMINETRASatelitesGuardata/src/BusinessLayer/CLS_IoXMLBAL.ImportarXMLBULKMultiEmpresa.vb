@@ -128,7 +128,7 @@ Namespace BusinessLayer
                     ' across all batches and never reset. Example: UUIDs A and B'C give
                     ' 'A','B''C'.
                     Dim ListaInsert As String = String.Empty
-                    ' Files whose UUID could not be read. They are left out of the progress total
+                    ' Files whose UUID could not be read or repeats an earlier file. They are left out of the progress total
                     ' and the end test.
                     Dim contError As Integer = 0
                     Dim tipoEmitidoRecibido As String
@@ -169,7 +169,7 @@ Namespace BusinessLayer
                                     If String.IsNullOrEmpty(uuidFile) Then
                                         contError += 1
                                     Else
-                                        If Not ListaInsert.Contains(CampoUUID) Then
+                                        If Not ListaInsert.Contains("'" & uuidFile.Replace("'", "''") & "'") Then
                                             Dim rowNEW As DataRow = tBitacora.NewRow
                                             rowNEW(CLS_IoXMLBAL.NombreArchivo) = currentFileinfo.FullName
                                             rowNEW(CLS_IoXMLBAL.CampoUUID) = uuidFile
@@ -183,13 +183,15 @@ Namespace BusinessLayer
                                             Else
                                                 ListaInsert = ListaInsert & ",'" & rowNEW(CLS_IoXMLBAL.CampoUUID).ToString.Replace("'", "''") & "'"
                                             End If
+                                        Else
+                                            contError += 1
                                         End If
                                     End If
                                     ContFile += 1
                                 Loop Until ContFile = 1000
 
                                 ' Assigned, not added. This sets NumError to the number of files
-                                ' without a UUID so far and replaces what per-file failures had
+                                ' without a usable UUID so far and replaces what per-file failures had
                                 ' added. The method's Finally block recomputes it from the
                                 ' details.
                                 Me.BitacoraInfo.NumError = contError
@@ -809,6 +811,8 @@ Namespace BusinessLayer
                                             Else
                                                 XMLImportados &= String.Format(",'{0}'", RowXMLInfo(Popular_XMLFile))
                                             End If
+                                        Else
+                                            Throw New Exception("El archivo XML no es válido.")
                                         End If
 
                                     Catch ex As Exception
@@ -913,7 +917,7 @@ Namespace BusinessLayer
                                     ' InsertBooksG runs only when something has been queued.
                                     MsgError = If(ListaUUIDSInsertar.Count > 0, gMaestraRecord.InsertBooksG, String.Empty)
                                 Catch ex As Exception
-
+                                    MsgError = ex.Message
                                 End Try
 
                                 If String.IsNullOrEmpty(MsgError) Then
@@ -925,6 +929,8 @@ Namespace BusinessLayer
                                             VerificaStatusSAT(myRow)
                                         Next
                                     End If
+                                Else
+                                    Throw New Exception(MsgError)
                                 End If
 
                                 ' Example: 2500 files of which 3 had no UUID stop once 2497 rows
@@ -955,8 +961,8 @@ Namespace BusinessLayer
                     Me.BitacoraInfo.details = Me.BitacoraDetails
                     If Me.BitacoraDetails IsNot Nothing AndAlso Me.BitacoraDetails.Count > 0 Then
                         ' Replaces the running NumError with the number of details whose Status
-                        ' equals EstatusInfo.Error, and NumImportados is derived from it.
-                        Me.BitacoraInfo.NumError = Me.BitacoraDetails.FindAll(Function(f) f.Status = EstatusInfo.[Error].ToString).Count
+                        ' is not EstatusInfo.Success, and NumImportados is derived from it.
+                        Me.BitacoraInfo.NumError = Me.BitacoraDetails.FindAll(Function(f) f.Status <> EstatusInfo.Success.ToString).Count
                         Me.BitacoraInfo.NumImportados = Me.BitacoraInfo.NumBuscados - Me.BitacoraInfo.NumError
                     End If
                     Me.BitacoraInfo.FechaTerminacion = DateTime.Now
