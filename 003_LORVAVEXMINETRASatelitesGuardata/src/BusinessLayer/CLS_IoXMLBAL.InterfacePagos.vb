@@ -113,6 +113,10 @@ Namespace BusinessLayer
                         GuardataBitacoraInfo.XML = "XML Generado."
                     End If
                     GuardataBitacoraInfo.Message = ex.Message
+                    Try
+                        GuardataBitacoraBal.Save(GuardataBitacoraInfo)
+                    Catch
+                    End Try
                 Finally
                     If Transaction IsNot Nothing Then Transaction.Dispose()
                 End Try
@@ -180,6 +184,10 @@ Namespace BusinessLayer
                         GuardataBitacoraInfo.XML = "XML Generado."
                     End If
                     GuardataBitacoraInfo.Message = ex.Message
+                    Try
+                        GuardataBitacoraBal.Save(GuardataBitacoraInfo)
+                    Catch
+                    End Try
                 Finally
                     If Transaction IsNot Nothing Then Transaction.Dispose()
                 End Try
@@ -248,7 +256,7 @@ Namespace BusinessLayer
                     ' An unset date is year 1, so a missing invoice or stamping date is rejected
                     ' here along with any date before 2009.
                     If (fechafact.Year < 2009) Then
-                        Throw New Exception(String.Format("El {0} no puede ser {1} en el comprobante no valido con folio: {2}. Revise y tome las acciones correspondientes para que se pueda guardar en Guardata.", gc.TipoFecha, fechafact, ComprobanteInfo.FolioNumber, " está fuera de rango de fecha"))
+                        Throw New Exception(String.Format("El {0} no puede ser {1} en el comprobante no valido con folio: {2}{3}. Revise y tome las acciones correspondientes para que se pueda guardar en Guardata.", gc.TipoFecha, fechafact, ComprobanteInfo.FolioNumber, " está fuera de rango de fecha"))
                     End If
                     ' For an origin not listed here, Informacion and IsValid keep their defaults.
                     Select Case Origen
