@@ -31,6 +31,7 @@ Namespace BusinessLayer
                     For i As Integer = 0 To UUID.Length - 1
                         Dim UUIDtmp As String = UUID(i)
                         Dim oComprobanteInterface As New EntityObjects.CLS_ComprobanteInfo
+                        Oitacora = New EntityObjects.CLS_BitacoraInfo
                         ' Each UUID gets its own transaction, so a failure rolls back only that
                         ' UUID and the loop goes on to the next one.
                         Dim SQL As New CLS_SqlCommandWithTransaction(ConnectionString)
@@ -102,9 +103,9 @@ Namespace BusinessLayer
                             End If
                         Catch ex As Exception
                             SQL.RollBackTransaction()
-                            ' If the same UUID fails twice in the list, Add throws. That ends the
-                            ' whole run through the outer catch.
-                            HashMensajes.Add(UUIDtmp, ex.Message)
+                            ' If the same UUID fails twice in the list, the later message
+                            ' replaces the earlier one.
+                            HashMensajes(UUIDtmp) = ex.Message
                             ' Defaults are filled only when no earlier step set the event. The
                             ' exception message always replaces the message.
                             If Oitacora Is Nothing OrElse String.IsNullOrEmpty(Oitacora.Evento) Then
