@@ -46,10 +46,19 @@ Partial Public Class CLS_IoXMLBAL
 
         'Intente hacer la carga masiva con el dataset actual
         Try
-            ' A failed read is ignored here. The Tables lookup below then throws inside the main
-            ' Try, so the row is still marked as an error.
+            ' A failed read is retried with the rename handler, as IsValid does. If the retry also
+            ' fails, the Tables lookup below throws inside the main Try, so the row is still
+            ' marked as an error.
             tempDataSet.ReadXml(sr2)
         Catch ex As Exception
+            Try
+                cont = 0
+                sr2 = New StringReader(ComprobanteInfo.CFDXML)
+                tempDataSet = New DataSet
+                AddHandler tempDataSet.Tables.CollectionChanging, AddressOf Tables_CollectionChanging
+                tempDataSet.ReadXml(sr2)
+            Catch exRetry As Exception
+            End Try
         End Try
 
         ' IsValid must run before the version branches because it builds ActualDataSet, which they
@@ -383,9 +392,10 @@ Partial Public Class CLS_IoXMLBAL
                 BitacoraInfo.Usuario = "PENDIENTE"
                 BitacoraInfo.Evento = "ERROR AL PROCESAR"
 
-                bitacoraBAL.Save(BitacoraInfo)
+                ' Links the row to its log entry with the value Save returns.
+                dr(Comprobante.BITACORA) = bitacoraBAL.Save(BitacoraInfo)
 
-                If dr(Comprobante.STATUS) = 2 AndAlso Not IsDBNull(dr(Comprobante.MESSAGE_ERROR)) AndAlso Not String.IsNullOrEmpty(CType(dr(Comprobante.MESSAGE_ERROR), String)) Then
+                If Not IsDBNull(dr(Comprobante.STATUS)) AndAlso dr(Comprobante.STATUS) = 2 AndAlso Not IsDBNull(dr(Comprobante.MESSAGE_ERROR)) AndAlso Not String.IsNullOrEmpty(CType(dr(Comprobante.MESSAGE_ERROR), String)) Then
                     Throw New Exception(CType(dr(Comprobante.MESSAGE_ERROR), String))
                 End If
 
@@ -394,18 +404,19 @@ Partial Public Class CLS_IoXMLBAL
                 BitacoraInfo.Usuario = gUsuario.Login
                 BitacoraInfo.Evento = "INICIO DE IMPORTACION"
 
-            End If
+                ' Links the row to its log entry with the value Save returns.
+                dr(Comprobante.BITACORA) = bitacoraBAL.Save(BitacoraInfo)
 
-            ' Links the row to its log entry with the value Save returns.
-            dr(Comprobante.BITACORA) = bitacoraBAL.Save(BitacoraInfo)
+            End If
 
         End Try
 
         Return dr
     End Function
     ''' <summary>
-    ''' Attached only on the ReadXml retry in IsValid. When ReadXml adds a table whose name already
-    ''' exists, it appends cont to the name of the existing table's first child relation.
+    ''' Attached only on the ReadXml retries in IsValid and GetXmlFileInfo. When ReadXml adds a
+    ''' table whose name already exists, it appends cont to the name of the existing table's first
+    ''' child relation.
     ''' </summary>
     Public Shared Sub Tables_CollectionChanging(ByVal sender As Object, ByVal e As EventArgs)
 
@@ -417,7 +428,7 @@ Partial Public Class CLS_IoXMLBAL
 
         ' This handler only renames; ReadXml then adds a relation whose name no longer clashes
         ' with the existing one.
-        cont += cont
+        cont += 1
         If tables.Contains(table.TableName) Then
             Dim original As DataTable = tables(table.TableName)
 
