@@ -394,11 +394,11 @@ Partial Public Class CLS_IoXMLBAL
                 schemaElement = element
 
                 If schemaElement.Name = "implocal:ImpuestosLocales" Then
-                    If schemaElement.GetElementsByTagName("RetencionLocal").Count > 0 Then
+                    If schemaElement.GetElementsByTagName("TrasladosLocales", schemaElement.NamespaceURI).Count > 0 Then
 
-                        For i = 0 To schemaElement.GetElementsByTagName("RetencionLocal").Count - 1
+                        For i = 0 To schemaElement.GetElementsByTagName("TrasladosLocales", schemaElement.NamespaceURI).Count - 1
 
-                            Dim node As XmlNode = schemaElement.GetElementsByTagName("RetencionLocal").Item(i)
+                            Dim node As XmlNode = schemaElement.GetElementsByTagName("TrasladosLocales", schemaElement.NamespaceURI).Item(i)
                             Dim xr As XmlTextReader = New XmlTextReader(node.OuterXml, XmlNodeType.Element, Nothing)
 
                             ds = New DataSet()
@@ -409,7 +409,7 @@ Partial Public Class CLS_IoXMLBAL
                                 dt = ds.Tables(0)
 
                                 For Each row33 In dt.Rows
-                                    Dim textoImp As String = row33("ImpLocRetenido").ToString.ToUpper
+                                    Dim textoImp As String = row33("ImpLocTrasladado").ToString.ToUpper
                                     ' "ISR" and "ISRH" in any case are both stored under the
                                     ' single name "ISR".
                                     If textoImp = "ISR" OrElse textoImp = "ISRH" Then
@@ -420,8 +420,8 @@ Partial Public Class CLS_IoXMLBAL
 
                                         ' When the amount column is absent or null, the entry is
                                         ' still added, with importe left at its default.
-                                        If dt.Columns.Contains("ImporteRetencion") AndAlso Not IsDBNull(row33("ImporteRetencion")) Then
-                                            oTraslado.importe = CDec(row33("ImporteRetencion"))
+                                        If dt.Columns.Contains("Importe") AndAlso Not IsDBNull(row33("Importe")) Then
+                                            oTraslado.importe = CDec(row33("Importe"))
                                         End If
 
                                         traslados.Add(oTraslado)
