@@ -265,7 +265,7 @@ Partial Public Class CLS_IoXMLBAL
                     .RazonSocialReceptor = Convert.ToString(Row("razon_social_receptor"))
                     .RFCEmisor = Row("rfc_emisor")
                     .RFCReceptor = Row("rfc_receptor")
-                    .Serie = Row("serie")
+                    .Serie = If(Row("serie") Is DBNull.Value, String.Empty, Row("serie").ToString())
                     .Subtotal = Row("subtotal")
                     .Total = Row("total")
                     .uuid = Row("uuid")
@@ -295,7 +295,10 @@ Partial Public Class CLS_IoXMLBAL
                     ' No fallback label is tried here, and "ie" maps to "INGRESO" in this overload
                     ' instead of "FACTURA", so the same row can resolve to a different grouping
                     ' than the single-argument overload.
-                    .AgrupacionId = bsAgrupaciones.GetAgrupacionSinClasificar(.Origen, .TipoComprobante).Id
+                    Dim agrupacion As CLS_AgrupacionesInfo = bsAgrupaciones.GetAgrupacionSinClasificar(.Origen, .TipoComprobante)
+                    If Not agrupacion Is Nothing Then
+                        .AgrupacionId = agrupacion.Id
+                    End If
                     .Cancelado = CBool(Row("Cancelado"))
                 End With
 
