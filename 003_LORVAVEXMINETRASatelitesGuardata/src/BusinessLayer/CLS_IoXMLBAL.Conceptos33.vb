@@ -150,10 +150,10 @@ Namespace BusinessLayer
                                                                     If r1(CurrentInvoice.Impuesto) IsNot DBNull.Value Then
                                                                         Dim imp As Object = r1(CurrentInvoice.Impuesto)
 
-                                                                        ' Codes "isr" or "002" fill Tras_Iva, and "ieps" or
+                                                                        ' Codes "iva" or "002" fill Tras_Iva, and "ieps" or
                                                                         ' "003" fill Tras_IEPS. Any other code sets neither,
                                                                         ' though Tras_Importe is still set.
-                                                                        If imp = "isr" OrElse imp = "002" Then
+                                                                        If imp = "iva" OrElse imp = "002" Then
                                                                             ' A null amount stores 0, and otherwise the raw cell
                                                                             ' value is assigned.
                                                                             Accesor.Tras_Iva = If(r1(CurrentInvoice.Importe) IsNot DBNull.Value, r1(CurrentInvoice.Importe), 0)
