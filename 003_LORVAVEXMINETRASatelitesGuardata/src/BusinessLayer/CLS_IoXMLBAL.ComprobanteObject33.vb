@@ -364,15 +364,17 @@ Namespace BusinessLayer
 
             Dim FullFileName As String = Path.Combine(Directory.GetCurrentDirectory(), String.Format(s.a(538288337), Rnd()))
 
-            ' The file holds the document as XmlDocument serializes it, which can differ in
-            ' formatting from the input text.
-            xmlDoc.Save(FullFileName)
+            Try
+                ' The file holds the document as XmlDocument serializes it, which can differ in
+                ' formatting from the input text.
+                xmlDoc.Save(FullFileName)
 
-            Dim gComprobanteInfo As CLS_gComprobanteInfo = CreategComprobanteObject(CType(FullFileName, Integer), CStr(Id))
+                Dim gComprobanteInfo As CLS_gComprobanteInfo = CreategComprobanteObject(CType(FullFileName, Integer), CStr(Id))
 
-            If File.Exists(FullFileName) Then File.Delete(FullFileName)
-
-            Return gComprobanteInfo
+                Return gComprobanteInfo
+            Finally
+                If File.Exists(FullFileName) Then File.Delete(FullFileName)
+            End Try
 
         End Function
 
