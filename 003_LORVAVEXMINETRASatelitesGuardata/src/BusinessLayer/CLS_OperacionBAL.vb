@@ -7,8 +7,7 @@ Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
 Namespace BusinessLayer
     ''' <summary>
     ''' Business wrapper over a single CLS_OperacionDAO. Some lookup methods swap that DAO for a new
-    ''' instance, so the ConnectionString property always reflects whichever DAO is current, not
-    ''' necessarily the value last assigned.
+    ''' instance that carries the same connection string.
     ''' </summary>
     Public Class CLS_OperacionBAL
 
@@ -20,8 +19,7 @@ Namespace BusinessLayer
 
 #Region " Propiedades "
         ''' <summary>
-        ''' Stored on the DAO rather than here. Replacing m_OperacionDAO changes what this property
-        ''' returns.
+        ''' Stored on the DAO rather than here.
         ''' </summary>
         Public Property ConnectionString() As String
             Get
@@ -173,6 +171,7 @@ Namespace BusinessLayer
             Try
 
                 Dim loDataAcces As New DataLayer.CLS_OperacionDAO
+                loDataAcces.ConnectionString = Me.ConnectionString
                 Me.m_OperacionDAO = loDataAcces
 
                 Dim oOperacion As New CLS_OperacionInfo()
@@ -207,6 +206,7 @@ Namespace BusinessLayer
         Public Function GetLastOperacion(ByVal serie As String) As Integer
             Try
                 Dim loDataAcces As New DataLayer.CLS_OperacionDAO
+                loDataAcces.ConnectionString = Me.ConnectionString
                 Me.m_OperacionDAO = loDataAcces
 
                 Return Me.m_OperacionDAO.GetLastOperacion(serie)
@@ -316,18 +316,22 @@ Namespace BusinessLayer
                         ' structure; nothing here saves the fields. OrdenVenta becomes optional
                         ' and editable, while Pedido becomes mandatory and read-only.
                         _Field = _Fields.GetField("OrdenVenta", "D"c)
-                        _Field.DefaultValue = 0
-                        _Field.Hide = False
-                        _Field.isMandatory = False
-                        _Field.Read_Only = False
-                        _Field.TabIndex = 56
+                        If Not _Field Is Nothing Then
+                            _Field.DefaultValue = 0
+                            _Field.Hide = False
+                            _Field.isMandatory = False
+                            _Field.Read_Only = False
+                            _Field.TabIndex = 56
+                        End If
 
                         _Field = _Fields.GetField("Pedido", "D"c)
-                        _Field.DefaultValue = 0
-                        _Field.Hide = False
-                        _Field.isMandatory = True
-                        _Field.Read_Only = True
-                        _Field.TabIndex = 64
+                        If Not _Field Is Nothing Then
+                            _Field.DefaultValue = 0
+                            _Field.Hide = False
+                            _Field.isMandatory = True
+                            _Field.Read_Only = True
+                            _Field.TabIndex = 64
+                        End If
 
                         oBookStructure = New CoreFoundation.eBook.BusinessLayer.CLS_BookStructure(LORVAVEX.MINETRA.Resources.Constants.ELEMENT_GUARDATA_ROOT, oBook, String.Empty, ootemplate)
                     End If
@@ -363,11 +367,13 @@ Namespace BusinessLayer
                         _Fields = ootemplate.Fields
 
                         _Field = _Fields.GetField("OrdenVenta", "D"c)
-                        ' A missing OrdenVenta field is replaced by a blank one. An Id of 0 marks
+                        ' A missing OrdenVenta field is replaced by a new detail field of that name. An Id of 0 marks
                         ' a field not yet persisted, and such a field is added to the collection
                         ' so the structure includes it.
                         If _Field Is Nothing Then
                             _Field = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
+                            _Field.FieldName = "OrdenVenta"
+                            _Field.SectionType = "D"c
                         End If
                         If _Field.Id = 0 Then
                             _Fields.Add(_Field)
