@@ -74,12 +74,13 @@ Namespace BusinessLayer
                     zPermissions.CreateSystemPermission(zID, 22, "Modificación de Servicios", False)
                     zPermissions.CreateSystemPermission(zID, 23, "Modificación de Claves", False)
                 End If
+                Return zID > 0
             Catch ex As Exception
                 ' Callers receive a plain Exception carrying this message, and the same text is
                 ' also written to the console.
-                Dim zMSG As String = String.Format("Error en la creación de permisos para FacturaK.", ex.Message)
+                Dim zMSG As String = String.Format("Error en la creación de permisos para FacturaK. {0}", ex.Message)
                 Console.WriteLine(zMSG)
-                Throw New Exception(zMSG)
+                Throw New Exception(zMSG, ex)
             End Try
         End Function
 
@@ -103,9 +104,9 @@ Namespace BusinessLayer
                 ' before use.
                 Return _userPermissions
             Catch ex As Exception
-                Dim zMSG As String = String.Format("Error en lectura de permisos otorgados a FacturaK..", ex.Message)
+                Dim zMSG As String = String.Format("Error en lectura de permisos otorgados a FacturaK.. {0}", ex.Message)
                 Console.WriteLine(zMSG)
-                Throw New Exception(zMSG)
+                Throw New Exception(zMSG, ex)
             End Try
         End Function
 
@@ -138,10 +139,11 @@ Namespace BusinessLayer
                     zPermissions.CreateSystemPermission(zID, 1, "Validar CFDI's desde el SAT", False)
                     zPermissions.CreateSystemPermission(zID, 2, "Reportes", False)
                 End If
+                Return zID > 0
             Catch ex As Exception
-                Dim zMSG As String = String.Format("Error en la creación de permisos para ValidaNET", ex.Message)
+                Dim zMSG As String = String.Format("Error en la creación de permisos para ValidaNET {0}", ex.Message)
                 Console.WriteLine(zMSG)
-                Throw New Exception(zMSG)
+                Throw New Exception(zMSG, ex)
             End Try
         End Function
 
@@ -161,9 +163,9 @@ Namespace BusinessLayer
                 End If
                 Return _userPermissions
             Catch ex As Exception
-                Dim zMSG As String = String.Format("Error en lectura del módulo de permisos otorgados a ValidaNET", ex.Message)
+                Dim zMSG As String = String.Format("Error en lectura del módulo de permisos otorgados a ValidaNET {0}", ex.Message)
                 Console.WriteLine(zMSG)
-                Throw New Exception(zMSG)
+                Throw New Exception(zMSG, ex)
             End Try
         End Function
 
@@ -199,10 +201,11 @@ Namespace BusinessLayer
 
                     zPermissions.CreateSystemPermission(zID, 5, "Catálogo de Firmas", False)
                 End If
+                Return zID > 0
             Catch ex As Exception
-                Dim zMSG As String = String.Format("Error en la creación de permisos para Entrega de Nómina en Cuenta.", ex.Message)
+                Dim zMSG As String = String.Format("Error en la creación de permisos para Entrega de Nómina en Cuenta. {0}", ex.Message)
                 Console.WriteLine(zMSG)
-                Throw New Exception(zMSG)
+                Throw New Exception(zMSG, ex)
             End Try
         End Function
 
@@ -225,9 +228,9 @@ Namespace BusinessLayer
                 ' Returns Nothing when "ENC" is not registered.
                 Return _userPermissions
             Catch ex As Exception
-                Dim zMSG As String = String.Format("Error en la lectura de permisos para Entrega de Nómina en Cuenta.", ex.Message)
+                Dim zMSG As String = String.Format("Error en la lectura de permisos para Entrega de Nómina en Cuenta. {0}", ex.Message)
                 Console.WriteLine(zMSG)
-                Throw New Exception(zMSG)
+                Throw New Exception(zMSG, ex)
             End Try
         End Function
 
@@ -272,10 +275,11 @@ Namespace BusinessLayer
                     zPermissions.CreateSystemPermission(zID, 5, "Configurar Textos", True)
                     zPermissions.CreateSystemPermission(zID, 6, "Talonarios de Recibos", True)
                 End If
+                Return zID > 0
             Catch ex As Exception
-                Dim zMSG As String = String.Format("Error en la creación de permisos para AuditaNet", ex.Message)
+                Dim zMSG As String = String.Format("Error en la creación de permisos para AuditaNet {0}", ex.Message)
                 Console.WriteLine(zMSG)
-                Throw New Exception(zMSG)
+                Throw New Exception(zMSG, ex)
             End Try
         End Function
 
@@ -297,9 +301,9 @@ Namespace BusinessLayer
                 ' Exception carrying the message below.
                 Return _userPermissions
             Catch ex As Exception
-                Dim zMSG As String = String.Format("Error en lectura de permisos otorgados a AuditaNet.", ex.Message)
+                Dim zMSG As String = String.Format("Error en lectura de permisos otorgados a AuditaNet. {0}", ex.Message)
                 Console.WriteLine(zMSG)
-                Throw New Exception(zMSG)
+                Throw New Exception(zMSG, ex)
             End Try
 
         End Function
