@@ -179,7 +179,7 @@ Partial Public Class CLS_gMaestraBAL
                 End If
                 ' This second update is what writes IdPDF onto the newly inserted row.
                 If Transaction Is Nothing Then
-                    fp.Update(gMaestraInfo)
+                    fp.Update(gMaestraInfo, conn)
                 Else
                     fp.Update(gMaestraInfo, Transaction)
                 End If
