@@ -132,7 +132,7 @@ Partial Public Class CLS_gMaestraBAL
             With ReportQuestionUsuario
                 .FilterName = gMaestraResources.Usuario_IField_Text
                 .FilterPrompt = gMaestraResources.PromptUsuario
-                .FieldType = CLS_ReportQuestionInfo.eFieldType.Numerico
+                .FieldType = CLS_ReportQuestionInfo.eFieldType.Texto
                 .CompareOperator = CLS_ReportQuestionInfo.eCompareOperator.Igual_A
                 ReportQuestions.Add(ReportQuestionUsuario)
             End With
@@ -368,7 +368,7 @@ Partial Public Class CLS_gMaestraBAL
             With ReportQuestiongGetAccountedDate
                 .FilterName = gMaestraResources.AccountantYear_IField_Numberic
                 .FilterPrompt = gMaestraResources.FechaAceptadoInicial
-                .FieldType = CLS_ReportQuestionInfo.eFieldType.Date
+                .FieldType = CLS_ReportQuestionInfo.eFieldType.NumberInteger
                 .CompareOperator = CLS_ReportQuestionInfo.eCompareOperator.Igual_A
                 ' The year and month questions are both equality matches and both required.
                 .Obligatorio = True
@@ -378,7 +378,7 @@ Partial Public Class CLS_gMaestraBAL
             With ReportQuestionAccountedDate
                 .FilterName = gMaestraResources.AccountedMonth_IField_Numeric
                 .FilterPrompt = gMaestraResources.FechaAceptadoFinal
-                .FieldType = CLS_ReportQuestionInfo.eFieldType.Date
+                .FieldType = CLS_ReportQuestionInfo.eFieldType.NumberInteger
                 .CompareOperator = CLS_ReportQuestionInfo.eCompareOperator.Igual_A
                 .Obligatorio = True
                 ReportQuestions.Add(ReportQuestionAccountedDate)
@@ -622,18 +622,18 @@ Partial Public Class CLS_gMaestraBAL
                 .FilterName = gReciboResources.Recibo_FechaAceptado_Field
                 .FilterPrompt = gMaestraResources.FechaAceptadoInicial
                 .FieldType = CLS_ReportQuestionInfo.eFieldType.Date
-                .CompareOperator = CLS_ReportQuestionInfo.eCompareOperator.Igual_A
+                .CompareOperator = CLS_ReportQuestionInfo.eCompareOperator.Mayor_Que_Or_Igual_A
                 .Obligatorio = True
                 ReportQuestions.Add(ReportQuestionaceptadofecha1)
             End With
             Dim ReportQuestionaceptadofecha2 As New CLS_ReportQuestionInfo
             With ReportQuestionaceptadofecha2
-                ' This uses the same field and operator as the previous question. Only the prompt
-                ' separates the start and end dates.
+                ' This uses the same field as the previous question, with >=/<= forming an
+                ' inclusive range between the start and end dates.
                 .FilterName = gReciboResources.Recibo_FechaAceptado_Field
                 .FilterPrompt = gMaestraResources.FechaAceptadoFinal
                 .FieldType = CLS_ReportQuestionInfo.eFieldType.Date
-                .CompareOperator = CLS_ReportQuestionInfo.eCompareOperator.Igual_A
+                .CompareOperator = CLS_ReportQuestionInfo.eCompareOperator.Menor_Que_Or_Igual_A
                 .Obligatorio = True
                 ReportQuestions.Add(ReportQuestionaceptadofecha2)
             End With
