@@ -413,7 +413,7 @@ Namespace BusinessLayer
             Dim mMaestraDAL As New CLS_MAESTRA
             Dim query As String = Me.gMaestraDAL.GetReporteGetFacturasDuplicadas(Satellite, FieldsMaestra)
             Dim reportbll As New CLS_ReportBAL
-            Dim reportName As String = If(Satellite = 0, My.Resources.sReporteComprobantesDuplicados_Name_310, My.Resources.sREPO_VENTASPORCLIENTE_310)
+            Dim reportName As String = If(Satellite = 0, My.Resources.sReporteComprobantesDuplicados_Name_310, My.Resources.sReporteComprobantesDuplicados_Name_310 & "." & My.Resources.sReporteFacturasCreadasDetallado_01)
             Dim reportInfo As CLS_ReportInfo = reportbll.GetReport(reportName)
             If reportInfo Is Nothing OrElse reportInfo.Id <= 0 Then
                 reportInfo = New CLS_ReportInfo
