@@ -351,7 +351,7 @@ Partial Public Class CLS_gMaestraBAL
 
             ' A result table with an "Error" column and at least one row means the procedure
             ' reported a failure; the first row's text becomes the exception message.
-            If (dt IsNot Nothing AndAlso dt.Columns.Contains("Error")) And dt.Rows.Count > 0 Then
+            If (dt IsNot Nothing AndAlso dt.Columns.Contains("Error")) AndAlso dt.Rows.Count > 0 Then
                 Throw New Exception(dt.Rows(0)("Error").ToString())
             End If
 
