@@ -46,7 +46,7 @@ Namespace BusinessLayer
 
             'lorvavex_resdb.fn_Split_XML
             fn_name = "lorvavex_resdb.fn_Split_XML"
-            If (Not ExisteEspecificacion(fn_name)) Then
+            If (ExisteEspecificacion(fn_name)) Then
                 fn_exist = "SI"
             Else
                 fn_exist = "NO"
@@ -65,7 +65,7 @@ Namespace BusinessLayer
             Dim sb1 As New StringBuilder()
             'lorvavex_resdb.fn_fraccion01_get_xml_data
             fn_name = "lorvavex_resdb.fn_fraccion01_get_xml_data"
-            If (Not ExisteEspecificacion(fn_name)) Then
+            If (ExisteEspecificacion(fn_name)) Then
                 fn_exist = "SI"
             Else
                 fn_exist = "NO"
@@ -84,7 +84,7 @@ Namespace BusinessLayer
                 Dim sb As New StringBuilder()
                 ' Doubling single quotes keeps the name inside the string literal, so O'X is sent
                 ' as O''X.
-                sb.AppendLine("select count(1) AS 'existe' from all_source where lower(name) = lower('" & Replace(espname, "'", "''") & "')")
+                sb.AppendLine("select count(1) AS existe from all_source where lower(name) = lower('" & Replace(espname, "'", "''") & "')")
                 sb.AppendLine("and type in ('FUNCTION','PROCEDURE','PACKAGE')")
                 sb.AppendLine("")
                 ' Only the first source line is counted, so each object adds one row instead of
