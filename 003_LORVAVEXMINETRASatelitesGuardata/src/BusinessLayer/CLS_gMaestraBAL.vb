@@ -248,6 +248,8 @@ Partial Public Class CLS_gMaestraBAL
                                   ,[ComentariosAdicionales] nvarchar(2000) null)")
 
 
+            Dim idSelectStart As Integer = command.Length
+
             ' Anio and MesNumero are Integers, so interpolating them cannot inject text. Origins
             ' only enter the SQL through the @Origen parameters.
             command.AppendLine($"
@@ -259,17 +261,17 @@ Partial Public Class CLS_gMaestraBAL
                               YEAR(gMaestra.FechaEmision) = '{Anio}'
                               AND MONTH(gMaestra.FechaEmision) = '{MesNumero}'
                               AND CAST(gMaestra.[Status] AS INT) < 1000
-                              AND ([gMaestra].[Cancelado] = '{opIncludeCancelado}' OR [gMaestra].[Cancelado] = '1')
+                              AND ([gMaestra].[Cancelado] = '0' OR [gMaestra].[Cancelado] = '{opIncludeCancelado}')
                               AND gMaestra.TipoOrigen IN({origenList})
                               Order by gMaestraID")
 
-            ' Captures the text built so far so it can be reused as the paging subquery. The same
-            ' builder is then cleared and refilled with the batch that is actually executed.
-            Dim gMaestraIDAux As String = command.ToString
+            ' Captures the ID select so it can be reused as the paging subquery. The same
+            ' builder is then cut back to the table declaration and the rest of the batch is appended.
+            Dim gMaestraIDAux As String = command.ToString(idSelectStart, command.Length - idSelectStart)
 
-            ' Without this, the declaration and ID select would be sent again ahead of the final
+            ' Without this, the ID select would be sent again ahead of the final
             ' batch.
-            command.Clear()
+            command.Length = idSelectStart
 
             ' The page size is fixed here. Callers cannot change it.
             Dim Number As Integer = 1000
@@ -277,13 +279,13 @@ Partial Public Class CLS_gMaestraBAL
             ' rows 2001 to 3000. pagina 0 gives OFFSET -1000, which SQL Server rejects, so the
             ' method returns Nothing.
             Dim skip As Integer = Number * (pagina - 1)
-            Dim Select2Strings As String = gMaestraIDAux & " Order by gMaestraID OFFSET " & skip & " ROWS FETCH NEXT " & Number & " ROWS ONLY"
+            Dim Select2Strings As String = gMaestraIDAux & " OFFSET " & skip & " ROWS FETCH NEXT " & Number & " ROWS ONLY"
 
-            command.AppendLine($"Declare @gMaestraIDAux bigint ")
+            command.AppendLine($"Declare @gMaestraIDAux as table ([gMaestraID] bigint not null) ")
 
             ' Carriage returns and line feeds are dropped and tabs become spaces, so the
-            ' multi-line subquery is inlined on a single line inside the SET statement.
-            command.AppendLine($"SET @gMaestraIDAux = (" + Select2Strings.Replace(Chr(13), "").Replace(Chr(10), "").Replace(Chr(9), " ") + ");")
+            ' multi-line subquery is inlined on a single line inside the INSERT statement.
+            command.AppendLine($"INSERT INTO @gMaestraIDAux " + Select2Strings.Replace(Chr(13), "").Replace(Chr(10), "").Replace(Chr(9), " ") + ";")
 
             ' Fills the table variable with the same filter as the outer query, restricted to the
             ' IDs in @gMaestraIDAux. The file path, parse error and complement queries below key
@@ -342,7 +344,7 @@ Partial Public Class CLS_gMaestraBAL
                               AND CAST(gMaestra.[Status] AS INT) < 1000
                               AND ([gMaestra].[Cancelado] = '{opIncludeCancelado}' OR [gMaestra].[Cancelado] = '1')
                               AND gMaestra.TipoOrigen IN ({origenList})
-                              and gMaestraId in(select gMaestraId from dbo.SPLIT((@gMaestraIDAux),ifnull(NULL,',')))
+                              and gMaestraId in(select gMaestraID from @gMaestraIDAux)
                               order by gMaestra.gMaestraID ")
 
             ' First result set of the batch, so it becomes Tables(0). An INSERT returns no result
@@ -358,7 +360,7 @@ Partial Public Class CLS_gMaestraBAL
                               AND CAST(gMaestra.[Status] AS INT) < 1000
                               AND ([gMaestra].[Cancelado] = '{opIncludeCancelado}' OR [gMaestra].[Cancelado] = '1')
                               AND gMaestra.TipoOrigen IN ({origenList})
-                              and gMaestraId in(select gMaestraId from dbo.SPLIT((@gMaestraIDAux),ifnull(NULL,',')))
+                              and gMaestraId in(select gMaestraID from @gMaestraIDAux)
                               order by gMaestra.gMaestraID")
 
             ' Second result set, named gMaestraFilePath below.
