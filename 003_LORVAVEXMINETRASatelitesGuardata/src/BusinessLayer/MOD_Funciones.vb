@@ -316,8 +316,8 @@ Namespace BusinessLayer
             ByVal FieldDescription As String, ByVal TemplateId As Integer, ByVal Documentation As String, ByVal Length As Integer,
             ByVal Width As Integer, ByVal Mandatory As Boolean, ByVal HelpId As Integer, ByVal SearchField As String) As Integer
 
-            ' Unlike the shorter overload, this one rethrows failures instead of returning -1. It
-            ' has no SINO case, so a yes/no field returns 0 and nothing is inserted.
+            ' Unlike the shorter overload, this one rethrows failures instead of returning -1. A
+            ' yes/no field is stored like a date field, with F_Obs "3".
             Dim Success As Integer = 0
 
             Try
@@ -398,6 +398,28 @@ Namespace BusinessLayer
                             Success = numero.Insert()
                         End If
 
+                    Case FieldType.SINO
+
+                        Dim Docgral03 As LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.CLS_DOC_GRL01() = _
+                           LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.CLS_DOC_GRL01.SimpleHelp_FindBy(New LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.CLS_DOC_GRL01 With {.Nombre = FieldName, .Cve_Doc = TemplateId})
+
+                        'if field not found then a new field must be inserted
+                        If (Docgral03 Is Nothing OrElse Docgral03.Length = 0) Then
+                            Dim nuevougral As New LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.CLS_DOC_GRL01 With {.CmpBase = SearchField, .Coord_Y = CShort(nField * 20)}
+                            nuevougral.Cve_Doc = TemplateId
+                            nuevougral.Dato_Gen = FieldDescription
+                            nuevougral.Documentacion = Documentation
+                            nuevougral.Idx_Tab = CShort(nField * 4)
+                            nuevougral.Longitud = CShort(Length)
+                            nuevougral.Nombre = FieldName
+                            nuevougral.F_Obs = "3"
+                            nuevougral.Plantilla = TemplateId
+                            nuevougral.Tipo_Sec = "E"
+                            nuevougral.O_Dato = IIf(Mandatory, "1", "3")
+
+                            Success = nuevougral.Insert()
+                        End If
+
                     Case FieldType.Clave
 
                 End Select
@@ -424,7 +446,7 @@ Namespace BusinessLayer
         ''' </history>
         Public Function CreateBook(ByVal BookName As String, ByVal Description As String, ByVal IsForModule As Boolean, ByVal Interno As Boolean, ByVal HeaderHeight As Short, ByVal ConnectionString As String) As Integer
             ' The name check uses the ConnectionString argument. The inner call runs against the
-            ' system connection string and always passes False for Interno. HeaderHeight only sets
+            ' same connection string and passes the given Interno value. HeaderHeight only sets
             ' the template's panel height.
             Try
                 If Not (New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.CLS_Book() With {.ConnectionString = ConnectionString}).ChkifBookExists(BookName) Then
@@ -439,7 +461,7 @@ Namespace BusinessLayer
                     If ResTemplate < 0 Then
                         Throw New Exception("Couldn't create book template")
                     End If
-                    Return CreateBook(BookName, Description, IsForModule, oTemplate, False, LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+                    Return CreateBook(BookName, Description, IsForModule, oTemplate, Interno, ConnectionString)
                 Else
                     Throw New Exception("Ya existe una libro con el mismo nombre")
                 End If
@@ -596,16 +618,16 @@ Namespace BusinessLayer
                 strMinutes = strTime.Substring(3, 2)
             End If
 
-            ' The range checks compare strings, not numbers. Hours "00" to "24" and minutes "00"
-            ' to "60" pass. Dashes were removed earlier, so a minus sign never reaches these
+            ' The range checks compare numbers. Hours "00" to "23" and minutes "00"
+            ' to "59" pass. Dashes were removed earlier, so a minus sign never reaches these
             ' checks.
             If Not (IsNumeric(strHour) And IsNumeric(strMinutes)) Then
                 Return False
-            ElseIf strHour < "0" Or strMinutes < "0" Then
+            ElseIf CDbl(strHour) < 0 Or CDbl(strMinutes) < 0 Then
                 Return False
-            ElseIf strHour < "0" Or strHour > "24" Then
+            ElseIf CDbl(strHour) < 0 Or CDbl(strHour) >= 24 Then
                 Return False
-            ElseIf strMinutes < "0" Or strMinutes > "60" Then
+            ElseIf CDbl(strMinutes) < 0 Or CDbl(strMinutes) >= 60 Then
                 Return False
             Else
                 Return True
@@ -766,6 +788,8 @@ Namespace BusinessLayer
                                                 windowsRow(windowsColumn.ColumnName) = 0.0
                                             ElseIf windowsColumn.DataType Is Type.GetType("System.Boolean") Then
                                                 windowsRow(windowsColumn.ColumnName) = False
+                                            ElseIf windowsColumn.DataType.IsValueType Then
+                                                windowsRow(windowsColumn.ColumnName) = Activator.CreateInstance(windowsColumn.DataType)
                                             Else
                                                 ' Any other column type is switched to String so ""
                                                 ' can be stored. The new type applies to the whole
