@@ -97,13 +97,13 @@ Public Class CLS_BitacoraDAL
 
             If String.IsNullOrEmpty(Me.m_BookTableName) = False Then
                 ' The FieldName argument plays no part in this query. Rows are mapped by
-                ' GetEntityObjects(row), which reads the instance FieldName property.
+                ' GetEntityObjects(row, FieldName), which reads the supplied column names.
                 Dim oDatatable As DataTable = SqlHelper.ExecuteDatatable(String.Format("Select * From {0} Where YEAR(FechaDeEvento) = {1}", Me.m_BookTableName, año), ConnectionString)
                 If Not oDatatable Is Nothing Then
                     If oDatatable.Rows.Count > 0 Then
                         Dim collObject As New List(Of EntityObjects.CLS_BitacoraInfo)
                         For Each row As DataRow In oDatatable.Rows
-                            collObject.Add(Me.GetEntityObjects(row))
+                            collObject.Add(Me.GetEntityObjects(row, FieldName))
                         Next
                         Return collObject
                     End If
