@@ -152,7 +152,7 @@ Namespace DataLayer
                         End If
                     Next
                     Contador += 1
-                    If Contador = dt.Rows.Count - 1 Then Exit For
+                    If Contador >= dt.Rows.Count Then Exit For
 
                 Next
 
@@ -370,9 +370,9 @@ Namespace DataLayer
                     Return 0
                 End If
             Catch ex As Exception
-                ' Any failure, including a missing book or a query error, returns 0, the same
-                ' value as an order not yet captured.
-                Return 0
+                ' Any failure, including a missing book or a query error, is raised to the caller
+                ' with its message.
+                Throw New Exception(ex.Message)
             End Try
         End Function
     End Class
