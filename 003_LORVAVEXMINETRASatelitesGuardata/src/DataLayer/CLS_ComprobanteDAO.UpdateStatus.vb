@@ -148,6 +148,7 @@ Namespace DataLayer
                 ' status are sent.
                 Return Functions.UpdateinBook(ComprobanteInfo.ComprobanteBookId, lstFields, Nothing, ComprobanteInfo.Id, ConnectionString)
             Catch ex As Exception
+                Throw ex
             End Try
 
 
@@ -287,6 +288,7 @@ Namespace DataLayer
                     sbDigestdString.Append("|"c)
 
                 End With
+                Return sbDigestdString.ToString()
             Catch ex As Exception
                 Throw ex
             End Try
