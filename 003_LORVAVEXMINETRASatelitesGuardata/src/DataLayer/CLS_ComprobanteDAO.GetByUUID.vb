@@ -103,7 +103,7 @@ Partial Public Class CLS_ComprobanteDAO
                                                                    "fldnoControl",
                                                                    EscapeSqlValue(NoControl),
                                                                    " AND fldSerie ",
-                                                                   EscapeSqlValue(SerieName.Trim())))
+                                                                   EscapeSqlValue(If(SerieName, String.Empty).Trim())))
                         End If
                     Next
                 End If
