@@ -129,9 +129,9 @@ Namespace DataLayer
                     If (dtDatos.Rows.Count > 0) Then
                         Dim row As DataRow = dtDatos.Rows(0)
                         retComprobanteInfo = GetComprobante(row)
-                        ' The returned object carries the caller's ComprobanteBookId, whatever
-                        ' GetComprobante read from the row.
-                        retComprobanteInfo.ComprobanteBookId = ComprobanteInfo.ComprobanteBookId
+                        ' The returned object carries the ComprobanteBookId looked up from
+                        ' Book_Name, whatever GetComprobante read from the row.
+                        retComprobanteInfo.ComprobanteBookId = ComprobanteBookId
                     End If
                 End If
 
@@ -247,19 +247,19 @@ Namespace DataLayer
                             sbComprobantes.Append(String.Format(CONST_SQL_CONDICION_AND, "Email", sqlEscape(.Email)))
                         End If
                         If (Not ComprobanteInfo.FolioNumber = Clon.FolioNumber) Then
-                            sbComprobantes.Append(String.Format("{0} = {1} ", "FolioNumber", .FolioNumber))
+                            sbComprobantes.Append(String.Format(CONST_SQL_CONDICION_AND, "FolioNumber", .FolioNumber))
                         End If
                         If String.Compare(ComprobanteInfo.FolioSeries, Clon.FolioSeries, True) <> 0 Then
                             sbComprobantes.Append(String.Format(CONST_SQL_CONDICION_AND, "FolioSeries", sqlEscape(.FolioSeries)))
                         End If
                         If (ComprobanteInfo.OperationBookId <> Clon.OperationBookId) Then
-                            sbComprobantes.Append(String.Format("{0} = {1} ", "OperationBookId", .OperationBookId))
+                            sbComprobantes.Append(String.Format(CONST_SQL_CONDICION_AND, "OperationBookId", .OperationBookId))
                         End If
                         If (ComprobanteInfo.OperationId <> Clon.OperationId) Then
-                            sbComprobantes.Append(String.Format("{0} = {1} ", "OperationId", .OperationId))
+                            sbComprobantes.Append(String.Format(CONST_SQL_CONDICION_AND, "OperationId", .OperationId))
                         End If
                         If (ComprobanteInfo.OperationType <> Clon.OperationType) Then
-                            sbComprobantes.Append(String.Format("{0} = {1} ", "OperationType", .OperationType))
+                            sbComprobantes.Append(String.Format(CONST_SQL_CONDICION_AND, "OperationType", .OperationType))
                         End If
                         If String.Compare(ComprobanteInfo.ReceptorName, Clon.ReceptorName, True) <> 0 Then
                             sbComprobantes.Append(String.Format(CONST_SQL_CONDICION_AND, "ReceptorName", sqlEscape(.ReceptorName)))
@@ -268,7 +268,7 @@ Namespace DataLayer
                             sbComprobantes.Append(String.Format(CONST_SQL_CONDICION_AND, "ReceptorRfc", sqlEscape(.ReceptorRfc)))
                         End If
                         If (ComprobanteInfo.SerieId <> Clon.SerieId) Then
-                            sbComprobantes.Append(String.Format("{0} = {1} ", "SerieId", .SerieId))
+                            sbComprobantes.Append(String.Format(CONST_SQL_CONDICION_AND, "SerieId", .SerieId))
                         End If
 
                         If String.Compare(ComprobanteInfo.UUID, Clon.UUID, True) <> 0 Then
@@ -573,7 +573,10 @@ Namespace DataLayer
                     i = i + 1
                 Next
                 ' The ordering clause is appended once after the last SELECT, so it sorts the
-                ' combined union. With no book rows, the executed text is only this clause.
+                ' combined union. With no book rows, an empty table is returned.
+                If String.IsNullOrEmpty(strComprobantes) Then
+                    Return New DataTable()
+                End If
                 strComprobantes = strComprobantes & vbCrLf & Space(1) & CONST_ORDENAMIENTO
                 Return ExecuteDatatable(strComprobantes, Nothing, Nothing)
 
@@ -631,6 +634,9 @@ Namespace DataLayer
                     strComprobantes = strComprobantes & IIf(ComprobantesCount > i, String.Format("{0} {1}", vbCrLf, strUnion), String.Empty)
                     i = i + 1
                 Next
+                If String.IsNullOrEmpty(strComprobantes) Then
+                    Return New DataTable()
+                End If
                 strComprobantes = strComprobantes & vbCrLf & Space(1) & CONST_ORDENAMIENTO
                 Return ExecuteDatatable(strComprobantes, Nothing, Nothing)
 
