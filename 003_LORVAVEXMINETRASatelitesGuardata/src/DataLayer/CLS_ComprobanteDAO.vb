@@ -175,7 +175,7 @@ Namespace DataLayer
                 End With
 
                 'Insertar en Tablas de Cabecera
-                idCFD = Lorvavex.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook(Book_Name, contenidoPascal, Nothing, ConnectionString)
+                idCFD = Lorvavex.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook(Book_Name, contenidoPascal, Nothing, Transaction)
                 'Datos de la bitacora de la nota asignados al objeto
                 ComprobanteInfo.Id = idCFD
                 ComprobanteInfo.ComprobanteBookId = bookID
