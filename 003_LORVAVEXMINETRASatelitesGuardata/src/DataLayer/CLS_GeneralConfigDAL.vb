@@ -244,9 +244,9 @@ Public Class CLS_GeneralConfigDAL
                                                     }.GetHeaderTableName(m_BookName)
 
             If Not String.IsNullOrEmpty(m_TableName) Then
-                ' The result is what ExecuteScalar returns for a DELETE converted with CInt, not a
-                ' count computed here.
-                Return CInt(DS.SqlHelper.ExecuteScalar(String.Format("DELETE FROM [{0}] WHERE Id = {1}", m_TableName, Id), ConnectionString, 0))
+                ' The result is the @@ROWCOUNT selected after the DELETE in the same batch,
+                ' converted with CInt.
+                Return CInt(DS.SqlHelper.ExecuteScalar(String.Format("DELETE FROM [{0}] WHERE Id = {1}; SELECT @@ROWCOUNT", m_TableName, Id), ConnectionString, 0))
             End If
             Return 0
         Catch ex As Exception
