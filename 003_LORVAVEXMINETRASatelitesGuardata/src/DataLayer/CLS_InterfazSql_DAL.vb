@@ -240,7 +240,7 @@ Public Class CLS_InterfazSql_DAL
                 updateStatement.AppendFormat("Update {0} set {4}={1} where {2} in ({3}) and {4}<>{1}", TableName, ValueUpdate, ColumnKey, List, ColumnUpdate)
                 dNow = DateTime.Now
                 CLS_FileAccess.WriteTextFile(String.Format("C:\CFDILOG01__{0}.LOG", dNow.ToString("yyyyMMdd")), updateStatement.ToString())
-                Return SqlHelper.ExecuteScalar(updateStatement.ToString, _ConnectionString)
+                Return SqlHelper.ExecuteNonQuery(updateStatement.ToString, _ConnectionString)
             Else
                 Return 0
             End If
