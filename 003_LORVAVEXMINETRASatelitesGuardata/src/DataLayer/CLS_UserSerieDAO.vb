@@ -34,7 +34,7 @@ Namespace DataLayer
                 If String.IsNullOrEmpty(BookName) Then Throw New Exception("No se encontró la tabla de series de usuario.")
                 Dim SQL As String = String.Format(CLS_UserSerieQL.SQL_Select, BookName, Filtro)
                 Dim DT As DataTable = SqlHelper.ExecuteDatatable(SQL, ConnectionString)
-                If DT IsNot Nothing And DT.Rows.Count > 0 Then
+                If DT IsNot Nothing AndAlso DT.Rows.Count > 0 Then
                     For Each DR As DataRow In DT.Rows
                         Dim entity As New CLS_UserSerieInfo
                         With entity
@@ -140,7 +140,7 @@ Namespace DataLayer
                 If String.IsNullOrEmpty(BookName) Then Throw New Exception("No se encontró la tabla de sucursales de usuario.")
                 Dim SQL As String = String.Format(CLS_UserSucursalQL.SQL_Select, BookName, Filtro)
                 Dim DT As DataTable = SqlHelper.ExecuteDatatable(SQL, ConnectionString)
-                If DT IsNot Nothing And DT.Rows.Count > 0 Then
+                If DT IsNot Nothing AndAlso DT.Rows.Count > 0 Then
                     For Each DR As DataRow In DT.Rows
                         Dim entity As New CLS_UserSucursalInfo
                         With entity
