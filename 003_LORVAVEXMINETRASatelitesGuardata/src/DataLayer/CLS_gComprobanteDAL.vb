@@ -230,7 +230,7 @@ Namespace DataLayer
                         Fields.Add(New CoreFoundation.Common.DataLayer.CLS_FieldValues(FieldName.UUID, .UUID, ModEnums.FieldType.Texto))
 
                         Dim ComprobanteDetalle As New List(Of List(Of CoreFoundation.Common.DataLayer.CLS_FieldValues))
-                        For Each Detalle As CLS_gComprobanteDetalleInfo In gComprobanteInfo.Detalle
+                        For Each Detalle As CLS_gComprobanteDetalleInfo In If(gComprobanteInfo.Detalle, New List(Of CLS_gComprobanteDetalleInfo))
                             Dim DetalleFields As New List(Of CoreFoundation.Common.DataLayer.CLS_FieldValues)
                             DetalleFields.Add(New CoreFoundation.Common.DataLayer.CLS_FieldValues(DetalleFieldName.Cantidad, Detalle.Cantidad, ModEnums.FieldType.Numerico))
                             DetalleFields.Add(New CoreFoundation.Common.DataLayer.CLS_FieldValues(DetalleFieldName.Descripcion, Detalle.Descripcion, ModEnums.FieldType.Texto))
@@ -316,7 +316,7 @@ Namespace DataLayer
                     Fields.Add(New CoreFoundation.Common.DataLayer.CLS_FieldValues(FieldName.UUID, .UUID, ModEnums.FieldType.Texto))
 
                     Dim ComprobanteDetalle As New List(Of List(Of CoreFoundation.Common.DataLayer.CLS_FieldValues))
-                    For Each Detalle As CLS_gComprobanteDetalleInfo In gComprobanteInfo.Detalle
+                    For Each Detalle As CLS_gComprobanteDetalleInfo In If(gComprobanteInfo.Detalle, New List(Of CLS_gComprobanteDetalleInfo))
                         Dim DetalleFields As New List(Of CoreFoundation.Common.DataLayer.CLS_FieldValues)
                         DetalleFields.Add(New CoreFoundation.Common.DataLayer.CLS_FieldValues(DetalleFieldName.Cantidad, Detalle.Cantidad, ModEnums.FieldType.Numerico))
                         DetalleFields.Add(New CoreFoundation.Common.DataLayer.CLS_FieldValues(DetalleFieldName.Descripcion, Detalle.Descripcion, ModEnums.FieldType.Texto))
@@ -460,7 +460,7 @@ Namespace DataLayer
                         Fields.Add(New CoreFoundation.Common.DataLayer.CLS_FieldValues(FieldName.UUID, .UUID, ModEnums.FieldType.Texto))
 
                         Dim ComprobanteDetalle As New List(Of List(Of CoreFoundation.Common.DataLayer.CLS_FieldValues))
-                        For Each Detalle As CLS_gComprobanteDetalleInfo In gComprobanteInfo.Detalle
+                        For Each Detalle As CLS_gComprobanteDetalleInfo In If(gComprobanteInfo.Detalle, New List(Of CLS_gComprobanteDetalleInfo))
                             Dim DetalleFields As New List(Of CoreFoundation.Common.DataLayer.CLS_FieldValues)
                             DetalleFields.Add(New CoreFoundation.Common.DataLayer.CLS_FieldValues(DetalleFieldName.Cantidad, Detalle.Cantidad, ModEnums.FieldType.Numerico))
                             DetalleFields.Add(New CoreFoundation.Common.DataLayer.CLS_FieldValues(DetalleFieldName.Descripcion, Detalle.Descripcion, ModEnums.FieldType.Texto))
@@ -545,7 +545,7 @@ Namespace DataLayer
                     Fields.Add(New CoreFoundation.Common.DataLayer.CLS_FieldValues(FieldName.UUID, .UUID, ModEnums.FieldType.Texto))
 
                     Dim ComprobanteDetalle As New List(Of List(Of CoreFoundation.Common.DataLayer.CLS_FieldValues))
-                    For Each Detalle As CLS_gComprobanteDetalleInfo In gComprobanteInfo.Detalle
+                    For Each Detalle As CLS_gComprobanteDetalleInfo In If(gComprobanteInfo.Detalle, New List(Of CLS_gComprobanteDetalleInfo))
                         Dim DetalleFields As New List(Of CoreFoundation.Common.DataLayer.CLS_FieldValues)
                         DetalleFields.Add(New CoreFoundation.Common.DataLayer.CLS_FieldValues(DetalleFieldName.Cantidad, Detalle.Cantidad, ModEnums.FieldType.Numerico))
                         DetalleFields.Add(New CoreFoundation.Common.DataLayer.CLS_FieldValues(DetalleFieldName.Descripcion, Detalle.Descripcion, ModEnums.FieldType.Texto))
@@ -589,7 +589,7 @@ Namespace DataLayer
                 Maestra.ConnectionString = m_ConnectionString
                 m_TableName = Maestra.GetTableName(BookName)
                 If Not String.IsNullOrEmpty(m_TableName) Then
-                    Return PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format("DELETE FROM {0} WHERE Id= {1}", m_TableName, Id), ConnectionString, 0)
+                    Return PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery(String.Format("DELETE FROM {0} WHERE Id= {1}", m_TableName, Id), ConnectionString, 0)
                 End If
                 Return Nothing
             Catch ex As Exception
@@ -689,6 +689,8 @@ Namespace DataLayer
                     If Not IsDBNull(Row.Item(DetalleFieldName.Tras_TipoFactor)) Then .Tras_TipoFactor = Row.Item(DetalleFieldName.Tras_TipoFactor)
                     If Not IsDBNull(Row.Item(DetalleFieldName.Tras_TasaoCuota)) Then .Tras_TasaoCuota = Row.Item(DetalleFieldName.Tras_TasaoCuota)
                     If Not IsDBNull(Row.Item(DetalleFieldName.Tras_Importe)) Then .Tras_Importe = Row.Item(DetalleFieldName.Tras_Importe)
+                    If Not IsDBNull(Row.Item(DetalleFieldName.Tras_Iva)) Then .Tras_Iva = Row.Item(DetalleFieldName.Tras_Iva)
+                    If Not IsDBNull(Row.Item(DetalleFieldName.Tras_IEPS)) Then .Tras_IEPS = Row.Item(DetalleFieldName.Tras_IEPS)
                     If Not IsDBNull(Row.Item(DetalleFieldName.Ret_Base)) Then .Ret_Base = Row.Item(DetalleFieldName.Ret_Base)
                     If Not IsDBNull(Row.Item(DetalleFieldName.Ret_Impuesto)) Then .Ret_Impuesto = Row.Item(DetalleFieldName.Ret_Impuesto)
                     If Not IsDBNull(Row.Item(DetalleFieldName.Ret_TipoFactor)) Then .Ret_TipoFactor = Row.Item(DetalleFieldName.Ret_TipoFactor)
