@@ -234,8 +234,8 @@ Partial Public Class CLS_gMaestraDAL
                 For Each item As CLS_gComprobanteDetalleInfo In ComprobanteInfo.Detalle
                     Dim gComprobanteDetallerow = BooksList.Find(Function(x) x.TableName = "gComprobanteDetalleB").DataContent.NewRow()
 
-                    gComprobanteDetallerow("gComprobante_ID") = IdComprobante
                     gComprobanteDetallerow("gComprobante_ID") = 0
+                    gComprobanteDetallerow("gComprobante_ID") = IdComprobante
                     gComprobanteDetallerow("FchUltimaModificacion") = DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss")
                     gComprobanteDetallerow("Iniciales") = gUsuario.Iniciales
                     gComprobanteDetallerow("Activo") = 1
@@ -429,7 +429,7 @@ Partial Public Class CLS_gMaestraDAL
                             ' ---Retenciones contenidos en Impuestos de Complemento de Pagos 1.0 ---'
                             For Each retencion As LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.CLS_Retencion In Impuesto.Retenciones
                                 Dim gRetencioncionesBrow = BooksList.Find(Function(x) x.TableName = "gRetencioncionesB").DataContent.NewRow()
-                                gRetencioncionesBrow("gRetencioncione_ID") = IdImpuestoRet
+                                gRetencioncionesBrow("gRetencioncione_ID") = IdPagoRet
                                 gRetencioncionesBrow("gImpuesto_ID") = IdPagoImpuesto - 1
                                 gRetencioncionesBrow("gComprobante_ID") = 0
                                 gRetencioncionesBrow("FchUltimaModificacion") = Date.Now.ToString("yyyy-MM-dd HH:mm:ss")
@@ -449,7 +449,7 @@ Partial Public Class CLS_gMaestraDAL
                                 ' the invoice-level transfers written above.
                                 Dim gTrasladosBrow = BooksList.Find(Function(x) x.TableName = "gTrasladosB").DataContent.NewRow()
                                 gTrasladosBrow("gComprobante_Id") = IdImpuestoTras
-                                gTrasladosBrow("gMaestra_ID") = IdPagoImpuesto - 1
+                                gTrasladosBrow("gMaestra_ID") = IdMaestra
                                 gTrasladosBrow("gComprobante_ID") = 0
                                 gTrasladosBrow("FchUltimaModificacion") = Date.Now.ToString("yyyy-MM-dd HH:mm:ss")
                                 gTrasladosBrow("Iniciales") = gUsuario.Iniciales
@@ -462,6 +462,7 @@ Partial Public Class CLS_gMaestraDAL
                                 gTrasladosBrow("TipoFactor") = Funciones.sqlEscape(traslado.TipoFactor)
                                 BooksList.Find(Function(x) x.TableName = "gTrasladosB").DataContent.Rows.Add(gTrasladosBrow)
                                 IdPagoTras += 1
+                                IdImpuestoTras += 1
                             Next
                         Next
 
