@@ -150,11 +150,6 @@ Namespace DataLayer
                         Reg("IdValesDeDespensaCOMDET") = (IdValesDeDespensa + If(Not IsDBNull(Reg("IdValesDeDespensaCOMDET")), Reg("IdValesDeDespensaCOMDET"), 0))
                     Next
                 End If
-                If BooksList.Find(Function(X) X.TableName = "ValesDeDespensaCOM").DataContent IsNot Nothing AndAlso BooksList.Find(Function(X) X.TableName = "ValesDeDespensaCOMDET").DataContent.Rows.Count() > 0 Then
-                    For Each Reg As System.Data.DataRow In BooksList.Find(Function(X) X.TableName = "ValesDeDespensaCOMDET").DataContent.Rows
-                        Reg("IdValesDeDespensaCOMDET") = (IdValesDeDespensaDET + If(Not IsDBNull(Reg("IdValesDeDespensaCOMDET")), Reg("IdValesDeDespensaCOMDET"), 0))
-                    Next
-                End If
                 ' Maestra goes first and each parent table goes before the tables whose rows point
                 ' to it.
                 BulkInsG("Maestra", "gMaestra", BooksList.Find(Function(X) X.TableName = "Maestra").DataContent)
@@ -190,6 +185,7 @@ Namespace DataLayer
                 UpdbloqG("Maestra", "gMaestra")
                 UpdbloqG("gComprobante", "gMaestra")
                 UpdbloqG("gComprobante", "gComprobante")
+                UpdbloqG("gImpuestoProducto", "gMaestra")
                 UpdbloqG("gImpuestoTras", "gMaestra")
                 UpdbloqG("gImpuestoRet", "gMaestra")
                 UpdbloqG("gPago", "gMaestra")
