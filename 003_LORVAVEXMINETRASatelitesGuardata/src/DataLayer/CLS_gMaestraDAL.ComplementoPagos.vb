@@ -78,7 +78,7 @@ Partial Public Class CLS_gMaestraDAL
                         If IsValid.ToString Then fPago.Monto = IIf(RowSP(Global.s.a(538305044)).ToString = String.Empty, 0, RowSP(Global.s.a(538305044)).ToString)
 
                         IsValid = xmlDS.Tables(Global.s.a(538305480)).Columns.Contains(Global.s.a(538305024))
-                        If IsValid.ToString Then CompPago.NumOperacion = RowSP(Global.s.a(538305024)).ToString
+                        If IsValid.ToString Then fPago.NumOperacion = RowSP(Global.s.a(538305024)).ToString
 
                         IsValid = xmlDS.Tables(Global.s.a(538305480)).Columns.Contains(Global.s.a(538305077))
                         If IsValid.ToString Then fPago.RfcEmisorCtaOrd = RowSP(Global.s.a(538305077)).ToString
@@ -179,6 +179,7 @@ Partial Public Class CLS_gMaestraDAL
                                         ' Tax rows are matched to this payment by the same shared
                                         ' key used for the documents.
                                         If RowTrasladados(Global.s.a(538304786)).ToString = RowSP(Global.s.a(538304786)).ToString Then
+                                            ImpuestosTrasladados = New EntityObjects.CLS_Impuestos
                                             IsValid = xmlDS.Tables(Global.s.a(538304977)).Columns.Contains(Global.s.a(538304961))
                                             ' Empty totals become 0, in the same way as the
                                             ' payment amounts.
@@ -276,9 +277,9 @@ Partial Public Class CLS_gMaestraDAL
                                                 End If
                                             End If
 
+                                            ImpuestosList.Add(ImpuestosTrasladados)
                                         End If
 
-                                        ImpuestosList.Add(ImpuestosTrasladados)
                                         fPago.Impuestos = ImpuestosList
 
                                     Next
