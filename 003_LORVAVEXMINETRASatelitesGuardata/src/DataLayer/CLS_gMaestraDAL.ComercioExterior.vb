@@ -60,16 +60,15 @@ Namespace DataLayer
                                     Case s.a(538396268)
                                         curComercioExterior.Subdivision = Convert.ToInt32(tempAtributo.Value)
                                     Case s.a(538396318)
-                                        ' Convert.ToDecimal(String) parses with the current thread
-                                        ' culture. "17.5" gives 17.5 under a culture whose decimal
-                                        ' separator is a period, but 175 under one that uses the
-                                        ' period for grouping. A value that is not a number throws
-                                        ' FormatException and ends the whole read.
-                                        curComercioExterior.TipoCambioUSD = Convert.ToDecimal(tempAtributo.Value)
+                                        ' Convert.ToDecimal parses with the invariant culture, so
+                                        ' "17.5" gives 17.5 whatever the thread culture. A value
+                                        ' that is not a number throws FormatException and ends the
+                                        ' whole read.
+                                        curComercioExterior.TipoCambioUSD = Convert.ToDecimal(tempAtributo.Value, System.Globalization.CultureInfo.InvariantCulture)
                                     Case s.a(538396290)
                                         curComercioExterior.TipoOperacion = tempAtributo.Value
                                     Case s.a(538396342)
-                                        curComercioExterior.TotalUSD = Convert.ToDecimal(tempAtributo.Value)
+                                        curComercioExterior.TotalUSD = Convert.ToDecimal(tempAtributo.Value, System.Globalization.CultureInfo.InvariantCulture)
                                     Case s.a(538264164)
                                         curComercioExterior.Version = tempAtributo.Value
                                     Case s.a(538396327)
@@ -87,6 +86,7 @@ Namespace DataLayer
                                     Dim atributoNombre = tempAtributo.Name.ToLower
                                     If atributoNombre = s.a(538264237) Then curEmisor.Curp = tempAtributo.Value
                                 Next
+                                curComercioExterior.Emisor = curEmisor
 
                                 ' ChildNodes holds only direct children, so a Domicilio nested
                                 ' deeper under the issuer is not read.
@@ -116,10 +116,9 @@ Namespace DataLayer
                                                 Case s.a(538395964)
                                                     curEmisor.Domicilio.CodigoPostal = tempAtributo.Value
                                             End Select
-                                            ' Emisor is attached only from inside the address
-                                            ' attribute loop. If the issuer has no Domicilio
-                                            ' child, or that child has no attributes, the Curp
-                                            ' read above is never attached here.
+                                            ' Emisor is also attached from inside the address
+                                            ' attribute loop. An issuer with no Domicilio child
+                                            ' was already attached after its own attributes.
                                             If curEmisor IsNot Nothing Then
                                                 curComercioExterior.Emisor = curEmisor
 
@@ -156,6 +155,7 @@ Namespace DataLayer
                                             curReceptor.NumRegIdTrib = tempAtributo.Value
                                     End Select
                                 Next
+                                curComercioExterior.Receptor = curReceptor
 
                                 For Each tempModelo As XmlNode In Receptor.ChildNodes
                                     If tempModelo.Name = s.a(538396412) Then 'Domicilio
@@ -184,10 +184,10 @@ Namespace DataLayer
                                                     curReceptor.Domicilio.CodigoPostal = tempAtributo.Value
                                             End Select
 
-                                            ' As with the issuer, Receptor is attached only while
+                                            ' As with the issuer, Receptor is also attached while
                                             ' Domicilio attributes are read. A receiver with
-                                            ' identifiers but no address attributes stays
-                                            ' unattached here.
+                                            ' identifiers but no address attributes was already
+                                            ' attached above.
                                             If curReceptor IsNot Nothing Then
                                                 curComercioExterior.Receptor = curReceptor
 
@@ -270,16 +270,16 @@ Namespace DataLayer
                                             curMercancia.FraccionArancelaria = tempAtributo.Value
                                         Case s.a(538396150)
                                             ' CantidadAduana, ValorUnitarioAduana and ValorDolares
-                                            ' go through the same culture-dependent
+                                            ' go through the same invariant-culture
                                             ' Convert.ToDecimal as the exchange rate. One
                                             ' malformed value aborts the whole call.
-                                            curMercancia.CantidadAduana = Convert.ToDecimal(tempAtributo.Value)
+                                            curMercancia.CantidadAduana = Convert.ToDecimal(tempAtributo.Value, System.Globalization.CultureInfo.InvariantCulture)
                                         Case s.a(538395677)
                                             curMercancia.UnidadAduana = tempAtributo.Value
                                         Case s.a(538395662)
-                                            curMercancia.ValorUnitarioAduana = Convert.ToDecimal(tempAtributo.Value)
+                                            curMercancia.ValorUnitarioAduana = Convert.ToDecimal(tempAtributo.Value, System.Globalization.CultureInfo.InvariantCulture)
                                         Case s.a(538395688)
-                                            curMercancia.ValorDolares = Convert.ToDecimal(tempAtributo.Value)
+                                            curMercancia.ValorDolares = Convert.ToDecimal(tempAtributo.Value, System.Globalization.CultureInfo.InvariantCulture)
                                     End Select
                                 Next
                                 ' Only direct children of the goods element are checked. Other
