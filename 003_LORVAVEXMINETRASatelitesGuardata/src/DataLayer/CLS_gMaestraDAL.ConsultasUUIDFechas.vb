@@ -138,7 +138,8 @@ Partial Public Class CLS_gMaestraDAL
             hm = clsMaestra.GetHeaderTableName(BookName)
             If Not String.IsNullOrEmpty(hm) Then
                 Dim query As String = String.Format("SELECT " & My.Resources.field_cancelado & " from {0} WHERE {1}='{2}'", hm, My.Resources.field_uuid, If(UUID, String.Empty).Replace("'", "''"))
-                vigente = SqlHelper.ExecuteScalar(query, ConnectionString, 0)
+                Dim result As Object = SqlHelper.ExecuteScalar(query, ConnectionString, 0)
+                If Not IsDBNull(result) Then vigente = result
             End If
         Catch ex As Exception
             Throw New Exception(ex.Message)
@@ -170,19 +171,17 @@ Partial Public Class CLS_gMaestraDAL
                 ' this expression keeps cancelled and active totals in separate rows for the same
                 ' customer and month.
                 .AppendLine(String.Format("CASE ISNULL(H.Cancelado, '0') WHEN '1' THEN 1 ELSE 0 END estatus_cancelado "))
-                .AppendLine(String.Format("FROM {0} H ", hm))
-                ' Dates are written as yyyyMMdd, the unseparated form SQL Server reads the same
-                ' under any language or DATEFORMAT setting. Converting FechaTimbrado to DATE makes
-                ' BETWEEN include the whole final day.
-                .AppendLine(String.Format("WHERE CONVERT(DATE, FechaTimbrado) BETWEEN '{0}' AND '{1}' ", FechaInicial.ToString("yyyyMMdd"), FechaFinal.ToString("yyyyMMdd")))
-                .AppendLine(String.Format("AND H.TipoComprobante='Factura' "))
-                .AppendLine(String.Format("GROUP BY H.RFCReceptor, H.RazonSocialReceptor, "))
-                .AppendLine(String.Format("MONTH(CONVERT(DATE, H.FechaTimbrado)), YEAR(CONVERT(DATE, H.FechaTimbrado)), "))
-                .AppendLine(String.Format("CASE ISNULL(H.Cancelado, '0') WHEN '1' THEN 1 ELSE 0 END "))
                 .AppendLine(String.Format("FROM {0} H WITH(NOLOCK) ", hm))
                 .AppendLine(String.Format("INNER JOIN {0} S WITH(NOLOCK) ON S.uuid = H.uuid ", searchDetailName))
                 .AppendLine(String.Format("INNER JOIN {0} D WITH(NOLOCK) ON D.IdHeader = S.ID ", queryDetailName))
+                ' Dates are written as yyyyMMdd, the unseparated form SQL Server reads the same
+                ' under any language or DATEFORMAT setting. Converting FechaTimbrado to DATE makes
+                ' BETWEEN include the whole final day.
                 .AppendLine(String.Format("WHERE CONVERT(DATE, H.FechaTimbrado) BETWEEN '{0}' AND '{1}' ", FechaInicial.ToString("yyyyMMdd"), FechaFinal.ToString("yyyyMMdd")))
+                .AppendLine(String.Format("AND H.TipoComprobante='Factura' "))
+                .AppendLine(String.Format("GROUP BY H.RFCReceptor, H.RazonSocialReceptor, "))
+                .AppendLine(String.Format("MONTH(H.FechaTimbrado), DATEPART(YEAR,H.FechaTimbrado), "))
+                .AppendLine(String.Format("CASE ISNULL(H.Cancelado, '0') WHEN '1' THEN 1 ELSE 0 END "))
             End With
 
             ' The query text is written to the db_query file in the current directory before it
@@ -258,6 +257,7 @@ Partial Public Class CLS_gMaestraDAL
                                               Optional Origen As String = "'Clientes','Proveedores','Recibos de Nómina'") As List(Of CLS_gMaestraInfo)
         Dim clsMaestra As CLS_MAESTRA
         Dim dt As DataTable
+        Dim Parametros As New List(Of SqlClient.SqlParameter)
         Try
             clsMaestra = New CLS_MAESTRA
             clsMaestra.ConnectionString = ho
@@ -288,8 +288,9 @@ Partial Public Class CLS_gMaestraDAL
                     ' carries a time of day, the upper bound is midnight at the start of
                     ' FechaFinal.
                     .AppendLine(String.Format("FROM {0} H WHERE {1} BETWEEN '{2}' AND '{3}' ", hm, FieldName.FechaTimbrado, FechaInicial.ToString("yyyyMMdd"), FechaFinal.ToString("yyyyMMdd")))
+                    .AppendLine("AND H." & CondicionEn(FieldName.Origen, Origen, "@Origen", Parametros))
                 End With
-                dt = SqlHelper.ExecuteDatatable(query.ToString, ConnectionString)
+                dt = SqlHelper.ExecuteDatatable(query.ToString, ConnectionString, Parametros.ToArray)
                 If dt IsNot Nothing Then
                     If dt.Rows.Count > 0 Then
                         Dim items As New List(Of CLS_gMaestraInfo)
