@@ -91,8 +91,8 @@ Partial Public Class CLS_gMaestraDAL
             Query.AppendLine($"ELSE CFD.{FieldComprobante.Total}")
             Query.AppendLine("END")
             Query.AppendLine($"FROM {mHeaderTable} CFD WITH(NOLOCK)")
-            ' LEFT JOIN keeps headers that have no cost-centre row.
-            Query.AppendLine($"LEFT JOIN {mHeaderTableCCOSTO} CC WITH(NOLOCK) ON CC.{FieldComprobante.IdgMaestra} = CFD.Id")
+            ' OUTER APPLY keeps headers that have no cost-centre row and takes at most one row per header.
+            Query.AppendLine($"OUTER APPLY (SELECT TOP 1 * FROM {mHeaderTableCCOSTO} C WITH(NOLOCK) WHERE C.{FieldComprobante.IdgMaestra} = CFD.Id) CC")
             Query.AppendLine("WHERE 1 = 1")
             ' Only invoices that are not cancelled and have both an origin and a billing date are
             ' counted. The credit-note block below uses the same filter.
@@ -117,7 +117,7 @@ Partial Public Class CLS_gMaestraDAL
             Query.AppendLine($"ELSE -CFD.{FieldComprobante.Total}")
             Query.AppendLine("END")
             Query.AppendLine($"FROM {mHeaderTable} CFD WITH(NOLOCK)")
-            Query.AppendLine($"LEFT JOIN {mHeaderTableCCOSTO} CC WITH(NOLOCK) ON CC.{FieldComprobante.IdgMaestra} = CFD.Id")
+            Query.AppendLine($"OUTER APPLY (SELECT TOP 1 * FROM {mHeaderTableCCOSTO} C WITH(NOLOCK) WHERE C.{FieldComprobante.IdgMaestra} = CFD.Id) CC")
             Query.AppendLine("WHERE 1 = 1")
             Query.AppendLine($"AND CFD.{FieldMaestra.Origen} IS NOT NULL AND CFD.{FieldMaestra.TipoComprobante} = 'NOTA DE CREDITO'")
             Query.AppendLine($"AND ISNULL(CFD.{FieldMaestra.Cancelado}, 0) = 0 AND CFD.{FieldMaestra.FechaFacturacion} IS NOT NULL")
@@ -159,10 +159,7 @@ Partial Public Class CLS_gMaestraDAL
             Query.AppendLine("SELECT * FROM #FinalPresente ORDER BY Total DESC")
             Query.AppendLine("SELECT * FROM #FinalAusente ORDER BY Total DESC")
 
-            LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery(Query.ToString(), ConnectionString)
-
-            ' Both branches set this to "SumaDeCCOSTO".
-            Return mSDCCOSTO
+            Return Query.ToString()
 
         Catch ex As Exception
             Throw ex
@@ -185,6 +182,8 @@ Partial Public Class CLS_gMaestraDAL
         Dim dt_Sheet As New DataSet
         Dim query As New System.Text.StringBuilder
         Dim _dtProv As DataRow()
+        Dim cnnOrigen As SqlClient.SqlConnection = Nothing
+        Dim pora_Conn As OracleConnection = Nothing
         Try
             Dim da As SqlClient.SqlDataAdapter
 
@@ -196,7 +195,6 @@ Partial Public Class CLS_gMaestraDAL
 
             'inicia script general de creacion query
             query.AppendLine($"delete from {TablaActiva}")
-            query.AppendLine($"CREATE TABLE {TablaActiva}(")
 
             Dim l_LanguageText = LORVAVEX.MINETRA.CoreLanguage.Core.CLS_CoreLanguage.GetLenguageText()
 
@@ -213,7 +211,7 @@ Partial Public Class CLS_gMaestraDAL
             ' The staging table is emptied before loading, so each run holds only this run's rows.
             LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery(String.Format("truncate table {0}", TablaActiva).ToString, ConnectionString)
 
-            Dim cnnOrigen As SqlClient.SqlConnection = New SqlClient.SqlConnection(ConnectionString)
+            cnnOrigen = New SqlClient.SqlConnection(ConnectionString)
             cnnOrigen.Open()
             ' TOP 1 only loads the table schema. AddWithKey brings in the primary key, which
             ' SqlCommandBuilder needs to generate UPDATE and DELETE commands, so the staging table
@@ -229,7 +227,7 @@ Partial Public Class CLS_gMaestraDAL
             da.Fill(dt_Sheet, TablaActiva)
 
 
-            Dim pora_Conn As New OracleConnection(String.Format("Data Source={0}://{1}:{2}/{3};User Id={4};Password={5};", m_protocolo, m_Servidor, m_puerto, m_Service_Name, m_usuario, m_password))
+            pora_Conn = New OracleConnection(String.Format("Data Source={0}://{1}:{2}/{3};User Id={4};Password={5};", m_protocolo, m_Servidor, m_puerto, m_Service_Name, m_usuario, m_password))
 
             ' A failed Oracle open returns the exception text instead of throwing.
             Try
@@ -302,6 +300,8 @@ Partial Public Class CLS_gMaestraDAL
 
 
             If _dtProv.Length = 0 Then
+                pora_Conn.Close()
+                cnnOrigen.Close()
                 Return "No se encontraron registros de Proveedores y Acreedores"
             End If
             For Each Rw1 As DataRow In _dtProv
@@ -406,6 +406,8 @@ Partial Public Class CLS_gMaestraDAL
             ' An empty string means the import succeeded.
             ImportarFenreVikGuardata = String.Empty
         Catch ex As Exception
+            If pora_Conn IsNot Nothing Then pora_Conn.Close()
+            If cnnOrigen IsNot Nothing Then cnnOrigen.Close()
             LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery(query.ToString, ConnectionString)
             ImportarFenreVikGuardata = ex.Message
         End Try
