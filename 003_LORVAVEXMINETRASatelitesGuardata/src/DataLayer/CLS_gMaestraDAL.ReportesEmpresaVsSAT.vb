@@ -119,8 +119,8 @@ Namespace DataLayer
         End Function
 
         ''' <summary>
-        ''' Builds the batch and runs it with ExecuteNonQuery, so any rows the batch selects are not
-        ''' returned. The function always returns the empty string in resultado.
+        ''' Builds the batch without running it. The function returns the script text in
+        ''' resultado.
         ''' </summary>
         Public Function GetReporteEmpresaVsSATAnualGenericScript() As Object
 
@@ -169,6 +169,7 @@ Namespace DataLayer
                 ' Each insert row holds the amount converted by TipoDeCambio next to the raw _MXP
                 ' amount. Example: Sum(IVA) 160 at rate 20 gives IVA 3200.00 and IVA_MXP 160.00.
                 builder.AppendLine("    select year(M.FechaFacturacion) AS Anio, month(M.FechaFacturacion) AS Mes, '{0}' AS RFC, '{0}' AS ""Razon_Social"", 0 AS RetencionISR, 0 AS RetencionISR_MXP, 0 AS RetencionIVA, 0 AS RetencionIVA_MXP, Round((Sum(M.IVA)* M.[TipoDeCambio]),2) AS IVA, Round((Sum(M.IVA)),2) AS IVA_MXP, Round(sum(M.[Subtotal]* M.[TipoDeCambio]),2) AS Subtotal, Round(sum(M.[Subtotal]),2) AS Subtotal_MXP, 0 AS TotalIva, 0 AS TotalIva_MXP, 0 AS Bruto, 0 as Bruto_MXP")
+                builder.AppendLine(String.Format("    from {0} as M", tableIngresos))
                 builder.AppendLine("    where M.origen = 'Cliente' and M.FechaFacturacion is not null and ISNULL(M.ACancelar,0)= '0' and Year(M.FechaFacturacion) = @anio and Month(M.FechaFacturacion) = @mes and m.nomina = 1 and m.idtipocomprobante = 'N'")
                 ' Grouping by TipoDeCambio lets it appear outside an aggregate, so this insert
                 ' adds one row per year, month and exchange rate.
@@ -198,6 +199,8 @@ Namespace DataLayer
                 builder.AppendLine("    sum(case when month(FechaDeCorte) = @mes and year(FechaDeCorte)  = @anio and tipodemovimiento = 'IVAR' then (ImporteDeComprobante * c.TipoDeCambio) else 0 end) AS RetencionIVA,")
                 builder.AppendLine("    sum(case when month(FechaDeCorte) = @mes and year(FechaDeCorte)  = @anio and tipodemovimiento = 'IVAR' then ImporteDeComprobante else 0 end) AS RetencionIVA_MXP,")
                 builder.AppendLine("    sum(case when month(FechaDeCorte) = @mes and year(FechaDeCorte)  = @anio and tipodemovimiento = 'IVA' then (ImporteDeComprobante * c.TipoDeCambio) else 0 end) AS IVA,")
+                builder.AppendLine("    sum(case when month(FechaDeCorte) = @mes and year(FechaDeCorte)  = @anio and tipodemovimiento = 'IVA' then ImporteDeComprobante else 0 end) AS IVA_MXP,")
+                builder.AppendLine("    0 as Subtotal, 0 as Subtotal_MXP, 0 as TotalIVA, 0 as TotalIVA_MXP, 0 as Bruto,")
                 builder.AppendLine("    0 as Bruto_MXP")
                 builder.AppendLine(String.Format("    from {0} as c", tableEgresos))
                 ' Only rows at the latest cut-off date inside @anio and @mes are taken.
@@ -222,7 +225,7 @@ Namespace DataLayer
                 builder.AppendLine("select -1")
                 builder.AppendLine("end")
 
-                SqlHelper.ExecuteNonQuery(builder.ToString, ConnectionString)
+                resultado = builder.ToString
 
                 Return resultado
 
