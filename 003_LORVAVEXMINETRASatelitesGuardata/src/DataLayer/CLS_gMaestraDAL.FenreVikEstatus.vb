@@ -26,15 +26,15 @@ Namespace DataLayer
                         Dim tableHeaderNameCabecerasCOMPROBANTEFenreVik As String = gMaestraDal.GetHeaderTableName(String.Format("{0}_Cabeceras_aux_COMPROBANTE", "GuardataMaestraFenreVik"))
                         Dim tableHeaderNameCertificadosFenreVik As String = gMaestraDal.GetHeaderTableName("GuardataCertificado_FenreVik")
                         Dim tableHeaderNameCertificadosFenreVikInformacion As String = "GuardataMaestraFenreVik_Certificados_Informacion"
-                        tableHeaderNameCertificados = tableHeaderNameCabecerasCOMPROBANTEFenreVik
-                        tableHeaderNameCabecerasCOMPROBANTE = tableHeaderNameCertificadosFenreVik
+                        tableHeaderNameCertificados = tableHeaderNameCertificadosFenreVik
+                        tableHeaderNameCabecerasCOMPROBANTE = tableHeaderNameCabecerasCOMPROBANTEFenreVik
                         tableHeaderNameAcuses = tableHeaderNameCertificadosFenreVikInformacion
                     Case Else
                         Dim tableHeaderNameCabecerasCOMPROBANTECOMSA As String = gMaestraDal.GetHeaderTableName("GuardataMaestraFenreVik")
                         Dim tableHeaderNameCertificadosGALBETIX As String = gMaestraDal.GetHeaderTableName("GuardataCertificado_GALBETIX")
                         Dim tableHeaderNameCertificadosFenreVikInformacion As String = "GuardataMaestraReporteZALRILOR_Certificados_Informacion"
-                        tableHeaderNameCertificados = tableHeaderNameCabecerasCOMPROBANTECOMSA
-                        tableHeaderNameCabecerasCOMPROBANTE = tableHeaderNameCertificadosGALBETIX
+                        tableHeaderNameCertificados = tableHeaderNameCertificadosGALBETIX
+                        tableHeaderNameCabecerasCOMPROBANTE = tableHeaderNameCabecerasCOMPROBANTECOMSA
                         tableHeaderNameAcuses = tableHeaderNameCertificadosFenreVikInformacion
                 End Select
                 Dim Script As New StringBuilder
@@ -59,7 +59,7 @@ Namespace DataLayer
                 Script.AppendLine(String.Format("        {0} - ID:{1} - IdgMaestra:{2}", tableHeaderNameCabecerasCOMPROBANTE, FieldsMaestra.ID, FieldsComp.IdgMaestra))
                 Script.AppendLine(String.Format("        Fecha de Facturacion: {0}", FieldsMaestra.FechaFacturacion))
                 Script.AppendLine(String.Format(""))
-                Script.AppendLine(String.Format("        Origen: {0} - Cancelado:{1} - Fha de Cancelación:{2}", FieldsMaestra.Origen, FieldsMaestra.Cancelado, FieldsMaestra.FechaFacturacion))
+                Script.AppendLine(String.Format("        Origen: {0} - Cancelado:{1} - Fha de Cancelación:{2}", FieldsMaestra.Origen, FieldsMaestra.Cancelado, FieldsMaestra.FechaCancelacion))
                 Script.AppendLine(String.Format(""))
                 Return Script.ToString
 
@@ -113,8 +113,8 @@ Namespace DataLayer
                                                 vbCrLf &
                                                 String.Format("    Serie: {0} - Folio: {1}", gMaestraInfo.Serie, gMaestraInfo.Folio) & vbCrLf &
                                                 String.Format("    Origen: {0} - TipoComprobante:{1}", gMaestraInfo.Origen, gMaestraInfo.TipoComprobante) & vbCrLf &
-                                                String.Format("    FechaFacturacion: {0} - tRFCEmisor: {1} - tRazonSocialEmisor:{2}", gMaestraInfo.FechaTimbrado.ToString("yyyy-MM-dd hh:mm:ss"), gMaestraInfo.RFCEmisor, gMaestraInfo.RazonSocialEmisor) & vbCrLf &
-                                                String.Format("    tRFCReceptor: {0} - tRazonSocialReceptor: {1} - Total: {2} - Fha: {3}", gMaestraInfo.RFCReceptor, gMaestraInfo.RazonSocialReceptor, gMaestraInfo.Total, gMaestraInfo.FechaFacturacion.ToString("yyyy-MM-dd hh:mm:ss")) & vbCrLf &
+                                                String.Format("    FechaFacturacion: {0} - tRFCEmisor: {1} - tRazonSocialEmisor:{2}", gMaestraInfo.FechaTimbrado.ToString("yyyy-MM-dd HH:mm:ss"), gMaestraInfo.RFCEmisor, gMaestraInfo.RazonSocialEmisor) & vbCrLf &
+                                                String.Format("    tRFCReceptor: {0} - tRazonSocialReceptor: {1} - Total: {2} - Fha: {3}", gMaestraInfo.RFCReceptor, gMaestraInfo.RazonSocialReceptor, gMaestraInfo.Total, gMaestraInfo.FechaFacturacion.ToString("yyyy-MM-dd HH:mm:ss")) & vbCrLf &
                                                 String.Format("            .............Factura") & vbCrLf &
                                                 String.Format("    DescripcionNomina: {0} {1} - Descuento: {2} - Subtotal: {3}", gMaestraInfo.AgrupacionId, gMaestraInfo.Observaciones1, gMaestraInfo.Descuento, gMaestraInfo.Subtotal) & vbCrLf &
                                                 String.Format("      INSERT INTO {0} VALUES ({1})", tableHeaderNameMaeLC, gMaestraInfo.uuid) & vbCrLf &
@@ -163,7 +163,7 @@ Namespace DataLayer
             script.AppendLine(String.Format("           DECLARE @TN_Comprobante TABLE (id_COMPROBANTE int)"))
             script.AppendLine(String.Format("           DELETE MN FROM [{0}] as MN WHERE MN.IdgAgrupacion={1}", tableHeaderNameAuxComprobNomina, IdAgrupacion))
             script.AppendLine(String.Format("           "))
-            script.AppendLine(String.Format("           DELETE A OUTPUT DELETED.id_COMPROBANTE INTO @TN_Comprobante FROM [{1}] As A WHERE A.IdgAgrupacion={2}", tableHeaderNameAuxComprob, tableHeaderNameAuxComprobNomina, IdAgrupacion))
+            script.AppendLine(String.Format("           DELETE A OUTPUT DELETED.id_COMPROBANTE INTO @TN_Comprobante FROM [{1}] As A WHERE A.IdgAgrupacion={2}", tableHeaderNameAuxComprob, tableHeaderNameAuxComprob, IdAgrupacion))
             script.AppendLine(String.Format("           "))
             script.AppendLine(String.Format("           DECLARE @idx_COMPROBANTE INT"))
             Return CStr(SqlHelper.ExecuteNonQuery(script.ToString(), Me.ConnectionString))
