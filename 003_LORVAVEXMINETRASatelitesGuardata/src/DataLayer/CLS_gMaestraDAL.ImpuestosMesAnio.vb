@@ -47,13 +47,13 @@ Namespace DataLayer
 
                     If String.IsNullOrWhiteSpace(RFCReceptorC) Then
                         If Not String.IsNullOrWhiteSpace(RFCEmisorP) Then
-                            strCondicionRFC = String.Format(Res.gMaestraCondicionesRFC, FieldName.RFCEmisor, RFCEmisorP.ToUpper())
+                            strCondicionRFC = String.Format(Res.gMaestraCondicionesRFC, FieldName.RFCEmisor, RFCEmisorP.ToUpper().Replace("'", "''"))
                         End If
                     End If
 
 
                     If String.IsNullOrWhiteSpace(RFCEmisorP) AndAlso Not String.IsNullOrWhiteSpace(RFCReceptorC) Then
-                        strCondicionRFC = String.Format(Res.gMaestraCondicionesRFC, FieldName.RFCReceptor, RFCReceptorC.ToUpper())
+                        strCondicionRFC = String.Format(Res.gMaestraCondicionesRFC, FieldName.RFCReceptor, RFCReceptorC.ToUpper().Replace("'", "''"))
                     End If
 
 
