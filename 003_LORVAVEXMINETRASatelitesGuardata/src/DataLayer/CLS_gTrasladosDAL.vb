@@ -66,7 +66,13 @@ Public Class CLS_gTrasladosDAL
                 odtRow = PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(String.Format("SELECT * FROM [{0}] WHERE {1}", m_book, Filtro), conn, 0)
                 If Not odtRow Is Nothing Then
                     If odtRow.Rows.Count > 0 Then
-                        Return Me.GetEntityObjects(odtRow.Rows(0))
+                        Dim prevConn As String = Me.m_ConnectionString
+                        Me.m_ConnectionString = conn
+                        Try
+                            Return Me.GetEntityObjects(odtRow.Rows(0))
+                        Finally
+                            Me.m_ConnectionString = prevConn
+                        End Try
                     End If
                 End If
             End If
@@ -402,7 +408,7 @@ Public Class CLS_gTrasladosDAL
             dataBase.ConnectionString = Me.m_ConnectionString
             m_book = dataBase.GetHeaderTableName(Me.BookName)
             If Not String.IsNullOrEmpty(m_book) Then
-                Return CInt(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format("DELETE FROM [{0}] WHERE Id = {1}", m_book, Id), Me.ConnectionString, 0))
+                Return CInt(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format("DELETE FROM [{0}] WHERE Id = {1}; SELECT @@ROWCOUNT", m_book, Id), Me.ConnectionString, 0))
             End If
             Return Nothing
         Catch ex As Exception
