@@ -24,8 +24,7 @@ Public Class CLS_DomicilioInfo
             Return _calle
         End Get
         Set(ByVal value As String)
-            IIf(value = String.Empty, "<<NO INDICADO>>", value)
-            _calle = value
+            _calle = CStr(IIf(value = String.Empty, "<<NO INDICADO>>", value))
         End Set
     End Property
     Public Property noExterior As String
@@ -33,8 +32,7 @@ Public Class CLS_DomicilioInfo
             Return _noExterior
         End Get
         Set(ByVal value As String)
-            IIf(value = String.Empty, "''", value)
-            _noExterior = value
+            _noExterior = CStr(IIf(value = String.Empty, "''", value))
         End Set
     End Property
     Public Property noInterior As String
@@ -42,8 +40,7 @@ Public Class CLS_DomicilioInfo
             Return _noInterior
         End Get
         Set(ByVal value As String)
-            IIf(value = String.Empty, "''", value)
-            _noInterior = value
+            _noInterior = CStr(IIf(value = String.Empty, "''", value))
         End Set
     End Property
     Public Property Colonia As String
@@ -51,8 +48,7 @@ Public Class CLS_DomicilioInfo
             Return _colonia
         End Get
         Set(ByVal value As String)
-            IIf(value = String.Empty, "<<NO INDICADO>>", value)
-            _colonia = value
+            _colonia = CStr(IIf(value = String.Empty, "<<NO INDICADO>>", value))
         End Set
     End Property
     Public Property Localidad As String
@@ -60,8 +56,7 @@ Public Class CLS_DomicilioInfo
             Return _localidad
         End Get
         Set(ByVal value As String)
-            IIf(value = String.Empty, "<<NO INDICADO>>", value)
-            _localidad = value
+            _localidad = CStr(IIf(value = String.Empty, "<<NO INDICADO>>", value))
         End Set
     End Property
     Public Property Referencia As String
@@ -69,8 +64,7 @@ Public Class CLS_DomicilioInfo
             Return _referencia
         End Get
         Set(ByVal value As String)
-            IIf(value = String.Empty, "<<NO INDICADO>>", value)
-            _referencia = value
+            _referencia = CStr(IIf(value = String.Empty, "<<NO INDICADO>>", value))
         End Set
     End Property
     Public Property Municipio As String
@@ -78,8 +72,7 @@ Public Class CLS_DomicilioInfo
             Return _municipio
         End Get
         Set(ByVal value As String)
-            IIf(value = String.Empty, "<<NO INDICADO>>", value)
-            _municipio = value
+            _municipio = CStr(IIf(value = String.Empty, "<<NO INDICADO>>", value))
         End Set
     End Property
     Public Property Estado As String
@@ -87,8 +80,7 @@ Public Class CLS_DomicilioInfo
             Return _estado
         End Get
         Set(ByVal value As String)
-            IIf(value = String.Empty, "<<NO INDICADO>>", value)
-            _estado = value
+            _estado = CStr(IIf(value = String.Empty, "<<NO INDICADO>>", value))
         End Set
     End Property
     Public Property Pais As String
@@ -96,8 +88,7 @@ Public Class CLS_DomicilioInfo
             Return _pais
         End Get
         Set(ByVal value As String)
-            IIf(value = String.Empty, "<<NO INDICADO>>", value)
-            _pais = value
+            _pais = CStr(IIf(value = String.Empty, "<<NO INDICADO>>", value))
         End Set
     End Property
     Public Property CodigoPostal As String
@@ -105,8 +96,7 @@ Public Class CLS_DomicilioInfo
             Return _codigoPostal
         End Get
         Set(ByVal value As String)
-            IIf(value = String.Empty, "''", value)
-            _codigoPostal = value
+            _codigoPostal = CStr(IIf(value = String.Empty, "''", value))
         End Set
     End Property
 End Class
