@@ -52,9 +52,10 @@ Namespace EntityObjects.DIOT
             Try
                 Dim SerialFile As XmlSerializer = New XmlSerializer(GetType(CLS_ConfigDIOT_Info))
                 ' File.Create replaces an existing file at path.
-                Dim fileInfo As Stream = File.Create(path)
-                SerialFile.Serialize(fileInfo, configInfo)
-                fileInfo.Close()
+                Using fileInfo As Stream = File.Create(path)
+                    SerialFile.Serialize(fileInfo, configInfo)
+                    fileInfo.Close()
+                End Using
                 Return True
             Catch ex As Exception
                 Throw New Exception(String.Format("Error al guardar los datos de la configuracion DIOT: {0}", ex.Message))
