@@ -42,8 +42,8 @@ Partial Public Class CLS_AdditionalComponentsBAL
 
     ''' <summary>
     ''' Re-runs the capture-book fill for every master record that has an XML. Each downloaded file
-    ''' is removed once its books are filled. Any failure reaches the caller as a plain Exception
-    ''' that carries only the original message.
+    ''' is removed once its books are filled, or once filling them failed; such a record is skipped.
+    ''' Any other failure reaches the caller as a plain Exception that carries only the original message.
     ''' </summary>
     Public Sub FillMissingInformation()
         Try
@@ -55,13 +55,16 @@ Partial Public Class CLS_AdditionalComponentsBAL
                     For Each _info As CLS_gMaestraInfo In _Error
                         If Not String.IsNullOrEmpty(_info.XML) Then
                             Dim _temp As String = _bal.DownloadXml(_info.XML)
-                            FillAdditionalBooks(_info.Origen, _temp, Nothing)
-
-                            ' The delete has its own empty Catch, so a file that cannot be removed
-                            ' does not stop the remaining records.
                             Try
-                                File.Delete(_temp)
+                                FillAdditionalBooks(_info.Origen, _temp, Nothing)
                             Catch
+                            Finally
+                                ' The delete has its own empty Catch, so a file that cannot be removed
+                                ' does not stop the remaining records.
+                                Try
+                                    File.Delete(_temp)
+                                Catch
+                                End Try
                             End Try
                         End If
                     Next
@@ -335,19 +338,21 @@ Partial Public Class CLS_AdditionalComponentsBAL
                         Dim _receptor As CLS_BookDataset = New CLS_BookDataset(DefaultBooks.CLS_ConstBooksCode.CodeClient, DefaultBooks.CLS_ConstBooksTitle.TitleClient, Nothing, Me.ConnectionString)
 
                         Dim newRow As DataRow = _receptor.HeaderTable.NewRow()
-                        newRow.Item(eClient_ZalrevikFields.Correo_Electronico_Receptor) = _res32.Receptor.Domicilio.referencia
+                        If _res32.Receptor.Domicilio IsNot Nothing Then newRow.Item(eClient_ZalrevikFields.Correo_Electronico_Receptor) = _res32.Receptor.Domicilio.referencia
                         newRow.Item(DefaultBooks.CLS_acgClientesFields.rfc) = _res32.Receptor.rfc
                         newRow.Item(eClient_ZalrevikFields.RFC_Receptor) = _res32.Receptor.nombre
                         newRow.Item(DefaultBooks.CLS_acgClientesFields.nombre) = _res32.Receptor.nombre
-                        newRow.Item(eClient_ZalrevikFields.Domicilio_Fiscal_Calle_Receptor) = _res32.Receptor.Domicilio.calle
-                        newRow.Item(eClient_ZalrevikFields.Domicilio_Fiscal_Numero_Exterior_Receptor) = _res32.Receptor.Domicilio.noExterior
-                        newRow.Item(eClient_ZalrevikFields.Domicilio_Fiscal_Numero_Interior_Receptor) = _res32.Receptor.Domicilio.noInterior
-                        newRow.Item(eClient_ZalrevikFields.Domicilio_Fiscal_Colonia_Receptor) = _res32.Receptor.Domicilio.colonia
-                        newRow.Item(eClient_ZalrevikFields.Domicilio_Fiscal_Poblacion_Receptor) = _res32.Receptor.Domicilio.localidad
-                        newRow.Item(eClient_ZalrevikFields.Domicilio_Fiscal_Municipio_Receptor) = _res32.Receptor.Domicilio.municipio
-                        newRow.Item(eClient_ZalrevikFields.Domicilio_Fiscal_Estado_Receptor) = _res32.Receptor.Domicilio.estado
-                        newRow.Item(eClient_ZalrevikFields.Domicilio_Fiscal_Pais_Receptor) = _res32.Receptor.Domicilio.pais
-                        newRow.Item(eClient_ZalrevikFields.Domicilio_Fiscal_CP_Receptor) = _res32.Receptor.Domicilio.codigoPostal
+                        If _res32.Receptor.Domicilio IsNot Nothing Then
+                            newRow.Item(eClient_ZalrevikFields.Domicilio_Fiscal_Calle_Receptor) = _res32.Receptor.Domicilio.calle
+                            newRow.Item(eClient_ZalrevikFields.Domicilio_Fiscal_Numero_Exterior_Receptor) = _res32.Receptor.Domicilio.noExterior
+                            newRow.Item(eClient_ZalrevikFields.Domicilio_Fiscal_Numero_Interior_Receptor) = _res32.Receptor.Domicilio.noInterior
+                            newRow.Item(eClient_ZalrevikFields.Domicilio_Fiscal_Colonia_Receptor) = _res32.Receptor.Domicilio.colonia
+                            newRow.Item(eClient_ZalrevikFields.Domicilio_Fiscal_Poblacion_Receptor) = _res32.Receptor.Domicilio.localidad
+                            newRow.Item(eClient_ZalrevikFields.Domicilio_Fiscal_Municipio_Receptor) = _res32.Receptor.Domicilio.municipio
+                            newRow.Item(eClient_ZalrevikFields.Domicilio_Fiscal_Estado_Receptor) = _res32.Receptor.Domicilio.estado
+                            newRow.Item(eClient_ZalrevikFields.Domicilio_Fiscal_Pais_Receptor) = _res32.Receptor.Domicilio.pais
+                            newRow.Item(eClient_ZalrevikFields.Domicilio_Fiscal_CP_Receptor) = _res32.Receptor.Domicilio.codigoPostal
+                        End If
 
                         ' The row is only added to the in-memory header table; this method does
                         ' not save it.
