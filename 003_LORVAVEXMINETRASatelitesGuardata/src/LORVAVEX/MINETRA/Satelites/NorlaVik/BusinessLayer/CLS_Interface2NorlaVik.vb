@@ -50,6 +50,7 @@ Namespace BusinessLayer
                         Dim UUID As String = _ArrayUUIDS(uuidx)
 
                         Dim CFDI_Info = New CLS_ComprobanteInfo
+                        _BitacoraInfo = New CLS_BitacoraInfo
 
                         ' Each UUID gets its own connection. Finally disposes it and writes the
                         ' log entry whether the import succeeded or failed.
