@@ -190,7 +190,7 @@ Namespace Global.LORVAVEX.MINETRA.Satelites.NorlaVik.DataLayer.Complementos
                             If dtEnc IsNot Nothing Then
                                 If dtEnc.Rows.Count > 0 Then
                                     dr = dtEnc.Rows(0)
-                                    sqlDetalle = String.Format("Select {1}.*,(Select TOP 1 TIPO FROM [TCAMB-TIPOSCAMBIO] WHERE STR(ANO)='{0}' ORDER BY ID DESC) as [TipoCambioDelRegistro], {2}.* From {2} inner join {1} on {2}.ID = {1}.IDENC Where YEAR({2}.FECHA) = '{3}' And {2}.ID = '{4}'", dr("Ejercicio"), HeaderTableName, HeaderTableName2, dr("Ejercicio"), ID)
+                                    sqlDetalle = String.Format("Select {1}.*,(Select TOP 1 TIPO FROM [TCAMB-TIPOSCAMBIO] WHERE LTRIM(STR(ANO))='{0}' ORDER BY ID DESC) as [TipoCambioDelRegistro], {2}.* From {2} inner join {1} on {2}.ID = {1}.IDENC Where YEAR({2}.FECHA) = '{3}' And {2}.ID = '{4}'", dr("Ejercicio"), HeaderTableName, HeaderTableName2, dr("Ejercicio"), ID)
                                     dtDetalle = ExecuteDatatable(sqlDetalle, Nothing, Nothing)
 
                                     If dtDetalle IsNot Nothing Then
@@ -283,9 +283,9 @@ Namespace Global.LORVAVEX.MINETRA.Satelites.NorlaVik.DataLayer.Complementos
                     dtPago = ExecuteDatatable(Sql, Nothing, Nothing)
                     If dtPago IsNot Nothing And dtPago.Rows.Count > 0 Then
                         Dr = dtPago.Rows(0)
-                        Dim bookId As String = CStr(Dr("BookId"))
-                        Dim comprobante As String = CStr(Dr("Comprobante"))
-                        Dim sqltercero = String.Format("select top(1) {2}.EMAIL1 , {2}.EMAIL2,Socio,S.EMAIL3,grtercer.LIMITECREDITO, grtercer.DiasCredito, ('{0}') as Cuenta,('{1}') as Num_DOC, '0' as Nserie,(select Serie From Cuentas_Fiscales where cuenta='{3}')as 'Pref' from grtercer,  Socios S,{2} where grtercer.Cuenta='{3}' and {2}.Cuenta='{3}' and S.Cuenta=grtercer.Socio", bookId, bookId, HeaderTableName, comprobante)
+                        Dim cuenta As String = Dr("CUENTA").ToString.Trim
+                        Dim numDoc As String = Dr("Num_Doc").ToString.Trim
+                        Dim sqltercero = String.Format("select top(1) {2}.EMAIL1 , {2}.EMAIL2,Socio,S.EMAIL3,grtercer.LIMITECREDITO, grtercer.DiasCredito, ('{0}') as Cuenta,('{1}') as Num_DOC, '0' as Nserie,(select Serie From Cuentas_Fiscales where cuenta='{3}')as 'Pref' from grtercer,  Socios S,{2} where grtercer.Cuenta='{3}' and {2}.Cuenta='{3}' and S.Cuenta=grtercer.Socio", cuenta, numDoc, HeaderTableName, cuenta)
 
                         dtTercero = ExecuteDatatable(sqltercero, Nothing, Nothing)
                         If dtTercero IsNot Nothing AndAlso dtTercero.Rows.Count > 0 Then
@@ -880,15 +880,15 @@ Namespace Global.LORVAVEX.MINETRA.Satelites.NorlaVik.DataLayer.Complementos
                 Complemento = New CLS_DoctoRelacionado
                 Complemento.Id = Dr.Item("ID")
                 Complemento.IdDocumento = CType(Dr.Item("IDDocumento"), String)
-                Complemento.Serie = CType(Dr.Item("Serie"), String)
-                Complemento.Folio = CType(Dr.Item("Folio"), String)
-                Complemento.MonedaDR = CType(Dr.Item("MonedaDR"), String)
+                Complemento.Serie = Dr.Item("Serie").ToString
+                Complemento.Folio = Dr.Item("Folio").ToString
+                Complemento.MonedaDR = Dr.Item("MonedaDR").ToString
                 Complemento.TipoCambioDR = CType(IIf(IsDBNull(Dr("TipoCambioDR")) = False, Dr("TipoCambioDR"), String.Empty), String)
-                Complemento.MetodoDePagoDR = CType(Dr.Item("MetodoDePagoDR"), String)
+                Complemento.MetodoDePagoDR = Dr.Item("MetodoDePagoDR").ToString
                 Complemento.NumParcialidad = CType(IIf(IsDBNull(Dr("NumParcialidad")) = False, Dr("NumParcialidad"), String.Empty), String)
-                Complemento.ImpSaldoAnt = CType(Dr.Item("ImpSaldoAnt"), String)
-                Complemento.ImpPagado = CType(Dr.Item("ImpPagado"), String)
-                Complemento.ImpSaldoInsoluto = CType(Dr.Item("ImpSaldoInsoluto"), String)
+                Complemento.ImpSaldoAnt = Dr.Item("ImpSaldoAnt").ToString
+                Complemento.ImpPagado = Dr.Item("ImpPagado").ToString
+                Complemento.ImpSaldoInsoluto = Dr.Item("ImpSaldoInsoluto").ToString
                 Complemento.OperacionId = Dr.Item("IDENC")
                 Complemento.PropinaAnt = CType(IIf(IsDBNull(Dr("PropinaAnt")) = False, Dr("PropinaAnt"), "0.00"), String)
                 Complemento.PropinaPagada = CType(IIf(IsDBNull(Dr("PropinaPagada")) = False, Dr("PropinaPagada"), "0.00"), String)
@@ -1704,13 +1704,13 @@ Namespace Global.LORVAVEX.MINETRA.Satelites.NorlaVik.DataLayer.Complementos
                 If String.IsNullOrEmpty(eBookCHEAD) = False Then
 
 
-                    SQL = String.Format("Select IDENC from {0} Where BookID='{1}' and IDENC='{2}' Group By IDENC", eBookCHEAD, BookId, OperacionId)
+                    SQL = String.Format("Select ID from {0} Where BookID='{1}' and IDENC='{2}'", eBookCHEAD, BookId, OperacionId)
                     Dim dt As DataTable = ExecuteDatatable(SQL, Nothing, Nothing)
                     If dt IsNot Nothing Then
                         If dt.Rows.Count > 0 Then
                             For Each dr As DataRow In dt.Rows
 
-                                MultiDocPagos += String.Format("'{0}',", dr("IDENC"))
+                                MultiDocPagos += String.Format("'{0}',", dr("ID"))
 
                             Next
 
