@@ -38,22 +38,24 @@ Namespace BusinessLayer
                             If lstClientBo Is Nothing OrElse lstClientBo.Count < 1 Then
                                 Dim bookDataSet As New CLS_BookDataset("Receptor", "Cliente")
                                 Dim dataRow As DataRow = bookDataSet.HeaderTable.NewRow()
-                                ' The 3.2 receptor carries a Domicilio, so the address columns are
+                                ' When the 3.2 receptor carries a Domicilio, the address columns are
                                 ' filled from it, and its referencia goes into the fiscal address
                                 ' column.
-                                dataRow("Domicilio FISCAL 1") = cfdi32.Receptor.Domicilio.referencia
+                                If cfdi32.Receptor.Domicilio IsNot Nothing Then dataRow("Domicilio FISCAL 1") = cfdi32.Receptor.Domicilio.referencia
                                 dataRow("RFC") = cfdi32.Receptor.rfc
                                 dataRow("Organización") = cfdi32.Receptor.nombre
                                 dataRow("Razons social") = cfdi32.Receptor.nombre
-                                dataRow("Calle") = cfdi32.Receptor.Domicilio.calle
-                                dataRow("Número externo") = cfdi32.Receptor.Domicilio.noExterior
-                                dataRow("Número interno") = cfdi32.Receptor.Domicilio.noInterior
-                                dataRow("Colonia") = cfdi32.Receptor.Domicilio.colonia
-                                dataRow("Localidad") = cfdi32.Receptor.Domicilio.localidad
-                                dataRow("Municipio o delegación") = cfdi32.Receptor.Domicilio.municipio
-                                dataRow("Estado o departamento") = cfdi32.Receptor.Domicilio.estado
-                                dataRow("País") = cfdi32.Receptor.Domicilio.pais
-                                dataRow("Codigo postal") = cfdi32.Receptor.Domicilio.codigoPostal
+                                If cfdi32.Receptor.Domicilio IsNot Nothing Then
+                                    dataRow("Calle") = cfdi32.Receptor.Domicilio.calle
+                                    dataRow("Número externo") = cfdi32.Receptor.Domicilio.noExterior
+                                    dataRow("Número interno") = cfdi32.Receptor.Domicilio.noInterior
+                                    dataRow("Colonia") = cfdi32.Receptor.Domicilio.colonia
+                                    dataRow("Localidad") = cfdi32.Receptor.Domicilio.localidad
+                                    dataRow("Municipio o delegación") = cfdi32.Receptor.Domicilio.municipio
+                                    dataRow("Estado o departamento") = cfdi32.Receptor.Domicilio.estado
+                                    dataRow("País") = cfdi32.Receptor.Domicilio.pais
+                                    dataRow("Codigo postal") = cfdi32.Receptor.Domicilio.codigoPostal
+                                End If
                                 bookDataSet.HeaderTable.Rows.Add(dataRow)
 
                                 Return bookDataSet

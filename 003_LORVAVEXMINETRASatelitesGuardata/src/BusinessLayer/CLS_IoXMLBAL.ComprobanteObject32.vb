@@ -72,13 +72,15 @@ Partial Public Class CLS_IoXMLBAL
                 ' incoming object already had.
                 If Comprobante.Impuestos.Traslados.Count > 0 Then .Iva = Convert.ToDouble(Comprobante.Impuestos.Traslados(0).importe)
                 .NoCertificadoSAT = dt.Tables("TimbreFiscalDigital").Rows(0).Item("noCertificadoSAT").ToString
-                .ReceptorCalle = Comprobante.Receptor.Domicilio.calle
-                .ReceptorCodigoPostal = Comprobante.Receptor.Domicilio.codigoPostal
-                .ReceptorColonia = Comprobante.Receptor.Domicilio.colonia
-                .ReceptorEstado = Comprobante.Receptor.Domicilio.estado
-                .ReceptorMunicipio = Comprobante.Receptor.Domicilio.municipio
-                .ReceptorNoExterior = Comprobante.Receptor.Domicilio.noExterior
-                .ReceptorPais = Comprobante.Receptor.Domicilio.pais
+                If Comprobante.Receptor.Domicilio IsNot Nothing Then
+                    .ReceptorCalle = Comprobante.Receptor.Domicilio.calle
+                    .ReceptorCodigoPostal = Comprobante.Receptor.Domicilio.codigoPostal
+                    .ReceptorColonia = Comprobante.Receptor.Domicilio.colonia
+                    .ReceptorEstado = Comprobante.Receptor.Domicilio.estado
+                    .ReceptorMunicipio = Comprobante.Receptor.Domicilio.municipio
+                    .ReceptorNoExterior = Comprobante.Receptor.Domicilio.noExterior
+                    .ReceptorPais = Comprobante.Receptor.Domicilio.pais
+                End If
                 .ReceptorRazonSocial = Comprobante.Receptor.nombre
                 .ReceptorRFC = Comprobante.Receptor.rfc
                 .SelloCFD = dt.Tables("TimbreFiscalDigital").Rows(0).Item("selloCFD").ToString
@@ -201,13 +203,15 @@ Partial Public Class CLS_IoXMLBAL
 
                 ' NoCertificadoSAT, SelloCFD, SelloSAT and UUID are never set in this method. They
                 ' keep whatever the incoming object held, or their defaults.
-                .ReceptorCalle = Comprobante.Receptor.Domicilio.calle
-                .ReceptorCodigoPostal = Comprobante.Receptor.Domicilio.codigoPostal
-                .ReceptorColonia = Comprobante.Receptor.Domicilio.colonia
-                .ReceptorEstado = Comprobante.Receptor.Domicilio.estado
-                .ReceptorMunicipio = Comprobante.Receptor.Domicilio.municipio
-                .ReceptorNoExterior = Comprobante.Receptor.Domicilio.noExterior
-                .ReceptorPais = Comprobante.Receptor.Domicilio.pais
+                If Comprobante.Receptor.Domicilio IsNot Nothing Then
+                    .ReceptorCalle = Comprobante.Receptor.Domicilio.calle
+                    .ReceptorCodigoPostal = Comprobante.Receptor.Domicilio.codigoPostal
+                    .ReceptorColonia = Comprobante.Receptor.Domicilio.colonia
+                    .ReceptorEstado = Comprobante.Receptor.Domicilio.estado
+                    .ReceptorMunicipio = Comprobante.Receptor.Domicilio.municipio
+                    .ReceptorNoExterior = Comprobante.Receptor.Domicilio.noExterior
+                    .ReceptorPais = Comprobante.Receptor.Domicilio.pais
+                End If
                 .ReceptorRazonSocial = Comprobante.Receptor.nombre
                 .ReceptorRFC = Comprobante.Receptor.rfc
                 .Serie = Comprobante.serie
@@ -319,13 +323,15 @@ Partial Public Class CLS_IoXMLBAL
                 If Comprobante.Impuestos.Traslados.Count > 0 Then .Iva = Convert.ToDouble(Comprobante.Impuestos.Traslados(0).importe)
                 .NoCertificadoSAT = dt.Tables("TimbreFiscalDigital").Rows(0).Item("noCertificadoSAT").ToString
 
-                .ReceptorCalle = Comprobante.Receptor.Domicilio.calle
-                .ReceptorCodigoPostal = Comprobante.Receptor.Domicilio.codigoPostal
-                .ReceptorColonia = Comprobante.Receptor.Domicilio.colonia
-                .ReceptorEstado = Comprobante.Receptor.Domicilio.estado
-                .ReceptorMunicipio = Comprobante.Receptor.Domicilio.municipio
-                .ReceptorNoExterior = Comprobante.Receptor.Domicilio.noExterior
-                .ReceptorPais = Comprobante.Receptor.Domicilio.pais
+                If Comprobante.Receptor.Domicilio IsNot Nothing Then
+                    .ReceptorCalle = Comprobante.Receptor.Domicilio.calle
+                    .ReceptorCodigoPostal = Comprobante.Receptor.Domicilio.codigoPostal
+                    .ReceptorColonia = Comprobante.Receptor.Domicilio.colonia
+                    .ReceptorEstado = Comprobante.Receptor.Domicilio.estado
+                    .ReceptorMunicipio = Comprobante.Receptor.Domicilio.municipio
+                    .ReceptorNoExterior = Comprobante.Receptor.Domicilio.noExterior
+                    .ReceptorPais = Comprobante.Receptor.Domicilio.pais
+                End If
                 .ReceptorRazonSocial = Comprobante.Receptor.nombre
                 .ReceptorRFC = Comprobante.Receptor.rfc
                 .SelloCFD = dt.Tables("TimbreFiscalDigital").Rows(0).Item("selloCFD").ToString
