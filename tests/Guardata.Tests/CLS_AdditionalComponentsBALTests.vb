@@ -77,4 +77,13 @@ Public Class CLS_AdditionalComponentsBALTests
         Assert.Equal({"TRA030303CCC", "Trabajadora Tres"}, {CStr(oRow("RFC")), CStr(oRow("RAZON_SOCIAL"))})
         File.Delete(sXml)
     End Sub
+
+    <Fact>
+    Public Sub eTrabajadorGetTrabajadorFromXML_ReadsA32ReceptorWithoutDomicilio()
+        Dim sXml As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString & ".xml")
+        File.WriteAllText(sXml, "<cfdi:Comprobante xmlns:cfdi=""http://www.sat.gob.mx/cfd/3"" version=""3.2""><cfdi:Receptor rfc=""TRA050505EEE"" nombre=""Trabajador Cinco""/></cfdi:Comprobante>")
+        Dim oRow As DataRow = New CLS_AdditionalComponentsBAL.eTrabajador().GetTrabajadorFromXML(sXml).HeaderTable.Rows(0)
+        Assert.Equal({"TRA050505EEE", "Trabajador Cinco"}, {CStr(oRow("RFC")), CStr(oRow("RAZON_SOCIAL"))})
+        File.Delete(sXml)
+    End Sub
 End Class
