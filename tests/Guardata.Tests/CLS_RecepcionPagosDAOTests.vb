@@ -72,4 +72,16 @@ Public Class CLS_RecepcionPagosDAOTests
         Assert.Equal("<cfdi:Comprobante/>", oBal.GetCFDXMLByPagos("NC-91", "44444444-DDDD-4000-8000-000000000001")("cfdi_xml"))
         Assert.Null(oBal.GetCFDXMLByPagos("NC-92", "44444444-DDDD-4000-8000-000000000001"))
     End Sub
+
+    ' The related documents of an operation's prepaid payments hang under each payment (IDENC = the payment's ID).
+    <Fact>
+    Public Sub DeletePagosPagoPrepago_DeletesTheDocumentsOfItsPaymentsOnly()
+        oDb.Execute("INSERT INTO CPENC (BookId, IDENC) VALUES (N'7', 195)")
+        Dim iPago As Integer = CInt(oDb.Execute("SELECT ID FROM CPENC WHERE IDENC = 195"))
+        oDb.Execute(String.Format("INSERT INTO CDETA (IDENC) VALUES ({0})", iPago))
+        oDb.Execute("INSERT INTO CDETA (IDENC) VALUES (195)")
+
+        Assert.Equal(1, New CLS_RecepcionPagosDAO().DeletePagosPagoPrepago(7, 195))
+        Assert.Equal({0, 1}, {CInt(oDb.Execute(String.Format("SELECT COUNT(*) FROM CDETA WHERE IDENC = {0}", iPago))), CInt(oDb.Execute("SELECT COUNT(*) FROM CDETA WHERE IDENC = 195"))})
+    End Sub
 End Class
