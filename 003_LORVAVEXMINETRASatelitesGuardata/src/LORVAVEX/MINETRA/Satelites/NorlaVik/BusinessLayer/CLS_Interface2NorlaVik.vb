@@ -243,9 +243,9 @@ Namespace BusinessLayer
 
                         Catch ex As Exception
                             DB.RollBackTransaction()
-                            ' Hashtable.Add throws if the same UUID fails twice in one list. After
-                            ' Finally runs, the outer Catch then returns Nothing.
-                            _Errores.Add(UUID, ex.Message)
+                            ' If the same UUID fails twice in one list, the later message
+                            ' replaces the earlier one.
+                            _Errores(UUID) = ex.Message
                             _BitacoraInfo.Message = ex.Message
                         Finally
                             DB.Dispose()
