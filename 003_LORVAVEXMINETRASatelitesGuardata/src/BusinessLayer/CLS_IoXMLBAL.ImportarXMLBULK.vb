@@ -842,6 +842,8 @@ Namespace BusinessLayer
                                     ' Referencias is never cleared, so after the first successful
                                     ' file every later chunk also calls InsertBooksG.
                                     Dim get_log As String = If(Referencias.Count > 0, TransInfo.InsertBooksG(), String.Empty)
+                                    ' An error message from the insert ends the run.
+                                    If Not String.IsNullOrEmpty(get_log) Then Throw New Exception(get_log)
                                     ' The tax authority status check runs only when the insert
                                     ' returned an empty string and the configuration enables
                                     ' validation. It walks every row of TablaMaestra.
