@@ -708,6 +708,8 @@ Namespace BusinessLayer
                                             UpdateStatusSAT(dtrow)
                                         Next
                                     End If
+                                Else
+                                    Throw New Exception(Result)
                                 End If
                                 If DicFiles.Count - ContErrores = countImportados - 1 Then
                                     MoverXMLTodos = True
