@@ -960,9 +960,10 @@ Namespace BusinessLayer
                 If Me.BitacoraInfo IsNot Nothing Then
                     Me.BitacoraInfo.details = Me.BitacoraDetails
                     If Me.BitacoraDetails IsNot Nothing AndAlso Me.BitacoraDetails.Count > 0 Then
-                        ' Replaces the running NumError with the number of details whose Status
-                        ' is not EstatusInfo.Success, and NumImportados is derived from it.
-                        Me.BitacoraInfo.NumError = Me.BitacoraDetails.FindAll(Function(f) f.Status <> EstatusInfo.Success.ToString).Count
+                        ' Replaces the running NumError with the searched files less the details
+                        ' whose Status is EstatusInfo.Success, so files without a usable UUID, which
+                        ' have no detail, count as errors. NumImportados is derived from it.
+                        Me.BitacoraInfo.NumError = Me.BitacoraInfo.NumBuscados - Me.BitacoraDetails.FindAll(Function(f) f.Status = EstatusInfo.Success.ToString).Count
                         Me.BitacoraInfo.NumImportados = Me.BitacoraInfo.NumBuscados - Me.BitacoraInfo.NumError
                     End If
                     Me.BitacoraInfo.FechaTerminacion = DateTime.Now
