@@ -732,7 +732,7 @@ Namespace BusinessLayer
                     BitacoraInfo.details = BitacoraDetails
                     If BitacoraDetails IsNot Nothing AndAlso BitacoraDetails.Count > 0 Then
                         'Numero de errores
-                        BitacoraInfo.NumError = BitacoraDetails.FindAll(Function(x) x.Status = "Error").Count
+                        BitacoraInfo.NumError = BitacoraInfo.NumBuscados - BitacoraDetails.FindAll(Function(x) x.Status <> "Error").Count
 
                         'Numero de Registros Imporatados
                         BitacoraInfo.NumImportados = BitacoraInfo.NumBuscados - BitacoraInfo.NumError
