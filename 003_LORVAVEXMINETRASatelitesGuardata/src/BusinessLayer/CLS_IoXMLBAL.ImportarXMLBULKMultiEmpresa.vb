@@ -281,6 +281,7 @@ Namespace BusinessLayer
 
                                         ' pathArchivosErroneos is empty unless MoveXML is set. The
                                         ' same dt_bitacora schema is passed for every file.
+                                        RowXMLInfo = Nothing
                                         RowXMLInfo = GetXmlFileInfo(generalConfigInfo.TipoFecha, rowFile(CLS_IoXMLBAL.NombreArchivo), pathArchivosErroneos, dt_bitacora, Nothing, isEmitido)
                                         Dim mensajeXML As String = RowXMLInfo(CampoMensaje).ToString
                                         ' GetXmlFileInfo reports an invoice that is already stored
@@ -820,6 +821,11 @@ Namespace BusinessLayer
                                         ' and then escaped. The texts the Finally block searches
                                         ' for must fit within that limit to still match.
                                         RespuestaVal = Funciones.sqlEscape(Funciones.StringLimit(ex.Message, 100, " ...")) 'Limitar a 100 caracteres
+                                        If RowXMLInfo Is Nothing Then
+                                            RowXMLInfo = dt_bitacora.NewRow()
+                                            RowXMLInfo(Popular_XMLFile) = rowFile(CLS_IoXMLBAL.NombreArchivo)
+                                            RowXMLInfo(Popular_Estatus) = 2
+                                        End If
                                         RowXMLInfo(CampoMensaje) = RespuestaVal
                                     Finally
                                         ' Status stays "P" for failed files, and only success
