@@ -241,6 +241,7 @@ Namespace BusinessLayer
                                                 movVar = CBool(OrigenArchivo)
                                             End If
 
+                                            XmlFileInfo = Nothing
                                             XmlFileInfo = Me.GetXmlFileInfo(ConfigInfo.TipoFecha, CType(row("archivo"), String), PathXMLError, dtReturn, Nothing, movVar)
 
                                             URLValidacion = XmlFileInfo(1).ToString
@@ -633,6 +634,11 @@ Namespace BusinessLayer
                                         Catch ex As Exception
 
                                             ErrorMessg = LORVAVEX.PROCNASA.Funciones.sqlEscape(LORVAVEX.PROCNASA.Funciones.StringLimit(ex.Message, 100, "..."))
+                                            If XmlFileInfo Is Nothing Then
+                                                XmlFileInfo = dtReturn.NewRow()
+                                                XmlFileInfo(10) = row("archivo")
+                                                XmlFileInfo(5) = 2
+                                            End If
                                             XmlFileInfo(1) = ErrorMessg
                                         End Try
                                     Finally
