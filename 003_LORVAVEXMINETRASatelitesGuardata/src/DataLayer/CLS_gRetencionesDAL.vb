@@ -57,7 +57,13 @@ Public Class CLS_gRetencionesDAL
                 Dim dt As DataTable = ExecuteDatatable(String.Format("SELECT * FROM {0} WHERE {1}", _TableName, Filtro), conn, 0)
                 If dt IsNot Nothing Then
                     If dt.Rows.Count > 0 Then
-                        Return GetEntityObjects(dt.Rows(0))
+                        Dim prevConn As String = _ConnectionStringDB
+                        _ConnectionStringDB = conn
+                        Try
+                            Return GetEntityObjects(dt.Rows(0))
+                        Finally
+                            _ConnectionStringDB = prevConn
+                        End Try
                     End If
                 End If
             End If
@@ -307,7 +313,7 @@ Public Class CLS_gRetencionesDAL
             MaestraDAL.ConnectionString = _ConnectionStringDB
             _TableName = MaestraDAL.GetHeaderTableName(BookName)
             If Not String.IsNullOrEmpty(_TableName) Then
-                Return CType(ExecuteScalar(String.Format("DELETE FROM {0} WHERE Id = {1}", _TableName, Id), ConnectionString, 0), Integer)
+                Return CType(ExecuteScalar(String.Format("DELETE FROM {0} WHERE Id = {1}; SELECT @@ROWCOUNT", _TableName, Id), ConnectionString, 0), Integer)
             End If
         Catch ex As Exception : Throw New Exception(ex.Message) : End Try
         Return 0
