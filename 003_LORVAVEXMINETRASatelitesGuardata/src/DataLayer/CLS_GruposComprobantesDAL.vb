@@ -362,7 +362,7 @@ Namespace DataLayer
                 Dim oMaestra As New CLS_MAESTRA With {.ConnectionString = Me.ConnectionString}
                 Me.m_TableName = oMaestra.GetHeaderTableName(Me.BookName)
                 If Not String.IsNullOrEmpty(Me.m_TableName) Then
-                    Return CInt(SqlHelper.ExecuteScalar(String.Format("DELETE FROM [{0}] WHERE [{2}] = '{1}'", Me.m_TableName, Id, FieldName.Id), Me.ConnectionString, 0))
+                    Return CInt(SqlHelper.ExecuteScalar(String.Format("DELETE FROM [{0}] WHERE [{2}] = '{1}'; SELECT @@ROWCOUNT", Me.m_TableName, Id, FieldName.Id), Me.ConnectionString, 0))
                 End If
             Catch ex As Exception
                 Throw New Exception(ex.Message)
