@@ -69,6 +69,15 @@ Public Class CLS_gMaestraBALTests
     End Sub
 
     <Fact>
+    Public Sub ByFechas2_ReadsOnlyTheGivenOrigins()
+        Dim oBal As New CLS_gMaestraBAL
+        Dim oCampos As CLS_gMaestraInfo.FieldNames = oBal.gMaestraDAL.FieldName
+        Dim iIds As Integer() = {"Clientes", "Proveedores"}.Select(Function(o, i) oBal.gMaestraDAL.Insert(New CLS_gMaestraInfo With {.uuid = "F4F4F4F4-0000-4000-8000-00000000000" & i, .Origen = o,
+            .Mes = "Abril", .Año = 2034, .FechaTimbrado = New Date(2034, 4, 1, 9, 0, 0)}, oCampos)).ToArray
+        Assert.Equal({iIds(1)}, oBal.GetEntityObjectsByFechas2(New Date(2034, 4, 1), New Date(2034, 4, 2), oCampos, "Proveedores").Select(Function(i) i.ID).ToArray)
+    End Sub
+
+    <Fact>
     Public Sub ImportarFenreVik_WithoutItsStagingTableSaysSo_WithItEmptiesItBeforeReadingOracle()
         Dim oBal As New CLS_gMaestraBAL
         Dim Importar = Function(Tabla As String) oBal.ImportarFenreVikGuardata(20330101, 20330131, "localhost", "tcp", "1521", "XE", "FENREVIK", "u", "p", "Proveedores", "PCK", "F_PROV", "", 0, "", 0, "", Tabla, "EMI010101AAA")
