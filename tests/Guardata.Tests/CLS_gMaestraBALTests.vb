@@ -133,6 +133,15 @@ Public Class CLS_gMaestraBALTests
     End Sub
 
     <Fact>
+    Public Sub FacturasDuplicadasOfCfdve_LeaveTheProductSalesReportAsItIs()
+        Dim oBal As New CLS_gMaestraBAL
+        Dim iVentas As Integer = oBal.GetOrCreateGetReporteGetVentasProducto_100(0, oBal.gMaestraDAL.FieldName)
+        Dim iDuplicadas As Integer = oBal.GetOrCreateGetReporteGetFacturasDuplicadas(1, oBal.gMaestraDAL.FieldName)
+        Assert.True(iDuplicadas > 0 AndAlso iDuplicadas <> iVentas)
+        Assert.Equal(iVentas, New CLS_ReportBAL().GetReport("REPORTE.VENTAS.PRODUCTO.100").Id)
+    End Sub
+
+    <Fact>
     Public Sub GetMaestraOutputFileName_FillsTheFormatFromTheRowAndItsTemplate_VersionIsReadAndWritten()
         Dim oBal As New CLS_gMaestraBAL
         Dim iPlantilla As Integer = CInt(oDb.Execute("INSERT INTO tGEN_PLANTILLAS (PrimerCuentaMayor) VALUES (N'4100'); SELECT CAST(SCOPE_IDENTITY() AS INT)"))
