@@ -31,4 +31,13 @@ Public Class CLS_gTrasladosDALTests
         oDal.Delete(iId)
         Assert.Null(oDal.GetEntityObjects(iId))
     End Sub
+
+    <Fact>
+    Public Sub FilteredLookupOnAnotherConnection_FindsTheRow_DeleteCountsIt()
+        Dim oDal As New CLS_gTrasladosDAL
+        Dim iId As Integer = oDal.Insert(New CLS_gTrasladosInfo With {.IdComprobante = 19, .impuesto = "IVA"})
+        Dim sOtraBase As String = New SqlClient.SqlConnectionStringBuilder(oDal.ConnectionString) With {.InitialCatalog = "OtraBase"}.ConnectionString
+        Assert.Equal(iId, New CLS_gTrasladosDAL With {.ConnectionString = sOtraBase}.GetEntityObjects("IdComprobante = 19", oDal.ConnectionString).Id)
+        Assert.Equal(1, oDal.Delete(iId))
+    End Sub
 End Class
