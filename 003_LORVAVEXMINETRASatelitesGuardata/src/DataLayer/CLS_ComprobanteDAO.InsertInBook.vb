@@ -114,7 +114,7 @@ Namespace DataLayer
                 End With
 
 
-                Dim NewComprobanteId As Integer = CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook(Book_Name, FieldValues, Nothing, ConnectionString)
+                Dim NewComprobanteId As Integer = CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook(Book_Name, FieldValues, Nothing, Transaction)
 
                 ' These properties are set only after InsertinBook returns. If it throws,
                 ' ComprobanteInfo keeps its previous Id and ComprobanteBookId.
