@@ -249,8 +249,8 @@ Namespace DataLayer
 				sb.AppendFormat(s.a(538202801), tableName, OrdenCompra)
 				Dim dt As DataTable = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(sb.ToString(), Me.ConnectionString)
 				If dt.Rows.Count > 0 Then Return 1
-			Catch
-				Return 0
+			Catch ex As Exception
+				Throw ex
 			End Try
 		End Function
 
