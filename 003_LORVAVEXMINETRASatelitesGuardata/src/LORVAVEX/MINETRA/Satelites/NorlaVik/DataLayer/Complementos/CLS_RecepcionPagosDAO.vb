@@ -281,7 +281,7 @@ Namespace Global.LORVAVEX.MINETRA.Satelites.NorlaVik.DataLayer.Complementos
 
                     Sql = String.Format("select * from {0} where ID={1}", HeaderTableName2, IdP)
                     dtPago = ExecuteDatatable(Sql, Nothing, Nothing)
-                    If dtPago IsNot Nothing And dtPago.Rows.Count > 0 Then
+                    If dtPago IsNot Nothing AndAlso dtPago.Rows.Count > 0 Then
                         Dr = dtPago.Rows(0)
                         Dim cuenta As String = Dr("CUENTA").ToString.Trim
                         Dim numDoc As String = Dr("Num_Doc").ToString.Trim
