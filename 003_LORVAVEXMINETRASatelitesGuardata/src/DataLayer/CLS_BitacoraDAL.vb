@@ -382,7 +382,7 @@ Public Class CLS_BitacoraDAL
     End Function
 
     ''' <summary>
-    ''' Returns the value from ExecuteScalar for the delete, or 0 when the book has no table name.
+    ''' Returns the number of rows deleted, or 0 when the book has no table name.
     ''' </summary>
     Public Function Delete(ByVal Id As Integer) As Integer
         Try
@@ -394,7 +394,7 @@ Public Class CLS_BitacoraDAL
                 ' Only entries with Bloqueado = 0 are removed. A locked entry stays in the table
                 ' even when its IdgBitacora matches, so callers cannot tell a locked row from a
                 ' missing id by the call succeeding.
-                Return SqlHelper.ExecuteScalar(String.Format("Delete From {0} Where IdgBitacora = {1} And Bloqueado = 0", Me.m_BookTableName, Id), ConnectionString, 0)
+                Return SqlHelper.ExecuteScalar(String.Format("Delete From {0} Where IdgBitacora = {1} And Bloqueado = 0; SELECT @@ROWCOUNT", Me.m_BookTableName, Id), ConnectionString, 0)
             End If
         Catch ex As Exception
             Throw New Exception(ex.Message)
