@@ -37,4 +37,18 @@ Public Class CLS_ComprobanteDAOTests
         Assert.Equal({"NUM_DOC", "PaidOn", "MetodoPago", "Verificado"}, {aCampos.First, aCampos(37), aCampos(38), aCampos.Last})
         Assert.Equal(aCampos.Length + 3, oDao.GetComprobanteFieldList(True).Split(","c).Length)
     End Sub
+
+    ' The caller's transaction carries the insert: a transaction that is not committed leaves no row.
+    <Fact>
+    Public Sub Insert_InACallersTransactionThatRollsBack_LeavesNoRow()
+        Dim sColumnas = GetType(CLS_ComprobanteDAO).GetFields().Where(Function(f) f.Name.StartsWith("C_FIELD_VALUE_")).Select(Function(f) "[" & CStr(f.GetValue(Nothing)) & "] NVARCHAR(MAX) NULL")
+        oDb.Execute("CREATE TABLE eFact_Cfds_203110 (Id INT IDENTITY(1,1) PRIMARY KEY, " & String.Join(", ", sColumnas) & ")")
+        oDb.Execute("INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'eFact_Cfds_203110', N'eFact_Cfds_203110', N'Id')")
+
+        Dim oDao As New CLS_ComprobanteDAO
+        Using oTran As New CLS_SqlCommandWithTransaction(oDao.ConnectionString)
+            oDao.Insert(New CLS_ComprobanteInfo With {.CFDXML = "<cfdi/>", .InvoiceDate = New Date(2031, 10, 5)}, oTran)
+        End Using
+        Assert.Equal(0, CInt(oDb.Execute("SELECT COUNT(*) FROM eFact_Cfds_203110")))
+    End Sub
 End Class
