@@ -51,4 +51,12 @@ Public Class CLS_ComprobanteDAOTests
         End Using
         Assert.Equal(0, CInt(oDb.Execute("SELECT COUNT(*) FROM eFact_Cfds_203110")))
     End Sub
+
+    <Fact>
+    Public Sub FindBy_OperationBookAndOperationTogether_FilterTheMonthsBook()
+        oDb.Execute("CREATE TABLE Comprobante_2031_09 (Id INT IDENTITY(1,1) PRIMARY KEY, OperationBookId INT, OperationId INT)")
+        oDb.Execute("INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'Comprobante_2031_09', N'Comprobante_2031_09', N'Id')")
+        oDb.Execute("INSERT INTO Comprobante_2031_09 (OperationBookId, OperationId) VALUES (5, 8)")
+        Assert.Empty(New CLS_ComprobanteDAO().FindBy(New CLS_ComprobanteInfo With {.InvoiceDate = New Date(2031, 9, 1), .OperationBookId = 5, .OperationId = 9}))
+    End Sub
 End Class
