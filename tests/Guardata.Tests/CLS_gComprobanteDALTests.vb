@@ -50,4 +50,16 @@ Public Class CLS_gComprobanteDALTests
         Assert.Equal(464.0, oRead.Total)
         Assert.Equal({"Servicio corregido", "Flete"}, oRead.Detalle.Select(Function(d) d.Descripcion).ToArray)
     End Sub
+
+    <Fact>
+    Public Sub LoadedAndSavedAgain_TheLinesKeepTheirIvaAndIeps()
+        Dim oDal As New CLS_gComprobanteDAL
+        Dim oInfo As CLS_gComprobanteInfo = Comprobante(3)
+        oInfo.Detalle(0).Tras_Iva = 32
+        oInfo.Detalle(0).Tras_IEPS = 8
+        Dim oRead As CLS_gComprobanteInfo = oDal.GetEntityObjects(oDal.Insert(oInfo))
+        oDal.Update(oRead)
+        Dim oLinea As CLS_gComprobanteDetalleInfo = Assert.Single(oDal.GetEntityObjects(oRead.Id).Detalle)
+        Assert.Equal({32D, 8D}, {oLinea.Tras_Iva, oLinea.Tras_IEPS})
+    End Sub
 End Class
