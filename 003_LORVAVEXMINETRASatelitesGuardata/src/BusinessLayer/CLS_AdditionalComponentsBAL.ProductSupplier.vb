@@ -374,8 +374,10 @@ Partial Public Class CLS_AdditionalComponentsBAL
             If productsupptosave IsNot Nothing Then
                 If productsupptosave.HeaderTable IsNot Nothing AndAlso productsupptosave.HeaderTable.Rows.Count > 0 Then
                     productsupptosave.Update()
+                    Return productsupptosave.HeaderTable.Rows.Count
                 End If
             End If
+            Return 0
         End Function
 
         ''' <summary>
@@ -387,8 +389,10 @@ Partial Public Class CLS_AdditionalComponentsBAL
             If productsupptosave IsNot Nothing Then
                 If productsupptosave.HeaderTable IsNot Nothing AndAlso productsupptosave.HeaderTable.Rows.Count > 0 Then
                     productsupptosave.Update(Transaction)
+                    Return productsupptosave.HeaderTable.Rows.Count
                 End If
             End If
+            Return 0
         End Function
 
     End Class

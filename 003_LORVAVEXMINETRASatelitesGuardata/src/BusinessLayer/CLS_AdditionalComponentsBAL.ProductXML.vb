@@ -229,8 +229,10 @@ Namespace BusinessLayer
                     ' all in the catalogue causes no database call.
                     If Not DataTable.HeaderTable Is Nothing AndAlso DataTable.HeaderTable.Rows.Count > 0 Then
                         Call DataTable.Update()
+                        Return DataTable.HeaderTable.Rows.Count
                     End If
                 End If
+                Return 0
             End Function
 
             Public Overloads Function SaveProduct(ByVal XmlPath As String, ByVal Transaction As CLS_SqlCommandWithTransaction) As Integer
@@ -240,8 +242,10 @@ Namespace BusinessLayer
                         ' Writes through the caller's transaction. Commit and rollback stay with
                         ' the caller.
                         Call DataTable.Update(Transaction)
+                        Return DataTable.HeaderTable.Rows.Count
                     End If
                 End If
+                Return 0
             End Function
 
             ''' <summary>

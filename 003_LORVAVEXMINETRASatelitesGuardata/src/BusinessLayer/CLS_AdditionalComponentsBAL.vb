@@ -109,7 +109,9 @@ Namespace BusinessLayer
                 ' unreadable receptor saves nothing.
                 If bookDataSet IsNot Nothing AndAlso bookDataSet.HeaderTable IsNot Nothing AndAlso bookDataSet.HeaderTable.Rows.Count > 0 Then
                     bookDataSet.Update()
+                    Return bookDataSet.HeaderTable.Rows.Count
                 End If
+                Return 0
             End Function
 
             Public Function SaveClient(ByVal XmlPath As String, Transaction As CLS_SqlCommandWithTransaction) As Integer
@@ -118,7 +120,9 @@ Namespace BusinessLayer
                     ' The update runs inside the caller's transaction, the same one used for the
                     ' RFC lookup.
                     bookDataSet.Update(Transaction)
+                    Return bookDataSet.HeaderTable.Rows.Count
                 End If
+                Return 0
             End Function
             ''' <summary>
             ''' Obtiene los datos del cliente, apartir de un XML de CFDI para agregarlos a un libro deseado
