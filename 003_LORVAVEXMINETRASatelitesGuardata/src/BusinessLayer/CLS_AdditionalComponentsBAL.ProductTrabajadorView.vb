@@ -16,14 +16,16 @@ Namespace BusinessLayer
                     If BookDataSet.HeaderTable IsNot Nothing AndAlso BookDataSet.HeaderTable.Rows.Count > 0 Then
                         'Existe informacion previamente registrada 
                         If XmlBookDataset IsNot Nothing AndAlso XmlBookDataset.HeaderTable IsNot Nothing AndAlso XmlBookDataset.HeaderTable.Rows.Count > 0 Then
-                            Dim NewRow As DataRow = BookDataSet.HeaderTable.NewRow
-                            For Each col As DataColumn In XmlBookDataset.HeaderTable.Columns
-                                NewRow(col.ColumnName) = XmlBookDataset.HeaderTable.Rows(0)(col.ColumnName)
+                            For Each XmlRow As DataRow In XmlBookDataset.HeaderTable.Rows
+                                Dim NewRow As DataRow = BookDataSet.HeaderTable.NewRow
+                                For Each col As DataColumn In XmlBookDataset.HeaderTable.Columns
+                                    NewRow(col.ColumnName) = XmlRow(col.ColumnName)
+                                Next
+                                Dim filtered_row As DataRow() = BookDataSet.HeaderTable.Select(s.a(538302789) + NewRow(s.a(538297783)) + s.a(538299600))
+                                If filtered_row Is Nothing OrElse filtered_row.Count < 1 Then
+                                    BookDataSet.HeaderTable.Rows.Add(NewRow)
+                                End If
                             Next
-                            Dim filtered_row As DataRow() = BookDataSet.HeaderTable.Select(s.a(538302789) + NewRow(s.a(538297783)) + s.a(538299600))
-                            If filtered_row Is Nothing OrElse filtered_row.Count < 1 Then
-                                BookDataSet.HeaderTable.Rows.Add(NewRow)
-                            End If
                         End If
                     Else
                         'No existe informacion previamente registrada

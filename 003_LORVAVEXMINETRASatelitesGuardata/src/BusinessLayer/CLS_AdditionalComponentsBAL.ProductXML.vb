@@ -249,9 +249,9 @@ Namespace BusinessLayer
             End Function
 
             ''' <summary>
-            ''' Merges into a dataset the caller is already editing. If that dataset has rows, at
-            ''' most one new product (the first row found) is added. Otherwise the caller's
-            ''' reference is replaced with the freshly built dataset.
+            ''' Merges into a dataset the caller is already editing. If that dataset has rows, each
+            ''' new product found is added. Otherwise the caller's reference is replaced with the
+            ''' freshly built dataset.
             ''' </summary>
             Public Overloads Function SaveProduct(ByVal XmlPath As String, ByRef BookDataSet As CLS_BookDataset) As Boolean
 
@@ -263,19 +263,21 @@ Namespace BusinessLayer
                             ' The row is created from the caller's table so it can be added there.
                             ' Values are copied by column name, so the caller's table must have
                             ' every column of the generated table.
-                            Dim AdditionalProduct = BookDataSet.HeaderTable.NewRow
+                            For Each ProductRow As DataRow In dsProduct.HeaderTable.Rows
+                                Dim AdditionalProduct = BookDataSet.HeaderTable.NewRow
 
-                            For Each Column As Data.DataColumn In dsProduct.HeaderTable.Columns
-                                AdditionalProduct(Column.ColumnName) = dsProduct.HeaderTable.Rows(0)(Column.ColumnName)
+                                For Each Column As Data.DataColumn In dsProduct.HeaderTable.Columns
+                                    AdditionalProduct(Column.ColumnName) = ProductRow(Column.ColumnName)
+                                Next
+                                Dim DataRows = BookDataSet.HeaderTable.Select(CONCEPT_COL + AdditionalProduct(IDENTIFICACION_COL) + END_COL)
+
+                                ' Each new product is added only when its code is not already in
+                                ' the caller's table, so calling this twice for one file adds nothing
+                                ' the second time.
+                                If DataRows Is Nothing OrElse DataRows.Count < 1 Then
+                                    Call BookDataSet.HeaderTable.Rows.Add(AdditionalProduct)
+                                End If
                             Next
-                            Dim DataRows = BookDataSet.HeaderTable.Select(CONCEPT_COL + AdditionalProduct(IDENTIFICACION_COL) + END_COL)
-
-                            ' The first new product is added only when its code is not already in
-                            ' the caller's table, so calling this twice for one file adds nothing
-                            ' the second time.
-                            If DataRows Is Nothing OrElse DataRows.Count < 1 Then
-                                Call BookDataSet.HeaderTable.Rows.Add(AdditionalProduct)
-                            End If
                         End If
                         ' Returns True whether or not a row was added.
                         Return True
