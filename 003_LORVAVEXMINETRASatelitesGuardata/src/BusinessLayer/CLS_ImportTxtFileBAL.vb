@@ -316,7 +316,7 @@ Public Class CLS_ImportTxtFileBAL
                     ' Val reads the leading number using "." as the decimal separator and returns
                     ' 0 for empty text. For example, "$1250.50" becomes "1250.50" and then 1250.5,
                     ' so an empty field yields 0 rather than an error.
-                    If IsNumeric(Val(StringValue)) Then
+                    If String.IsNullOrWhiteSpace(StringValue) OrElse IsNumeric(StringValue) Then
                         ResultDecimal = Val(StringValue.Trim())
                     Else
                         Throw New Exception(String.Format("El valor 'Cantidad' en la posición {0} no es un valor numérico.", Position))
