@@ -48,4 +48,9 @@ Public Class StartTests
         Assert.Equal("DownloadKeys", StartAndWaitForWindow("ana clave FIEL", "DownloadKeys", "Aviso"))
         Assert.Equal("Aviso", StartAndWaitForWindow("ana otra FIEL", "DownloadKeys", "Aviso"))
     End Sub
+
+    <Fact>
+    Public Sub Start_UserWithoutPasswordIsRefused()
+        Assert.Equal("Aviso", StartAndWaitForWindow("ana", "DownloadKeys", "Aviso"))
+    End Sub
 End Class
