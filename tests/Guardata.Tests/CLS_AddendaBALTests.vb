@@ -28,6 +28,13 @@ Public Class CLS_AddendaBALTests
     End Sub
 
     <Fact>
+    Public Sub RemoveAddendaNode_KeepsTheSchemaLocation()
+        Dim oInfo As New CLS_ComprobanteInfo With {.CFDXML = Cfdi.Replace("Total=", "xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xsi:schemaLocation=""http://www.sat.gob.mx/cfd/3 cfdv33.xsd"" Total=")}
+        Assert.True(New CLS_AddendaBAL().RemoveAddendaNode(oInfo))
+        Assert.Contains("xsi:schemaLocation=""http://www.sat.gob.mx/cfd/3 cfdv33.xsd""", oInfo.CFDXML)
+    End Sub
+
+    <Fact>
     Public Sub RemoveAddendaNode_NoAddendaGivesFalse_EmptyAddendaCountsAsNone_BlankXmlFails()
         Dim oBal As New CLS_AddendaBAL()
         Dim sEmpty As String = Cfdi.Replace("<Pedido Numero=""77"" />", "")
