@@ -33,6 +33,13 @@ Public Class MOD_FuncionesTests
         Assert.Equal(1, Convert.ToInt32(SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM LibroMF_Det", sCon)))
     End Sub
 
+    <Fact>
+    Public Sub CheckFieldinTemplate_LongOverloadAddsAYesNoField()
+        Dim iTemplate As Integer = New CLS_Template With {.Description = "LibroSN", .PnlHeight = 80}.Save()
+        Assert.True(MOD_Funciones.CheckFieldinTemplate(1, FieldType.SINO, "Activo", "Activo", iTemplate, "", 1, 50, True, 0, "") > 0)
+        Assert.Equal("Logico", SqlHelper.ExecuteScalar("SELECT FieldType FROM eBook_TemplateFields WHERE TemplateId = @T AND FieldName = 'Activo'", CONFIG.SystemConnectionString, New SqlParameter("@T", iTemplate)))
+    End Sub
+
     ' CreateBook checks the name through CLS_Book.ChkifBookExists, which CLS_TipoComprobanteBAL calls with SQL over TAB_EST.
     <Fact>
     Public Sub CreateBook_RegistersTheBookWhereTheNameAndSqlChecksLook_ASecondIsRefused()
