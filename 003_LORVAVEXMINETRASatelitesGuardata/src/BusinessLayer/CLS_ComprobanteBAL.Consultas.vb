@@ -16,7 +16,7 @@ Namespace BusinessLayer
         ''' </summary>
         Public Function GetCFDIsCanceladosPdtesSATTable() As DataTable
             Try
-                m_ComprobanteDAO = New CLS_ComprobanteDAO
+                m_ComprobanteDAO = New CLS_ComprobanteDAO With {.ConnectionString = Me.ConnectionString}
                 Return m_ComprobanteDAO.GetCFDIsCanceladosPdtesSATTable
             Catch ex As Exception
                 Throw ex
@@ -30,7 +30,7 @@ Namespace BusinessLayer
         ''' <remarks></remarks>
         Public Function GetComprobantesTables() As DataTable
             Try
-                m_ComprobanteDAO = New CLS_ComprobanteDAO
+                m_ComprobanteDAO = New CLS_ComprobanteDAO With {.ConnectionString = Me.ConnectionString}
                 Return m_ComprobanteDAO.GetComprobantesTables
             Catch ex As Exception
                 Throw (ex)
@@ -61,7 +61,7 @@ Namespace BusinessLayer
         ''' <remarks></remarks>
         Public Function GetComprobantesbyInitialDate(ByVal initialDate As DateTime) As DataTable
             Try
-                m_ComprobanteDAO = New CLS_ComprobanteDAO
+                m_ComprobanteDAO = New CLS_ComprobanteDAO With {.ConnectionString = Me.ConnectionString}
                 Return m_ComprobanteDAO.GetComprobantesbyFecha(initialDate)
             Catch ex As Exception
                 Throw (ex)

@@ -211,8 +211,8 @@ Partial Public Class CLS_ComprobanteBAL
     End Function
 
     Public Function GetComprobantesEmitidos_ByFolioNumber(FolioNumber As Integer) As DataTable
-        ' Creates a fresh DAO, which also sets the field for later methods that rely on it.
-        m_ComprobanteDAO = New DataLayer.CLS_ComprobanteDAO()
+        ' Creates a fresh DAO on the instance's connection, which also sets the field for later methods that rely on it.
+        m_ComprobanteDAO = New DataLayer.CLS_ComprobanteDAO() With {.ConnectionString = Me.ConnectionString}
         Return m_ComprobanteDAO.GetComprobantesEmitidosTable_ByFolioNumber(FolioNumber)
     End Function
 
@@ -272,7 +272,7 @@ Partial Public Class CLS_ComprobanteBAL
 
     Public Function ReconstruirPrefactura(BookID As Integer, ValorUnitario As Decimal, NoIdentificacion As String, NUMDOC As Integer)
         Try
-            m_ComprobanteDAO = New DataLayer.CLS_ComprobanteDAO
+            m_ComprobanteDAO = New DataLayer.CLS_ComprobanteDAO With {.ConnectionString = Me.ConnectionString}
             Return m_ComprobanteDAO.ReconstruirPrefactura(BookID, ValorUnitario, NoIdentificacion, NUMDOC)
         Catch
             Throw
@@ -281,7 +281,7 @@ Partial Public Class CLS_ComprobanteBAL
 
     Public Function GetCresfact06(NumControl As String, BookId As Integer, SeriesFolios As String) As String
         Try
-            m_ComprobanteDAO = New DataLayer.CLS_ComprobanteDAO
+            m_ComprobanteDAO = New DataLayer.CLS_ComprobanteDAO With {.ConnectionString = Me.ConnectionString}
             Return m_ComprobanteDAO.GetCresfact06(NumControl, BookId, SeriesFolios)
         Catch ex As Exception
 

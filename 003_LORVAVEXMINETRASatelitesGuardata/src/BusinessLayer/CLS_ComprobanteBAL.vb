@@ -225,8 +225,8 @@ Namespace BusinessLayer
         End Function
 
         Public Function FindBy(ByVal ComprobanteInfo As CLS_ComprobanteInfo) As List(Of CLS_ComprobanteInfo)
-            ' A new DAO is used here as well, independent of the field and its connection string.
-            Return New CLS_ComprobanteDAO().FindBy(ComprobanteInfo)
+            ' A new DAO is used here as well, independent of the field but on its connection string.
+            Return New CLS_ComprobanteDAO() With {.ConnectionString = Me.ConnectionString}.FindBy(ComprobanteInfo)
         End Function
 
         Public Function SetStatusEnvio(ByVal ComprobanteInfo As CLS_ComprobanteInfo) As Integer
@@ -307,8 +307,8 @@ Namespace BusinessLayer
 
                 ''Actualiza Operación MIXTA
                 Dim operacioninfo As New CLS_OperacionInfo
-                Dim m_operacionDAO As New CLS_OperacionDAO()
-                Dim m_operacionDAO2 As New CLS_OperacionDAO
+                Dim m_operacionDAO As New CLS_OperacionDAO() With {.ConnectionString = Me.ConnectionString}
+                Dim m_operacionDAO2 As New CLS_OperacionDAO With {.ConnectionString = Me.ConnectionString}
                 Dim m_merieInfo As New CLS_SerieInfo
                 Dim m_SerieBal As New CLS_SerieBAL
                 ' The series is resolved from FolioSeries. The operation linked to this invoice is
