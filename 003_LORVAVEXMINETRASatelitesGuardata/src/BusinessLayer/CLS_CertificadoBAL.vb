@@ -198,7 +198,7 @@ Public Class CLS_CertificadoBAL
         Dim i As Integer = 0
 
         ' Get certificates from SAT table
-        Dim dao As CLS_CertificadoDAO = New CLS_CertificadoDAO
+        Dim dao As CLS_CertificadoDAO = New CLS_CertificadoDAO With {.ConnectionString = Me.ConnectionString}
         Dim dt As DataTable = dao.GetCertificatesSATbyRFC(emisorRFC)
 
         Dim dRows As DataRow()
@@ -245,7 +245,7 @@ Public Class CLS_CertificadoBAL
         Dim dt As DataTable
 
         re = New Regex("^P(\d\d\d\d)C(\d\d)M(\d\d)D(\d\d)") ' Verificacion de RFCs ficticios
-        dao = New CLS_CertificadoDAO()
+        dao = New CLS_CertificadoDAO() With {.ConnectionString = Me.ConnectionString}
 
         If (re.IsMatch(emisorRFC)) Then
             ' Get certificates from SAT table
@@ -308,7 +308,7 @@ Public Class CLS_CertificadoBAL
 
     'AlterTableCertificateTable
     Public Sub AlterTableCertificateTable()
-        Dim objDao As New CLS_CertificadoDAO
+        Dim objDao As New CLS_CertificadoDAO With {.ConnectionString = Me.ConnectionString}
         objDao.AlterTableCertificateTable()
     End Sub
     Public Function GetCertificateBookStructure(ByVal _AssemblyName As String) As CLS_BookStructure
