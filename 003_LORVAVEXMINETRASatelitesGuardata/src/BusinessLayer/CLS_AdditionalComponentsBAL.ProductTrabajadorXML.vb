@@ -279,9 +279,8 @@ Namespace BusinessLayer
                 Dim _BookDs As CoreFoundation.eBook.BusinessLayer.CLS_BookDataset = GetProductTrabajadorFromXML(XmlPath)
                 If _BookDs IsNot Nothing Then
                     If _BookDs.HeaderTable IsNot Nothing AndAlso _BookDs.HeaderTable.Rows.Count > 0 Then
-                        Dim _savedCount As Integer = _BookDs.HeaderTable.Rows.Count
                         _BookDs.Update()
-                        Return _savedCount
+                        Return _BookDs.HeaderTable.Rows.Count
                     End If
                 End If
                 Return 0
