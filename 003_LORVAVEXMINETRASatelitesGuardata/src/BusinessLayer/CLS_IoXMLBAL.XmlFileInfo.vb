@@ -57,7 +57,7 @@ Partial Public Class CLS_IoXMLBAL
                 tempDataSet = New DataSet
                 AddHandler tempDataSet.Tables.CollectionChanging, AddressOf Tables_CollectionChanging
                 tempDataSet.ReadXml(sr2)
-            Catch exRetry As Exception
+            Catch
             End Try
         End Try
 
