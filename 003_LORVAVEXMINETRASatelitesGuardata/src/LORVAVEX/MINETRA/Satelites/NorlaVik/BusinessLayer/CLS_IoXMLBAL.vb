@@ -28,11 +28,11 @@ Namespace BusinessLayer
         ''' <returns>CadenaXML</returns>
         ''' <remarks></remarks>
         Public Function ReadTextFile(ByVal FileName As String, Optional ByVal Encoding As System.Text.Encoding = Nothing) As String
-            ' The file is decoded with the given encoding, or as UTF-8 (code page 65001) when none
+            ' The file is decoded with the given encoding, or as UTF-8 when none
             ' is passed, and any failure is rethrown with the method name prefixed to its message.
             Try
                 Dim XMLContent As String
-                Using sr As StreamReader = New StreamReader(FileName, If(Encoding, System.Text.Encoding.GetEncoding(65001)))
+                Using sr As StreamReader = New StreamReader(FileName, If(Encoding, System.Text.Encoding.UTF8))
                     XMLContent = sr.ReadToEnd
                 End Using
 
