@@ -211,7 +211,8 @@ Partial Public Class CLS_ComprobanteBAL
     End Function
 
     Public Function GetComprobantesEmitidos_ByFolioNumber(FolioNumber As Integer) As DataTable
-        ' Creates a fresh DAO on the instance's connection, which also sets the field for later methods that rely on it.
+        ' Creates a fresh DAO on the instance's connection, which also sets the field for later
+        ' methods that rely on it.
         m_ComprobanteDAO = New DataLayer.CLS_ComprobanteDAO() With {.ConnectionString = Me.ConnectionString}
         Return m_ComprobanteDAO.GetComprobantesEmitidosTable_ByFolioNumber(FolioNumber)
     End Function
