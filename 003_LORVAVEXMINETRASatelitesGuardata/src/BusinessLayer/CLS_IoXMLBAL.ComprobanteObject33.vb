@@ -369,7 +369,8 @@ Namespace BusinessLayer
                 ' formatting from the input text.
                 xmlDoc.Save(FullFileName)
 
-                Dim gComprobanteInfo As CLS_gComprobanteInfo = CreategComprobanteObject(CType(FullFileName, Integer), CStr(Id))
+                ' CFDI 3.2 and CFD 2.2 carry a lower-case "version"; 3.3 and later give an empty one here.
+                Dim gComprobanteInfo As CLS_gComprobanteInfo = CreategComprobanteObject(FullFileName, Id, xmlDoc.DocumentElement.GetAttribute("version"))
 
                 Return gComprobanteInfo
             Finally
