@@ -24,14 +24,14 @@ Namespace BusinessLayer
                     Dim UUID() As String = ListUUID.Split(";"c)
                     Dim oGMBAL As New CLS_gMaestraBAL
                     Dim XMLBitacora As New CLS_BitacoraBAL
-                    Dim Oitacora As New EntityObjects.CLS_BitacoraInfo
+                    Dim oBitacora As New EntityObjects.CLS_BitacoraInfo
                     Dim ogComprobanteBAL As New CLS_gComprobanteBAL
                     Dim ogComprobanteInfo As New EntityObjects.CLS_gComprobanteInfo
 
                     For i As Integer = 0 To UUID.Length - 1
                         Dim UUIDtmp As String = UUID(i)
                         Dim oComprobanteInterface As New EntityObjects.CLS_ComprobanteInfo
-                        Oitacora = New EntityObjects.CLS_BitacoraInfo
+                        oBitacora = New EntityObjects.CLS_BitacoraInfo
                         ' Each UUID gets its own transaction, so a failure rolls back only that
                         ' UUID and the loop goes on to the next one.
                         Dim SQL As New CLS_SqlCommandWithTransaction(ConnectionString)
@@ -55,8 +55,8 @@ Namespace BusinessLayer
                                     oGMaestraInfo.ID = identificador
                                     oGMaestraInfo.ID = oGMBAL.Save(oGMaestraInfo, Nothing, SQL)
 
-                                    Oitacora = FillBitacoraObject(oGMaestraInfo)
-                                    Oitacora.Message = "La actualización del XML ha sido satisfactoria."
+                                    oBitacora = FillBitacoraObject(oGMaestraInfo)
+                                    oBitacora.Message = "La actualización del XML ha sido satisfactoria."
 
                                     SQL.CommitTransaction()
 
@@ -66,11 +66,11 @@ Namespace BusinessLayer
 
                                     oGMaestraInfo = FillgMaestraObject(oComprobanteInterface, Origen, ConnectionString)
                                     oGMaestraInfo.ID = oGMBAL.Save(oGMaestraInfo, Nothing, SQL)
-                                    Oitacora = FillBitacoraObject(oGMaestraInfo)
+                                    oBitacora = FillBitacoraObject(oGMaestraInfo)
 
                                     ogComprobanteInfo = CLS_IoXMLBAL.CreategComprobanteObject(oGMaestraInfo.ID, oGMaestraInfo.XML)
                                     ogComprobanteBAL.Save(ogComprobanteInfo, SQL)
-                                    Oitacora = FillBitacoraObject(oGMaestraInfo)
+                                    oBitacora = FillBitacoraObject(oGMaestraInfo)
 
                                     ' Work after this commit runs outside the transaction. An
                                     ' error in the XML file or the extra ledgers is still logged
@@ -108,22 +108,22 @@ Namespace BusinessLayer
                             HashMensajes(UUIDtmp) = ex.Message
                             ' Defaults are filled only when no earlier step set the event. The
                             ' exception message always replaces the message.
-                            If Oitacora Is Nothing OrElse String.IsNullOrEmpty(Oitacora.Evento) Then
-                                Oitacora.Evento = "No durante la cancelación del UUID en bodega, no fue posible realizar la cancelación del UUID en eBook."
-                                Oitacora.FechaDeEvento = Now.Date
-                                Oitacora.FechaImportacion = Now.Date
+                            If oBitacora Is Nothing OrElse String.IsNullOrEmpty(oBitacora.Evento) Then
+                                oBitacora.Evento = "No durante la cancelación del UUID en bodega, no fue posible realizar la cancelación del UUID en eBook."
+                                oBitacora.FechaDeEvento = Now.Date
+                                oBitacora.FechaImportacion = Now.Date
                                 If oComprobanteInterface IsNot Nothing Then
-                                    Oitacora.FileName = oComprobanteInterface.FolioSeries
+                                    oBitacora.FileName = oComprobanteInterface.FolioSeries
                                 End If
-                                Oitacora.IdgMaestra = 0
-                                Oitacora.Origen = Origen
-                                Oitacora.Usuario = gUsuario.Login
-                                Oitacora.XML = "No se localizó el registro para el Folio-Serie"
+                                oBitacora.IdgMaestra = 0
+                                oBitacora.Origen = Origen
+                                oBitacora.Usuario = gUsuario.Login
+                                oBitacora.XML = "No se localizó el registro para el Folio-Serie"
                             End If
-                            Oitacora.Message = ex.Message
+                            oBitacora.Message = ex.Message
                         Finally
                             ' A log entry is saved for every UUID, whether it succeeded or failed.
-                            XMLBitacora.Save(Oitacora)
+                            XMLBitacora.Save(oBitacora)
                             If SQL IsNot Nothing Then
                                 SQL.Dispose()
                             End If
