@@ -166,22 +166,22 @@ Namespace BusinessLayer
                     Dim NodeTemplate As XmlNode = NodeConceptos.Clone()
                     Dim NodeSave As XmlNode = NodeConceptos.ParentNode
                     Dim TablaWork As DataTable
-                    Dim TButcket As DataTable
-                    TButcket = Data.Tables(TableName)
+                    Dim TBucket As DataTable
+                    TBucket = Data.Tables(TableName)
                     If TableName.ToLower.Trim = "Concepto".ToLower Then
                         ' Only lines with Cantidad above 0 and Insertar = 'Si' are emitted, so
                         ' both columns must exist. When no row matches, an empty table with the
                         ' same columns is used and no lines are emitted.
-                        Dim SelectedRows() As DataRow = TButcket.Copy.Select(String.Format("{0} > 0 AND Insertar = '{1}'", "Cantidad", "Si"))
+                        Dim SelectedRows() As DataRow = TBucket.Copy.Select(String.Format("{0} > 0 AND Insertar = '{1}'", "Cantidad", "Si"))
                         If SelectedRows.Length > 0 Then
                             TablaWork = SelectedRows.CopyToDataTable
                         Else
-                            TablaWork = TButcket.Clone
+                            TablaWork = TBucket.Clone
                         End If
                     Else
                         ' A copy is iterated because the loop below empties the live table on each
                         ' row.
-                        TablaWork = TButcket.Copy
+                        TablaWork = TBucket.Copy
                     End If
                     For Each Row As DataRow In TablaWork.Rows
                         ' PaserStringData always reads Rows(0), so the live table is cut down to
