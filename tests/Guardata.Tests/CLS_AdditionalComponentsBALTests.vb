@@ -29,6 +29,15 @@ Public Class CLS_AdditionalComponentsBALTests
         File.Delete(sXml)
     End Sub
 
+    <Fact>
+    Public Sub eClientSaveClient_ReturnsTheRowsSaved()
+        Dim sXml As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString & ".xml")
+        File.WriteAllText(sXml, "<cfdi:Comprobante xmlns:cfdi=""http://www.sat.gob.mx/cfd/3"" version=""3.2""><cfdi:Receptor rfc=""SAV060606FFF"" nombre=""Guardada SA""><cfdi:Domicilio pais=""México""/></cfdi:Receptor></cfdi:Comprobante>")
+        Assert.Equal({1, 0}, {New CLS_AdditionalComponentsBAL.eClient().SaveClient(sXml), New CLS_AdditionalComponentsBAL.eClient().SaveClient(sXml)})
+        oDb.Execute("DELETE FROM Receptor")
+        File.Delete(sXml)
+    End Sub
+
     ' Clients gathered into a book in memory (FillAdditionalBooks with datasets): each receptor once, by its RFC.
     <Fact>
     Public Sub eClientSaveClient_AddsTheReceptorToTheBookInMemoryOnce()
