@@ -12,12 +12,17 @@ Public Class CLS_ComprobanteDAOTests
         oDb = Db
     End Sub
 
+    ' A monthly invoice book with every column the DAO writes, registered in the catalog.
+    Private Sub CrearLibroDelMes(ByVal Nombre As String)
+        Dim sColumnas = GetType(CLS_ComprobanteDAO).GetFields().Where(Function(f) f.Name.StartsWith("C_FIELD_VALUE_")).Select(Function(f) "[" & CStr(f.GetValue(Nothing)) & "] NVARCHAR(MAX) NULL")
+        oDb.Execute("CREATE TABLE " & Nombre & " (Id INT IDENTITY(1,1) PRIMARY KEY, " & String.Join(", ", sColumnas) & ")")
+        oDb.Execute("INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (@N, @N, N'Id')", New SqlClient.SqlParameter("@N", Nombre))
+    End Sub
+
     ' CLS_ComprobanteBAL.Save inserts an invoice and then updates it: both in the monthly book of its date.
     <Fact>
     Public Sub InsertThenUpdate_WriteTheSameInvoiceInTheBookOfItsMonth()
-        Dim sColumnas = GetType(CLS_ComprobanteDAO).GetFields().Where(Function(f) f.Name.StartsWith("C_FIELD_VALUE_")).Select(Function(f) "[" & CStr(f.GetValue(Nothing)) & "] NVARCHAR(MAX) NULL")
-        oDb.Execute("CREATE TABLE eFact_Cfds_203108 (Id INT IDENTITY(1,1) PRIMARY KEY, " & String.Join(", ", sColumnas) & ")")
-        oDb.Execute("INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'eFact_Cfds_203108', N'eFact_Cfds_203108', N'Id')")
+        CrearLibroDelMes("eFact_Cfds_203108")
 
         Dim oDao As New CLS_ComprobanteDAO
         Dim oInfo As New CLS_ComprobanteInfo With {.CFDXML = "basura<?xml version=""1.0""?><cfdi/>", .InvoiceDate = New Date(2031, 8, 5), .ReceptorRfc = "CLI010101AAA", .Total = 116}
@@ -41,9 +46,7 @@ Public Class CLS_ComprobanteDAOTests
     ' The caller's transaction carries the insert: a transaction that is not committed leaves no row.
     <Fact>
     Public Sub Insert_InACallersTransactionThatRollsBack_LeavesNoRow()
-        Dim sColumnas = GetType(CLS_ComprobanteDAO).GetFields().Where(Function(f) f.Name.StartsWith("C_FIELD_VALUE_")).Select(Function(f) "[" & CStr(f.GetValue(Nothing)) & "] NVARCHAR(MAX) NULL")
-        oDb.Execute("CREATE TABLE eFact_Cfds_203110 (Id INT IDENTITY(1,1) PRIMARY KEY, " & String.Join(", ", sColumnas) & ")")
-        oDb.Execute("INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'eFact_Cfds_203110', N'eFact_Cfds_203110', N'Id')")
+        CrearLibroDelMes("eFact_Cfds_203110")
 
         Dim oDao As New CLS_ComprobanteDAO
         Using oTran As New CLS_SqlCommandWithTransaction(oDao.ConnectionString)
