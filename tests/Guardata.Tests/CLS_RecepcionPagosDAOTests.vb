@@ -84,4 +84,20 @@ Public Class CLS_RecepcionPagosDAOTests
         Assert.Equal(1, New CLS_RecepcionPagosDAO().DeletePagosPagoPrepago(7, 195))
         Assert.Equal({0, 1}, {CInt(oDb.Execute(String.Format("SELECT COUNT(*) FROM CDETA WHERE IDENC = {0}", iPago))), CInt(oDb.Execute("SELECT COUNT(*) FROM CDETA WHERE IDENC = 195"))})
     End Sub
+
+    ' A payment tied to an invoice keeps the invoice's book (BookId) and its ID (Comprobante).
+    <Fact>
+    Public Sub GetComprobantesByUUID_ReadsThePaidInvoiceFromItsBook()
+        oDb.Execute("ALTER TABLE CDETA ADD UUID NVARCHAR(60) NULL")
+        oDb.Execute("CREATE TABLE FacturasPagadas (ID INT IDENTITY(1,1) PRIMARY KEY, UUID NVARCHAR(60), Emisor NVARCHAR(20), Receptor NVARCHAR(20), FechaFacturacion NVARCHAR(20))")
+        oDb.Execute("INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'FacturasPagadas', N'FacturasPagadas', N'ID')")
+        oDb.Execute("INSERT INTO FacturasPagadas (UUID, Emisor, Receptor, FechaFacturacion) VALUES (N'55555555-EEEE-4000-8000-000000000001', N'EMI010101AAA', N'REC020202BBB', N'2023-05-01')")
+        Dim oDao As New CLS_RecepcionPagosDAO
+        Dim iPago As Integer = oDao.Insert2(Pago(301))
+        oDao.UpdatePagoGen(iPago, 1, CInt(oDb.Execute("SELECT Id FROM eBooks WHERE Name = N'FacturasPagadas'")), 301)
+        oDb.Execute(String.Format("INSERT INTO CDETA (IDENC, UUID, ImpPagado) VALUES ({0}, N'66666666-FFFF-4000-8000-000000000001', N'1160.00')", iPago))
+
+        Dim oFila As DataRow = Assert.Single(oDao.GetComprobantesByUUID("66666666-FFFF-4000-8000-000000000001").Rows.Cast(Of DataRow))
+        Assert.Equal({"55555555-EEEE-4000-8000-000000000001", "EMI010101AAA", "1160.00"}, {oFila("UUIDRelacionado"), oFila("Emisor"), oFila("ImporteAPagar")})
+    End Sub
 End Class

@@ -596,7 +596,7 @@ Namespace Global.LORVAVEX.MINETRA.Satelites.NorlaVik.DataLayer.Complementos
 
                             If d("BookId").ToString.Trim <> String.Empty Then
 
-                                sql = String.Format("SELECT * FROM {0} WHERE ID = '{1}'", d("BookId"), d("Comprobante"))
+                                sql = String.Format("SELECT * FROM {0} WHERE ID = '{1}'", T.GetHeaderTableName(CInt(d("BookId"))), d("Comprobante"))
                                 dt2 = ExecuteDatatable(sql, Nothing, Nothing)
 
                                 If dt2 IsNot Nothing AndAlso dt2.Rows.Count > 0 Then
