@@ -108,27 +108,27 @@ Namespace DataLayer
                 Dim IdNominaFenreVik = ClientesFenreVik.GetBook("GuardataMaestraFenreVik").Id
 
                 Dim Script As String =
-                     vbCrLf & "     INSERT INTO " & String.Format("{0} VALUES ({1}) -- ", tableHeaderNameMaeLC, gMaestraInfo.uuid) & vbCrLf &
+                     vbCrLf & "     INSERT INTO " & String.Format("{0} VALUES (@uuid) -- ", tableHeaderNameMaeLC) & vbCrLf &
                                                 String.Format("FECHA DE TIMBRADO:") & vbCrLf &
                                                 vbCrLf &
-                                                String.Format("    Serie: {0} - Folio: {1}", gMaestraInfo.Serie, gMaestraInfo.Folio) & vbCrLf &
-                                                String.Format("    Origen: {0} - TipoComprobante:{1}", gMaestraInfo.Origen, gMaestraInfo.TipoComprobante) & vbCrLf &
-                                                String.Format("    FechaFacturacion: {0} - tRFCEmisor: {1} - tRazonSocialEmisor:{2}", gMaestraInfo.FechaTimbrado.ToString("yyyy-MM-dd HH:mm:ss"), gMaestraInfo.RFCEmisor, gMaestraInfo.RazonSocialEmisor) & vbCrLf &
-                                                String.Format("    tRFCReceptor: {0} - tRazonSocialReceptor: {1} - Total: {2} - Fha: {3}", gMaestraInfo.RFCReceptor, gMaestraInfo.RazonSocialReceptor, gMaestraInfo.Total, gMaestraInfo.FechaFacturacion.ToString("yyyy-MM-dd HH:mm:ss")) & vbCrLf &
+                                                String.Format("    Serie: @Serie - Folio: @Folio") & vbCrLf &
+                                                String.Format("    Origen: @Origen - TipoComprobante:@TipoComprobante") & vbCrLf &
+                                                String.Format("    FechaFacturacion: {0} - tRFCEmisor: @RFCEmisor - tRazonSocialEmisor:@RazonSocialEmisor", gMaestraInfo.FechaTimbrado.ToString("yyyy-MM-dd HH:mm:ss")) & vbCrLf &
+                                                String.Format("    tRFCReceptor: @RFCReceptor - tRazonSocialReceptor: @RazonSocialReceptor - Total: {0} - Fha: {1}", gMaestraInfo.Total, gMaestraInfo.FechaFacturacion.ToString("yyyy-MM-dd HH:mm:ss")) & vbCrLf &
                                                 String.Format("            .............Factura") & vbCrLf &
-                                                String.Format("    DescripcionNomina: {0} {1} - Descuento: {2} - Subtotal: {3}", gMaestraInfo.AgrupacionId, gMaestraInfo.Observaciones1, gMaestraInfo.Descuento, gMaestraInfo.Subtotal) & vbCrLf &
-                                                String.Format("      INSERT INTO {0} VALUES ({1})", tableHeaderNameMaeLC, gMaestraInfo.uuid) & vbCrLf &
+                                                String.Format("    DescripcionNomina: {0} @Observaciones1 - Descuento: {1} - Subtotal: {2}", gMaestraInfo.AgrupacionId, gMaestraInfo.Descuento, gMaestraInfo.Subtotal) & vbCrLf &
+                                                String.Format("      INSERT INTO {0} VALUES (@uuid)", tableHeaderNameMaeLC) & vbCrLf &
                                                 "-----------------------------------------------------------------------------------------------" & vbCrLf &
                                                 vbCrLf &
                                                 String.Format("        EmisorRFC: {0}", tableHeaderNameMaeLC) & vbCrLf &
-                                                String.Format("    UUID: {0} - Serie: {1} - Folio: {2} - Origen: {3} - TipoComprobante: {4}", gMaestraInfo.uuid, gMaestraInfo.Serie, gMaestraInfo.Folio, gMaestraInfo.Origen, gMaestraInfo.TipoComprobante) & vbCrLf &
-                                                String.Format("xml            {0} - {1} - {2} - {3}", gMaestraInfo.FechaTimbrado.ToString("yyyy-MM-dd hh:mm:ss"), gMaestraInfo.RFCEmisor, gMaestraInfo.RazonSocialEmisor, gMaestraInfo.RFCReceptor) & vbCrLf &
-                                                String.Format("pdf            {0} - {1} - {2} - {3} - {4}", gMaestraInfo.RazonSocialReceptor, gMaestraInfo.Total, gMaestraInfo.FechaFacturacion.ToString("yyyy-MM-dd hh:mm:ss"), gMaestraInfo.Año, gMaestraInfo.Mes) & vbCrLf &
-                                                String.Format("        Subtotal: {0} - {1} - Descuento: {2} - Total: {3}", gMaestraInfo.AgrupacionId, gMaestraInfo.Observaciones1, gMaestraInfo.Descuento, gMaestraInfo.Subtotal) & vbCrLf &
+                                                String.Format("    UUID: @uuid - Serie: @Serie - Folio: @Folio - Origen: @Origen - TipoComprobante: @TipoComprobante") & vbCrLf &
+                                                String.Format("xml            {0} - @RFCEmisor - @RazonSocialEmisor - @RFCReceptor", gMaestraInfo.FechaTimbrado.ToString("yyyy-MM-dd hh:mm:ss")) & vbCrLf &
+                                                String.Format("pdf            @RazonSocialReceptor - {0} - {1} - {2} - @Mes", gMaestraInfo.Total, gMaestraInfo.FechaFacturacion.ToString("yyyy-MM-dd hh:mm:ss"), gMaestraInfo.Año) & vbCrLf &
+                                                String.Format("        Subtotal: {0} - @Observaciones1 - Descuento: {1} - Total: {2}", gMaestraInfo.AgrupacionId, gMaestraInfo.Descuento, gMaestraInfo.Subtotal) & vbCrLf &
                                                 String.Format("") & vbCrLf &
                                                 "            UPDATE " &
                                                 String.Format("{1}  SET NumeroDeFoliosAcumulados='ok' WHERE ID={0}", IdNominaFenreVik, tableHeaderNameMaeLC) & vbCrLf &
-                                                String.Format("{0}", gMaestraInfo.uuid) & vbCrLf &
+                                                String.Format("@uuid") & vbCrLf &
                                                 String.Format("        {0}", IdNominaFenreVik) & vbCrLf &
                                                 String.Format("") & vbCrLf &
                                                 vbCrLf &
@@ -141,7 +141,10 @@ Namespace DataLayer
                                                 "        ReceptorRFC: " &
                                                 "        Moneda: "
 
-                Dim dt As DataTable = SqlHelper.ExecuteDatatable(Script.ToString(), Me.ConnectionString)
+                Dim dt As DataTable = SqlHelper.ExecuteDatatable(Script.ToString(), Me.ConnectionString, New SqlClient.SqlParameter("@uuid", gMaestraInfo.uuid), New SqlClient.SqlParameter("@Serie", gMaestraInfo.Serie), New SqlClient.SqlParameter("@Folio", gMaestraInfo.Folio),
+                                                                 New SqlClient.SqlParameter("@Origen", gMaestraInfo.Origen), New SqlClient.SqlParameter("@TipoComprobante", gMaestraInfo.TipoComprobante), New SqlClient.SqlParameter("@RFCEmisor", gMaestraInfo.RFCEmisor),
+                                                                 New SqlClient.SqlParameter("@RazonSocialEmisor", gMaestraInfo.RazonSocialEmisor), New SqlClient.SqlParameter("@RFCReceptor", gMaestraInfo.RFCReceptor), New SqlClient.SqlParameter("@RazonSocialReceptor", gMaestraInfo.RazonSocialReceptor),
+                                                                 New SqlClient.SqlParameter("@Observaciones1", gMaestraInfo.Observaciones1), New SqlClient.SqlParameter("@Mes", gMaestraInfo.Mes))
                 If dt.Rows.Count >= 1 Then
                     If Not String.IsNullOrEmpty(dt(0)(CLS_gMaestraInfo.FieldNames.IdgEnvioCorreos).ToString()) Then
                         Return dt(0)(CLS_gMaestraInfo.FieldNames.IdgEnvioCorreos).ToString()
