@@ -139,6 +139,7 @@ Namespace DataLayer
                                             curPropietario.ResidenciaFiscal = tempAtributo.Value
                                     End Select
                                 Next
+                                curComercioExterior.Propietario = curPropietario
                             Next
 
 
