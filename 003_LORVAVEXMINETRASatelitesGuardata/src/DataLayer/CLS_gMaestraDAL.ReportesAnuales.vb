@@ -171,6 +171,7 @@ Partial Public Class CLS_gMaestraDAL
             sb.AppendLine(String.Format("commit transaction"))
             sb.AppendLine(String.Format("end try"))
             sb.AppendLine(String.Format("begin catch"))
+            sb.AppendLine(String.Format("if @@trancount > 0 rollback transaction; throw"))
             sb.AppendLine(String.Format("end catch"))
 
 
