@@ -34,7 +34,7 @@ Namespace BusinessLayer
                         Dim Codes As New List(Of String)
                         For Each Concepto As cfdv3_2.ComprobanteConcepto In oComprobante.Conceptos
                             Dim noIdentificacion As String
-                            noIdentificacion = Funciones.sqlEscape(Concepto.noIdentificacion)
+                            noIdentificacion = Concepto.noIdentificacion
                             ' Lines with no code fall back to NO_IDENTIFICACION_DEFAULT. All such
                             ' lines share that one code and yield at most one row.
                             noIdentificacion = If(String.IsNullOrEmpty(noIdentificacion), NO_IDENTIFICACION_DEFAULT, noIdentificacion)
@@ -48,7 +48,6 @@ Namespace BusinessLayer
                         ' transaction overload runs one query per line instead.
                         Dim Catalog As List(Of CLS_ProductInfo) = New CLS_ProductBAL With {.ConnectionString = ConnectionString}.FindByCodes(Codes)
                         For Each Concepto As cfdv3_2.ComprobanteConcepto In oComprobante.Conceptos
-                            Concepto.noIdentificacion = Funciones.sqlEscape(Concepto.noIdentificacion)
                             Dim noIdentificacion As String = If(String.IsNullOrEmpty(Concepto.noIdentificacion), NO_IDENTIFICACION_DEFAULT, Concepto.noIdentificacion)
                             ' The catalogue match ignores case, so "abc" on the invoice matches
                             ' "ABC" in the catalogue.
@@ -56,7 +55,7 @@ Namespace BusinessLayer
                                 ' This check stops a code that appears on several lines from
                                 ' adding a second row. The unit, description and price of the
                                 ' first such line are kept.
-                                Dim DataRow = BookDataSet.HeaderTable.Select(CONCEPT_COL & noIdentificacion & END_COL)
+                                Dim DataRow = BookDataSet.HeaderTable.Select(CONCEPT_COL & Funciones.sqlEscape(noIdentificacion) & END_COL)
                                 If DataRow Is Nothing OrElse DataRow.Count <= 0 Then
                                     Dim row As Data.DataRow
                                     row = BookDataSet.HeaderTable.NewRow
@@ -85,7 +84,7 @@ Namespace BusinessLayer
 
                         For Each Concepto As cfdv3_3.ComprobanteConcepto In oComprobante.Conceptos
 
-                            Dim noIdentificacion As String = Funciones.sqlEscape(Concepto.NoIdentificacion)
+                            Dim noIdentificacion As String = Concepto.NoIdentificacion
                             noIdentificacion = If(String.IsNullOrEmpty(noIdentificacion), NO_IDENTIFICACION_DEFAULT, noIdentificacion)
                             If Not Codes.Contains(noIdentificacion) Then
                                 Codes.Add(noIdentificacion)
@@ -93,10 +92,9 @@ Namespace BusinessLayer
                         Next
                         Dim Catalog As List(Of CLS_ProductInfo) = New CLS_ProductBAL With {.ConnectionString = ConnectionString}.FindByCodes(Codes)
                         For Each Concepto As cfdv3_3.ComprobanteConcepto In oComprobante.Conceptos
-                            Concepto.NoIdentificacion = Funciones.sqlEscape(Concepto.NoIdentificacion)
                             Dim noIdentificacion As String = If(String.IsNullOrEmpty(Concepto.NoIdentificacion), NO_IDENTIFICACION_DEFAULT, Concepto.NoIdentificacion)
                             If Not Catalog.Exists(Function(Product As CLS_ProductInfo) Product.Code.ToUpper = noIdentificacion.ToUpper) Then
-                                Dim DataRow = BookDataSet.HeaderTable.Select(CONCEPT_COL & noIdentificacion & END_COL)
+                                Dim DataRow = BookDataSet.HeaderTable.Select(CONCEPT_COL & Funciones.sqlEscape(noIdentificacion) & END_COL)
                                 If DataRow Is Nothing OrElse DataRow.Count <= 0 Then
                                     ' Concepts with this ClaveProdServ are never added. This
                                     ' filter exists only in the 3.3 path of this overload; the
@@ -140,7 +138,6 @@ Namespace BusinessLayer
 
                         Dim NoIdentificacion As String = String.Empty
                         For Each Concepto As cfdv3_2.ComprobanteConcepto In oComprobante.Conceptos
-                            Concepto.noIdentificacion = Funciones.sqlEscape(Concepto.noIdentificacion)
                             NoIdentificacion = If(
                                         String.IsNullOrEmpty(Concepto.noIdentificacion),
                                         NO_IDENTIFICACION_DEFAULT,
@@ -159,7 +156,7 @@ Namespace BusinessLayer
                             ' A Nothing or empty result means the code is treated as new.
                             If Catalog Is Nothing OrElse Catalog.Count <= 0 Then
 
-                                Dim DataRow = BookDataSet.HeaderTable.Select(CONCEPT_COL & NoIdentificacion & END_COL)
+                                Dim DataRow = BookDataSet.HeaderTable.Select(CONCEPT_COL & Funciones.sqlEscape(NoIdentificacion) & END_COL)
                                 If DataRow Is Nothing OrElse DataRow.Count <= 0 Then
                                     Dim row As Data.DataRow
                                     row = BookDataSet.HeaderTable.NewRow
@@ -185,7 +182,6 @@ Namespace BusinessLayer
 
                         Dim NoIdentificacion As String = String.Empty
                         For Each Concepto As cfdv3_3.ComprobanteConcepto In oComprobante.Conceptos
-                            Concepto.NoIdentificacion = Funciones.sqlEscape(Concepto.NoIdentificacion)
                             NoIdentificacion = Concepto.NoIdentificacion
                             ' Same fallback as the 3.2 path: an empty code becomes
                             ' NO_IDENTIFICACION_DEFAULT.
@@ -199,7 +195,7 @@ Namespace BusinessLayer
 
                             If Catalog Is Nothing OrElse Catalog.Count <= 0 Then
 
-                                Dim DataRow = BookDataSet.HeaderTable.Select(CONCEPT_COL & NoIdentificacion & END_COL)
+                                Dim DataRow = BookDataSet.HeaderTable.Select(CONCEPT_COL & Funciones.sqlEscape(NoIdentificacion) & END_COL)
                                 If DataRow Is Nothing OrElse DataRow.Count <= 0 Then
                                     Dim row As Data.DataRow
                                     row = BookDataSet.HeaderTable.NewRow
@@ -269,7 +265,7 @@ Namespace BusinessLayer
                                 For Each Column As Data.DataColumn In dsProduct.HeaderTable.Columns
                                     AdditionalProduct(Column.ColumnName) = ProductRow(Column.ColumnName)
                                 Next
-                                Dim DataRows = BookDataSet.HeaderTable.Select(CONCEPT_COL + AdditionalProduct(IDENTIFICACION_COL) + END_COL)
+                                Dim DataRows = BookDataSet.HeaderTable.Select(CONCEPT_COL + Funciones.sqlEscape(AdditionalProduct(IDENTIFICACION_COL)) + END_COL)
 
                                 ' Each new product is added only when its code is not already in
                                 ' the caller's table, so calling this twice for one file adds nothing
