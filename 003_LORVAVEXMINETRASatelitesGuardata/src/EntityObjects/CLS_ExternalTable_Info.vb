@@ -159,7 +159,7 @@ Namespace EntityObjects
         ''' <summary>
         ''' Order matters: encrypt this object's own items in place, serialize, write the file, then
         ''' decrypt them again. Between those steps the instance holds ciphertext, so nothing else
-        ''' should read it while a save runs. The decryption is reached only after the write has
+        ''' should read it while a save runs. The decryption runs whether or not the write
         ''' succeeded.
         ''' </summary>
         Public Overridable Sub SaveToFile(ByVal fileName As String, ByVal encoding As System.Text.Encoding)
@@ -189,6 +189,10 @@ Namespace EntityObjects
                 ' WriteLine adds a line break after the XML document.
                 sw.WriteLine(xmlString)
                 sw.Close()
+            Finally
+                If sw IsNot Nothing Then
+                    CType(sw, System.IDisposable).Dispose()
+                End If
                 ' Restores the plain values so the caller's object can still be used after saving.
                 ' This relies on Decrypt returning the value that Encrypt was given.
                 If Me.ServerConfig IsNot Nothing Then
@@ -202,10 +206,6 @@ Namespace EntityObjects
                         End If
 
                     Next
-                End If
-            Finally
-                If sw IsNot Nothing Then
-                    CType(sw, System.IDisposable).Dispose()
                 End If
             End Try
         End Sub
