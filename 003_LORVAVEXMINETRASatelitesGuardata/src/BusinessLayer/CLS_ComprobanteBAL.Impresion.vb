@@ -30,8 +30,8 @@ Partial Public Class CLS_ComprobanteBAL
     ''' Adjusts the dataset in place for the printed invoice and returns the same instance. Tags are
     ''' appended to RFC, phone and label fields, missing tables and columns are added, and addresses
     ''' and converted amounts are filled. Every append adds text again, so running this twice on one
-    ''' dataset doubles the tags. If any step throws, the catch returns the dataset with the steps
-    ''' done so far still applied.
+    ''' dataset doubles the tags. If any step throws, the error is raised to the caller, and the
+    ''' steps done so far stay applied to the dataset.
     ''' </summary>
     Private Function FillSimpleDataFactura(ByVal DsDatosFiscales As DataSet) As DataSet
         Try
@@ -614,9 +614,7 @@ Partial Public Class CLS_ComprobanteBAL
 
             Return DsDatosFiscales
         Catch ex As Exception
-            ' The dataset is returned as it stands when the failure happened, so the caller gets
-            ' the same object on success and on failure.
-            Return DsDatosFiscales
+            Throw New Exception(ex.Message)
         End Try
     End Function
 #End Region
