@@ -1,5 +1,6 @@
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.DataLayer
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
+Imports LORVAVEX.PROCNASA.DataAccess
 
 ''' <summary>An invoice's header (gComprobanteENC) with its concept lines (gComprobanteDET), linked to its gMaestra row.</summary>
 Public Class CLS_gComprobanteDALTests
@@ -61,5 +62,21 @@ Public Class CLS_gComprobanteDALTests
         oDal.Update(oRead)
         Dim oLinea As CLS_gComprobanteDetalleInfo = Assert.Single(oDal.GetEntityObjects(oRead.Id).Detalle)
         Assert.Equal({32D, 8D}, {oLinea.Tras_Iva, oLinea.Tras_IEPS})
+    End Sub
+
+    ' CLS_gComprobanteBAL.Save(gComprobanteInfo, Transaction) updates an invoice that has an Id through this overload.
+    <Fact>
+    Public Sub Update_InACallersTransaction_RewritesTheInvoiceInPlace()
+        Dim oDal As New CLS_gComprobanteDAL
+        Dim oInfo As CLS_gComprobanteInfo = Comprobante(4)
+        oInfo.Id = oDal.Insert(oInfo)
+        oInfo.Total = 464
+        Using oTran As New CLS_SqlCommandWithTransaction(oDal.ConnectionString)
+            Assert.Equal(1, oDal.Update(oInfo, oTran))
+            oTran.CommitTransaction()
+        End Using
+        Dim oRead As CLS_gComprobanteInfo = Assert.Single(oDal.GetEntityObjects().Where(Function(c) c.IdgMaestra = 4))
+        Assert.Equal(464.0, oRead.Total)
+        Assert.Single(oRead.Detalle)
     End Sub
 End Class

@@ -574,7 +574,7 @@ Namespace DataLayer
                     Dim MaestraDA As New CoreFoundation.eBOOK.DataLayer.CLS_MAESTRA With {.ConnectionString = Me.m_ConnectionString}
                     m_TableName = MaestraDA.GetHeaderTableName(BookName, Transaction)
                     If Not String.IsNullOrWhiteSpace(m_TableName) Then
-                        Return CoreFoundation.eBOOK.DataLayer.Functions.InsertRows(BookName, Fields, ComprobanteDetalle, Transaction)
+                        Return CoreFoundation.eBOOK.DataLayer.Functions.UpdateinBook(BookName, Fields, ComprobanteDetalle, gComprobanteInfo.Id, Transaction)
                     Else
                         Return Nothing
                     End If
