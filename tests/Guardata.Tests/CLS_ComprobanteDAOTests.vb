@@ -62,4 +62,19 @@ Public Class CLS_ComprobanteDAOTests
         oDb.Execute("INSERT INTO Comprobante_2031_09 (OperationBookId, OperationId) VALUES (5, 8)")
         Assert.Empty(New CLS_ComprobanteDAO().FindBy(New CLS_ComprobanteInfo With {.InvoiceDate = New Date(2031, 9, 1), .OperationBookId = 5, .OperationId = 9}))
     End Sub
+
+    ' The issued-invoice books are listed in eFacturas by FullPath; Serie1 is the RFCEmpresa of the row's own folio.
+    <Fact>
+    Public Sub GetComprobantesEmitidosTable_ByClaveCliente_ReadsTheClientsInvoicesOfTheListedBooks()
+        Dim sColumnas As String = "ACUSEXML,NOMBREARCHIVO,FOLIO,SERIE,FORMATO,EXPORTACION,FECHA,totalretenidos,totaltraslados,subtotal,Descuento,total,moneda,tipocambio,TIPOCOMPROBANTE,METODOPAGO,CONCEPTO,USUARIO,VALIDATE,SAP1,SAP2,SAP3,RFCEmpresa,EMPLEADO,NombreCliente,ImporteSAP,SATStatus,PeriodoFiscal," &
+            "Cliente_RFC,Cliente_Calle,Cliente_NoInterior,Cliente_NoExterior,Cliente_Colonia,Cliente_Localidad,Cliente_Municipio,Cliente_Estado,Cliente_Pais,Cliente_CP,Cliente_CURP,Cliente_EMail,Otros,Mensaje,Pais_Global,MesAcumulado,AnioAcumulado,TotalImpuestosGlobal," &
+            "Estab_Clave,Estab_Calle,Estab_NoInt,Estab_NoExt,Estab_Colonia,Estab_Localidad,Estab_Municipio,Estab_Estado,Estab_Pais,Estab_CP,Cliente_ClaveCliente"
+        oDb.Execute("CREATE TABLE CFDIS203107 (Id INT IDENTITY(1,1) PRIMARY KEY, " & String.Join(", ", sColumnas.Split(","c).Select(Function(c) c & " NVARCHAR(100) NULL")) & ")")
+        oDb.Execute("CREATE TABLE eFacturas (Id INT IDENTITY(1,1) PRIMARY KEY, FullPath NVARCHAR(200))")
+        oDb.Execute("INSERT INTO eFacturas (FullPath) VALUES (N'CFDIS203107')")
+        oDb.Execute("INSERT INTO CFDIS203107 (FOLIO, RFCEmpresa, Cliente_ClaveCliente) VALUES (N'7', N'AAA010101AAA', N'C1'), (N'9', N'BBB010101BBB', N'C1'), (N'8', N'AAA010101AAA', N'C2')")
+        Dim dt As DataTable = New CLS_ComprobanteDAO().GetComprobantesEmitidosTable_ByClaveCliente("C1")
+        Assert.Equal({"9 BBB010101BBB", "7 AAA010101AAA"}, dt.Rows.Cast(Of DataRow).Select(Function(r) r("FOLIO") & " " & r("Serie1")))
+    End Sub
+
 End Class
