@@ -77,4 +77,12 @@ Public Class CLS_ComprobanteDAOTests
         Assert.Equal({"9 BBB010101BBB", "7 AAA010101AAA"}, dt.Rows.Cast(Of DataRow).Select(Function(r) r("FOLIO") & " " & r("Serie1")))
     End Sub
 
+    ' The sales notes are the header table of the framework's "invoice" book; the filter is the WHERE condition.
+    <Fact>
+    Public Sub GetNotaVenta_ReadsTheRowsOfTheInvoiceBookThatMatchTheFilter()
+        oDb.Execute("CREATE TABLE NotaVenta (Id INT IDENTITY(1,1) PRIMARY KEY, Folio INT)")
+        oDb.Execute("INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (N'invoice', N'NotaVenta', N'Id')")
+        oDb.Execute("INSERT INTO NotaVenta (Folio) VALUES (4), (5)")
+        Assert.Equal(5, CInt(Assert.Single(New CLS_ComprobanteDAO().GetNotaVenta("Folio > 4").Rows.Cast(Of DataRow))("Folio")))
+    End Sub
 End Class

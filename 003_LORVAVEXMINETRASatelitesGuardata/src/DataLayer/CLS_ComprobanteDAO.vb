@@ -85,7 +85,7 @@ Namespace DataLayer
             Dim tplantillahead As String = daoMaestra.GetHeaderTableName(ModEnums.DocumentType.invoice)
 
 
-            Dim sql As String
+            Dim sql As String = "SELECT * FROM [{0}] WHERE {1}"
             Return SqlHelper.ExecuteDatatable(String.Format(sql, tplantillahead, filtro), ConnectionString)
         End Function
 
