@@ -387,7 +387,7 @@ Partial Public Class CLS_ComprobanteDAO
 
         Try
             If Not String.IsNullOrEmpty(UUID) Then
-                Dim DtBook As DataTable = SqlHelper.ExecuteDatatable(My.Resources.SQL_OBTENER_CATALOGO_LIBROS, ConnectionString)
+                Dim DtBook As DataTable = Transaction.ExecuteDatable(My.Resources.SQL_OBTENER_CATALOGO_LIBROS)
                 Dim DtBooks As DataTable = DtBook
                 FullSQL = New StringBuilder
 
@@ -404,7 +404,7 @@ Partial Public Class CLS_ComprobanteDAO
                     Next
                 End If
                 If Not String.IsNullOrEmpty(FullSQL.ToString().Trim()) Then
-                    FullDT = SqlHelper.ExecuteDatatable(FullSQL.ToString(), ConnectionString, 600)
+                    FullDT = Transaction.ExecuteDatable(FullSQL.ToString())
                     If FullDT IsNot Nothing AndAlso FullDT.Rows.Count > 0 Then
                         ComprobanteInfo = GetComprobante(FullDT.Rows(0))
                     End If
