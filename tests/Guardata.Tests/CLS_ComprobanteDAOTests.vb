@@ -30,7 +30,15 @@ Public Class CLS_ComprobanteDAOTests
         Assert.Equal(iId, oInfo.Id)
         Assert.Equal({"CLI010101AAA", "<?xml version=""1.0""?><cfdi/>"}, {CStr(oDb.Execute("SELECT ReceptorRfc FROM eFact_Cfds_203108 WHERE Id = " & iId)), CStr(oDb.Execute("SELECT CFDXML FROM eFact_Cfds_203108 WHERE Id = " & iId))})
         oInfo.Total = 232
-        Assert.Equal(iId, oDao.Update(oInfo, CType(Nothing, CLS_SqlCommandWithTransaction)))
+        ' The update runs in the caller's transaction: rolled back, it leaves the row as it was.
+        Using oTran As New CLS_SqlCommandWithTransaction(oDao.ConnectionString)
+            Assert.Equal(iId, oDao.Update(oInfo, oTran))
+        End Using
+        Assert.Equal(116D, CDec(oDb.Execute("SELECT Total FROM eFact_Cfds_203108 WHERE Id = " & iId)))
+        Using oTran As New CLS_SqlCommandWithTransaction(oDao.ConnectionString)
+            oDao.Update(oInfo, oTran)
+            oTran.CommitTransaction()
+        End Using
         Assert.Equal(232D, CDec(oDb.Execute("SELECT Total FROM eFact_Cfds_203108 WHERE Id = " & iId)))
     End Sub
 

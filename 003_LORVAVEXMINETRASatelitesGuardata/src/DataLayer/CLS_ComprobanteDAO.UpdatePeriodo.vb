@@ -115,7 +115,7 @@ Partial Public Class CLS_ComprobanteDAO
 				_fv.Add(New CLS_FieldValues(C_FIELD_VALUE_AGRUPACION_ID, .AgrupacionId, FieldType.Numeric))
 			End With
 
-			Dim _result As Integer = UpdateinBook(Book_Name, _fv, Nothing, ComprobanteInfo.Id, Me.ConnectionString)
+			Dim _result As Integer = UpdateinBook(Book_Name, _fv, Nothing, ComprobanteInfo.Id, Transaction)
 			' The book id is set whether or not a row was updated.
 			ComprobanteInfo.ComprobanteBookId = _numero_libro
 			' Returns the record Id when the update reports more than zero rows, otherwise 0.
