@@ -100,7 +100,7 @@ Namespace BusinessLayer
 					' directly and can fail where the real calls would pass.
 					If _clientConfig IsNot Nothing AndAlso _clientConfig.IsProxy Then
 						Dim credentials = New System.Net.NetworkCredential(_clientConfig.ProxyLogin, _clientConfig.ProxyPass)
-						Dim wProxy = New System.Net.WebProxy(_clientConfig.ProxyServer, _clientConfig.SmtpPort)
+						Dim wProxy = New System.Net.WebProxy(_clientConfig.ProxyServer)
 
 						wProxy.Credentials = credentials
 						ws.Proxy = wProxy
@@ -123,7 +123,7 @@ Namespace BusinessLayer
 
 					If _clientConfig IsNot Nothing AndAlso _clientConfig.IsProxy Then
 						Dim credentials = New System.Net.NetworkCredential(_clientConfig.ProxyLogin, _clientConfig.ProxyPass)
-						Dim wProxy = New System.Net.WebProxy(_clientConfig.ProxyServer, _clientConfig.SmtpPort)
+						Dim wProxy = New System.Net.WebProxy(_clientConfig.ProxyServer)
 						wProxy.Credentials = credentials
 						ws.Proxy = wProxy
 					End If
@@ -159,7 +159,7 @@ Namespace BusinessLayer
 						Using ws As New LORVAVEX.MINETRA.Satelites.Guardata.Core.FacturakService.Service1
 							If _clientConfig IsNot Nothing AndAlso _clientConfig.IsProxy Then
 								Dim credentials = New System.Net.NetworkCredential(_clientConfig.ProxyLogin, _clientConfig.ProxyPass)
-								Dim wProxy = New System.Net.WebProxy(_clientConfig.ProxyServer, _clientConfig.SmtpPort)
+								Dim wProxy = New System.Net.WebProxy(_clientConfig.ProxyServer)
 								wProxy.Credentials = credentials
 								ws.Proxy = wProxy
 							End If
@@ -170,7 +170,7 @@ Namespace BusinessLayer
 
 							If _clientConfig IsNot Nothing AndAlso _clientConfig.IsProxy Then
 								Dim credentials = New System.Net.NetworkCredential(_clientConfig.ProxyLogin, _clientConfig.ProxyPass)
-								Dim wProxy = New System.Net.WebProxy(_clientConfig.ProxyServer, _clientConfig.SmtpPort)
+								Dim wProxy = New System.Net.WebProxy(_clientConfig.ProxyServer)
 								wProxy.Credentials = credentials
 								ws.Proxy = wProxy
 							End If
@@ -211,7 +211,7 @@ Namespace BusinessLayer
 						Using ws As New LORVAVEX.MINETRA.Satelites.Guardata.Core.FacturakService.Service1
 							If _clientConfig IsNot Nothing AndAlso _clientConfig.IsProxy Then
 								Dim credentials = New System.Net.NetworkCredential(_clientConfig.ProxyLogin, _clientConfig.ProxyPass)
-								Dim wProxy = New System.Net.WebProxy(_clientConfig.ProxyServer, _clientConfig.SmtpPort)
+								Dim wProxy = New System.Net.WebProxy(_clientConfig.ProxyServer)
 								wProxy.Credentials = credentials
 								ws.Proxy = wProxy
 							End If
@@ -221,7 +221,7 @@ Namespace BusinessLayer
 						Using ws As New LORVAVEX.MINETRA.Satelites.Guardata.Core.FacturakMxService.Service1
 							If _clientConfig IsNot Nothing AndAlso _clientConfig.IsProxy Then
 								Dim credentials = New System.Net.NetworkCredential(_clientConfig.ProxyLogin, _clientConfig.ProxyPass)
-								Dim wProxy = New System.Net.WebProxy(_clientConfig.ProxyServer, _clientConfig.SmtpPort)
+								Dim wProxy = New System.Net.WebProxy(_clientConfig.ProxyServer)
 								wProxy.Credentials = credentials
 								ws.Proxy = wProxy
 							End If
