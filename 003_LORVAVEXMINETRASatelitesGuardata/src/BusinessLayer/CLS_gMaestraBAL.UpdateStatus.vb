@@ -52,7 +52,7 @@ Namespace BusinessLayer
                 fn_exist = "NO"
             End If
             ' Each block runs the specification script before the body script.
-            sb.AppendLine($"UNDEFINE existe={fn_exist}; UNDEFINE esp={fn_name};")
+            sb.AppendLine($"DEFINE existe={fn_exist}; DEFINE esp={fn_name};")
             sb.AppendLine("@E:\Respaldos SGE\especificaciones\especificacion_FS03_Split_XML.sql")
             ' Clearing existe and esp here keeps them from carrying into the body script.
             sb.AppendLine("UNDEFINE existe;")
@@ -70,7 +70,7 @@ Namespace BusinessLayer
             Else
                 fn_exist = "NO"
             End If
-            sb1.AppendLine($"UNDEFINE existe={fn_exist}; UNDEFINE esp={fn_name};")
+            sb1.AppendLine($"DEFINE existe={fn_exist}; DEFINE esp={fn_name};")
             sb1.AppendLine("@E:\Respaldos SGE\especificaciones\especificacion_FS03_fraccion01_get_xml_data.sql")
             sb1.AppendLine("UNDEFINE existe;")
             sb1.AppendLine("UNDEFINE esp;")
