@@ -88,12 +88,11 @@ Namespace BusinessLayer
                             ' carries the new ID.
                             GuardataBitacoraInfo = FillBitacoraObject(gMaestraInfo)
                             GuardataBitacoraInfo.Message = "El comprobante se ha guardado correctamente."
-                            Transaction.CommitTransaction()
-                            ' This runs after the commit and uses the connection string rather
-                            ' than Transaction. If it throws, the catch's rollback does not undo
-                            ' the gMaestra and gComprobante rows already committed, and the method
-                            ' returns 0.
+                            ' This uses the connection string rather than Transaction. It runs
+                            ' before the commit, so if it throws, the catch's rollback undoes the
+                            ' gMaestra and gComprobante rows and the method returns 0.
                             RecibosBAL.Save3_3Pagos(XMLDoc, gMaestraInfo.ID, GuardataonnectionString, False)
+                            Transaction.CommitTransaction()
                             GuardataBitacoraBal.Save(GuardataBitacoraInfo)
                             Value = 1
                         End If
