@@ -145,7 +145,7 @@ Namespace BusinessLayer
                                     _gMaestraInfo.MetodoDePago = MetodoPagoAux
                                 End If
                                 _gMaestraInfo.LugarExpedicion = LugarExpedicionAux
-                                _gMaestraInfo.ID = OIBalMaestra.Save(_gMaestraInfo, Nothing, Nothing, ConnectionString)
+                                _gMaestraInfo.ID = OIBalMaestra.Save(_gMaestraInfo, Nothing, DB)
 
                                 ' Payment records are written only for a positive ID and type
                                 ' "PAGO", compared case-insensitively through ToUpper.
