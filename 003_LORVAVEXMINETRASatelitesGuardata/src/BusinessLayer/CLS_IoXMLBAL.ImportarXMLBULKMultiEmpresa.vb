@@ -253,7 +253,7 @@ Namespace BusinessLayer
                                 For Each rowFile As DataRow In tBitacora.Rows
                                     Dim RespuestaVal As String = String.Empty
                                     Dim detailLOG As New CLS_BitacoraMultiempresa_Info.detailsInfo
-                                    Dim RowXMLInfo As DataRow
+                                    Dim RowXMLInfo As DataRow = Nothing
                                     tipoEmitidoRecibido = rowFile(CLS_IoXMLBAL.EmitidoRecibido).ToString
 
                                     Try
