@@ -94,4 +94,13 @@ Public Class CLS_gMaestraDALTests
         Assert.Equal({"11", "12", "13"}, lMes.Select(Function(i) i.Folio).ToArray)
         Assert.Empty(oDal.GetEntityObjectsbyMesAño_MISATIX("Abril", 2030, False, oDal.FieldName))
     End Sub
+
+    <Fact>
+    Public Sub GetReporteGetFacturasDuplicadas_CopiesAndMarksTheRowsInTheHeaderTable()
+        Dim oDal As New CLS_gMaestraDAL
+        SqlHelper.ExecuteNonQuery("INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES ('VTA', 'VTA_gMaestra', 'ID')", oDal.ConnectionString)
+        Dim sScript As String = oDal.GetReporteGetFacturasDuplicadas(1, oDal.FieldName)
+        Assert.Equal(2, sScript.Split({"INSERT INTO VTA_gMaestra (Folio,"}, StringSplitOptions.None).Length - 1)
+        Assert.Contains("update VTA_gMaestra set origen='Duplicada'", sScript)
+    End Sub
 End Class

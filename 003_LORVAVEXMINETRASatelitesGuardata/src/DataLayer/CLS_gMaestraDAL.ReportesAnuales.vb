@@ -49,7 +49,7 @@ Partial Public Class CLS_gMaestraDAL
             ' The first block handles one side of the invoices and the second block handles the
             ' other side. Both copy duplicated rows back into the header table so that they can be
             ' marked.
-            sb.AppendLine(String.Format("INSERT INTO {0} (Folio,Serie,TipoComprobante,TipoDeCambio,Certificado,Version,RegimenFiscalEmisor,RfcEmisor,RazonSocialEmisor,", FieldsMaestra.VersionCFDI))
+            sb.AppendLine(String.Format("INSERT INTO {0} (Folio,Serie,TipoComprobante,TipoDeCambio,Certificado,Version,RegimenFiscalEmisor,RfcEmisor,RazonSocialEmisor,", TableMaestra))
             sb.AppendLine(String.Format("RegimenFiscalReceptor,RfcReceptor,RazonSocialReceptor,FormaPago,MetodoPago,LugarExpedicion,CondicionesDePago,Subtotal,Descuento,", FieldsMaestra.RFCReceptor))
             sb.AppendLine(String.Format("TipoRelacion,CfdiRelacionado,Total,Moneda,ResidenciaFiscal,NumRegIdTrib,Comprobante,UsoCFDI)"))
             sb.AppendLine(String.Format("select Folio,Serie,TipoComprobante,TipoDeCambio,Certificado,Version,RegimenFiscalEmisor,RfcEmisor,RazonSocialEmisor,"))
@@ -77,7 +77,7 @@ Partial Public Class CLS_gMaestraDAL
             sb.AppendLine(String.Format(")"))
 
 
-            sb.AppendLine(String.Format("INSERT INTO {0} (Folio,Serie,TipoComprobante,TipoDeCambio,Certificado,Version,RegimenFiscalEmisor,RfcEmisor,RazonSocialEmisor,", FieldsMaestra.VersionCFDI))
+            sb.AppendLine(String.Format("INSERT INTO {0} (Folio,Serie,TipoComprobante,TipoDeCambio,Certificado,Version,RegimenFiscalEmisor,RfcEmisor,RazonSocialEmisor,", TableMaestra))
             sb.AppendLine(String.Format("RegimenFiscalReceptor,RfcReceptor,RazonSocialReceptor,FormaPago,MetodoPago,LugarExpedicion,CondicionesDePago,Subtotal,Descuento,", FieldsMaestra.RFCEmisor))
             sb.AppendLine(String.Format("TipoRelacion,CfdiRelacionado,Total,Moneda,ResidenciaFiscal,NumRegIdTrib,Comprobante,UsoCFDI)"))
             sb.AppendLine(String.Format("select Folio,Serie,TipoComprobante,TipoDeCambio,Certificado,Version,RegimenFiscalEmisor,RfcEmisor,RazonSocialEmisor,"))
@@ -98,7 +98,7 @@ Partial Public Class CLS_gMaestraDAL
             sb.AppendLine(String.Format("from ", FieldsMaestra.RazonSocialEmisor))
             sb.AppendLine(String.Format("from ", FieldsMaestra.Folio))
             sb.AppendLine(String.Format("from ", FieldsMaestra.Serie))
-            sb.AppendLine(String.Format("update {0} set origen='Duplicada' where ", FieldsMaestra.FechaTimbrado))
+            sb.AppendLine(String.Format("update {0} set origen='Duplicada' where ", TableMaestra))
             sb.AppendLine(String.Format("select Version"))
             sb.AppendLine(String.Format(")"))
 
