@@ -103,4 +103,27 @@ Public Class CLS_gMaestraDALTests
         Assert.Equal(2, sScript.Split({"INSERT INTO VTA_gMaestra (Folio,"}, StringSplitOptions.None).Length - 1)
         Assert.Contains("update VTA_gMaestra set origen='Duplicada'", sScript)
     End Sub
+
+    ' The batch load's folios start at zero; each is shifted by the first folio its book gives, so the movement rows keep pointing at their master and voucher.
+    <Fact>
+    Public Sub InsertBooksG2_ShiftsEachFolioByTheBaseOfItsOwnBook()
+        Dim oDal As New CLS_gMaestraDAL With {.BooksList = New List(Of CLS_gMaestraDAL.GuardataBooks), .IdMaestra = 1, .IdComprobante = 1, .IdRecibo = 1}
+        For Each oLibro As String() In {New String() {"Maestra", "100"}, New String() {"gComprobante", "200"}, New String() {"tRecibo", "300"}}
+            SqlHelper.ExecuteNonQuery("INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES (@N, 'gMaestra', 'ID'); INSERT INTO eBook_Conf_Bloq (BookId, UltimoFolio, Bloqueado) SELECT Id, @F, 0 FROM eBooks WHERE Name = @N",
+                                      oDal.ConnectionString, New SqlClient.SqlParameter("@N", oLibro(0)), New SqlClient.SqlParameter("@F", CInt(oLibro(1))))
+        Next
+        For Each oTabla As String() In {New String() {"Maestra", "Folio"}, New String() {"gComprobante", "Folio"}, New String() {"tMovimientos", "Folio", "Maestra"},
+                                        New String() {"tPagos", "Comprobante"}, New String() {"tRecibo", "Folio", "Comprobante"}, New String() {"tCadenas", "Folio"}}
+            Dim dt As New DataTable(oTabla(0))
+            For Each sColumna As String In oTabla.Skip(1)
+                dt.Columns.Add(sColumna, GetType(Integer))
+            Next
+            dt.Rows.Add(oTabla.Skip(1).Select(Function(c) CObj(0)).ToArray)
+            oDal.BooksList.Add(oDal.AddDTToProcessG(dt, oTabla(0)))
+        Next
+        oDal.InsertBooksG2()
+        Dim Fila = Function(sTabla As String) oDal.BooksList.Find(Function(x) x.TableName = sTabla).DataContent.Rows(0)
+        Assert.Equal({101, 201, 201, 101, 201, 301, 201}, {Fila("Maestra")("Folio"), Fila("gComprobante")("Folio"), Fila("tMovimientos")("Folio"), Fila("tMovimientos")("Maestra"),
+                                                          Fila("tPagos")("Comprobante"), Fila("tRecibo")("Folio"), Fila("tRecibo")("Comprobante")}.Select(Function(o) CInt(o)).ToArray)
+    End Sub
 End Class

@@ -204,8 +204,12 @@ Partial Public Class CLS_gMaestraDAL
             ' Each table is fetched with Find, so every table must be present in BooksList. A
             ' missing table, or a folio that is empty or not numeric, throws here. That can leave
             ' the tables partly renumbered before the message is returned.
-            For Each row As DataRow In BooksList.Find(Function(f) f.TableName = tComprobante).DataContent.Rows
+            For Each row As DataRow In BooksList.Find(Function(f) f.TableName = tMaestra).DataContent.Rows
                 row("Folio") = IdMaestra + Convert.ToInt32(row("Folio").ToString)
+            Next
+
+            For Each row As DataRow In BooksList.Find(Function(f) f.TableName = tComprobante).DataContent.Rows
+                row("Folio") = IdComprobante + Convert.ToInt32(row("Folio").ToString)
             Next
 
             For Each row As DataRow In BooksList.Find(Function(f) f.TableName = tMovimientos).DataContent.Rows
