@@ -96,6 +96,17 @@ Public Class CLS_gMaestraDALTests
     End Sub
 
     <Fact>
+    Public Sub GetDTPagosByUUIDs_ReadsTheHeaderRowsOfTheListedUUIDs()
+        Dim oDal As New CLS_gMaestraDAL
+        For Each sUUID As String In {"22222222-AAAA-4000-8000-000000000001", "22222222-AAAA-4000-8000-000000000002", "22222222-AAAA-4000-8000-000000000003"}
+            oDal.Insert(Factura(sUUID), oDal.FieldName)
+        Next
+        Dim dt As DataTable = oDal.GetDTPagosByUUIDs("'22222222-AAAA-4000-8000-000000000001', '22222222-AAAA-4000-8000-000000000003'", oDal.FieldName)
+        Assert.Equal(2, dt.Rows.Count)
+        Assert.Equal(oDal.GetEntityObjectsByUUID("22222222-AAAA-4000-8000-000000000003", oDal.FieldName).ID, CInt(dt.Select("", "ID")(1)("ID")))
+    End Sub
+
+    <Fact>
     Public Sub GetReporteGetFacturasDuplicadas_CopiesAndMarksTheRowsInTheHeaderTable()
         Dim oDal As New CLS_gMaestraDAL
         SqlHelper.ExecuteNonQuery("INSERT INTO eBooks (Name, HeaderTable, PrimaryKey) VALUES ('VTA', 'VTA_gMaestra', 'ID')", oDal.ConnectionString)

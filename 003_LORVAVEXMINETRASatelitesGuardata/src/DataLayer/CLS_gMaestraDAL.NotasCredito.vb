@@ -388,14 +388,17 @@ Namespace DataLayer
                 If Not (String.IsNullOrEmpty(Me.hm)) Then
 
                     Dim sb As System.Text.StringBuilder = New System.Text.StringBuilder()
+                    Dim Parametros As New List(Of SqlClient.SqlParameter)
                     ' The output column order follows the placeholder numbers, not the argument
                     ' order: AgrupacionId, ID, CanceladoContabilizado, Cancelado, then Año.
                     sb.AppendLine(String.Format("SELECT {1},{0},{4},{3},{2}", FieldName.ID, FieldName.AgrupacionId, FieldName.Año, FieldName.Cancelado, FieldName.CanceladoContabilizado))
                     ' In the same way, this line emits FechaGeneracionPoliza, ClaveNomina,
                     ' FechaFacturacion, then FechaPago.
                     sb.AppendLine(String.Format("{2}, {0},{1}, {3}", FieldName.ClaveNomina, FieldName.FechaFacturacion, FieldName.FechaGeneracionPoliza, FieldName.FechaPago))
+                    ' Only the rows of the header table whose uuid is in the UUIDs list.
+                    sb.AppendLine(String.Format("FROM {0} WHERE {1}", Me.hm, CondicionEn(FieldName.uuid, UUIDs, "@UUID", Parametros)))
 
-                    dtComprobantes = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(sb.ToString(), ConnectionString)
+                    dtComprobantes = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(sb.ToString(), ConnectionString, Parametros.ToArray)
 
                     ' A table is returned only when it has at least one row. A missing header
                     ' table, a null result or zero rows all make the function return Nothing.
