@@ -141,7 +141,7 @@ Namespace DataLayer
                                                 "        ReceptorRFC: " &
                                                 "        Moneda: "
 
-                Dim dt As DataTable = SqlHelper.ExecuteDatatable(Script.ToString(), Me.ConnectionString, New SqlClient.SqlParameter("@uuid", gMaestraInfo.uuid), New SqlClient.SqlParameter("@Serie", gMaestraInfo.Serie), New SqlClient.SqlParameter("@Folio", gMaestraInfo.Folio),
+                Dim dt As DataTable = SqlHelper.ExecuteDatatable(Script.ToString(), ConexionFenreVik, New SqlClient.SqlParameter("@uuid", gMaestraInfo.uuid), New SqlClient.SqlParameter("@Serie", gMaestraInfo.Serie), New SqlClient.SqlParameter("@Folio", gMaestraInfo.Folio),
                                                                  New SqlClient.SqlParameter("@Origen", gMaestraInfo.Origen), New SqlClient.SqlParameter("@TipoComprobante", gMaestraInfo.TipoComprobante), New SqlClient.SqlParameter("@RFCEmisor", gMaestraInfo.RFCEmisor),
                                                                  New SqlClient.SqlParameter("@RazonSocialEmisor", gMaestraInfo.RazonSocialEmisor), New SqlClient.SqlParameter("@RFCReceptor", gMaestraInfo.RFCReceptor), New SqlClient.SqlParameter("@RazonSocialReceptor", gMaestraInfo.RazonSocialReceptor),
                                                                  New SqlClient.SqlParameter("@Observaciones1", gMaestraInfo.Observaciones1), New SqlClient.SqlParameter("@Mes", gMaestraInfo.Mes))
