@@ -9,14 +9,13 @@ Public Class CLS_AgrupacionesDALTests
     End Sub
 
     <Fact>
-    Public Sub Insert_WritesOnlyAfterALookup_ReadsBack_UpdateChangesIt()
+    Public Sub Insert_ReadsBack_UpdateChangesIt_EachOnAFreshInstance()
         Dim oGrupo As New CLS_AgrupacionesInfo With {.Nombre = "Gastos Sin Clasificar", .Descripcion = "Pendientes", .ParentId = 4, .PrintFormaName = "F1",
                                                      .Origen = "PRO", .TipoComprobante = "I", .IsDefault = True}
-        Assert.Equal(0, New CLS_AgrupacionesDAL().Insert(oGrupo))
+        oGrupo.Id = New CLS_AgrupacionesDAL().Insert(oGrupo)
+        Assert.NotEqual(0, oGrupo.Id)
 
         Dim oDal As New CLS_AgrupacionesDAL
-        oDal.GetEntityObjects()
-        oGrupo.Id = oDal.Insert(oGrupo)
         Dim oRead As CLS_AgrupacionesInfo = oDal.GetEntityObjects(oGrupo.Id)
         Assert.Equal({"Gastos Sin Clasificar", "Pendientes", "F1", "PRO", "I"}, {oRead.Nombre, oRead.Descripcion, oRead.PrintFormaName, oRead.Origen, oRead.TipoComprobante})
         Assert.Equal(4, oRead.ParentId)

@@ -9,8 +9,8 @@ Public Class CLS_AgrupacionesDAL
     ''' </summary>
     Public Const m_BookName As String = "gAgrupaciones"
     ''' <summary>
-    ''' This is overwritten by every read or delete. Insert and Update only read it and never set it
-    ''' themselves.
+    ''' This is overwritten by every read, delete and insert. Update only reads it and never sets it
+    ''' itself.
     ''' </summary>
     Dim m_HeaderTableName As String = String.Empty
     Dim m_FieldName As Object = New EntityObjects.CLS_AgrupacionesInfo.FieldNames
@@ -227,9 +227,10 @@ Public Class CLS_AgrupacionesDAL
                     ' The Boolean is stored as 1 or 0. This matches the != 0 test in
                     ' GetAgreupacionesDefault.
                     iFieldsValues.Add(New CLS_FieldValues(FieldName.IsDefault, IIf(.IsDefault, 1, 0)))
-                    ' This runs only if an earlier lookup on this instance has already set
-                    ' m_HeaderTableName. On a fresh instance nothing is inserted and 0 is
-                    ' returned.
+                    ' Nothing is inserted and 0 is returned when the book has no header table.
+                    Dim iEntityDal As New DL.CLS_MAESTRA
+                    iEntityDal.ConnectionString = Me.m_ConnectionString
+                    m_HeaderTableName = iEntityDal.GetHeaderTableName(BookName)
                     If Not String.IsNullOrWhiteSpace(m_HeaderTableName) Then
                         Return DL.Functions.InsertinBook(BookName, iFieldsValues, Nothing, ConnectionString)
                     End If
