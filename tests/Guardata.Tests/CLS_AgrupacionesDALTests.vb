@@ -23,7 +23,7 @@ Public Class CLS_AgrupacionesDALTests
 
         oGrupo.Descripcion = "Revisados"
         oGrupo.IsDefault = False
-        Assert.Equal(1, oDal.Update(oGrupo))
+        Assert.Equal(1, New CLS_AgrupacionesDAL().Update(oGrupo))
         oRead = oDal.GetEntityObjects(oGrupo.Id)
         Assert.Equal("Revisados", oRead.Descripcion)
         Assert.False(oRead.IsDefault)

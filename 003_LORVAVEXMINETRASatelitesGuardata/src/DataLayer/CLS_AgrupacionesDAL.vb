@@ -9,8 +9,7 @@ Public Class CLS_AgrupacionesDAL
     ''' </summary>
     Public Const m_BookName As String = "gAgrupaciones"
     ''' <summary>
-    ''' This is overwritten by every read, delete and insert. Update only reads it and never sets it
-    ''' itself.
+    ''' This is overwritten by every read, delete, insert and update.
     ''' </summary>
     Dim m_HeaderTableName As String = String.Empty
     Dim m_FieldName As Object = New EntityObjects.CLS_AgrupacionesInfo.FieldNames
@@ -253,8 +252,10 @@ Public Class CLS_AgrupacionesDAL
                     iFieldsValues.Add(New CLS_FieldValues(FieldName.Origen, .Origen))
                     iFieldsValues.Add(New CLS_FieldValues(FieldName.TipoComprobante, .TipoComprobante))
                     iFieldsValues.Add(New CLS_FieldValues(FieldName.IsDefault, IIf(.IsDefault, 1, 0)))
-                    ' Like Insert, this depends on m_HeaderTableName left by a previous lookup on
-                    ' this instance, and returns 0 otherwise.
+                    ' Like Insert, this returns 0 when the book has no header table.
+                    Dim iEntityDal As New DL.CLS_MAESTRA
+                    iEntityDal.ConnectionString = Me.m_ConnectionString
+                    m_HeaderTableName = iEntityDal.GetHeaderTableName(BookName)
                     If Not String.IsNullOrWhiteSpace(m_HeaderTableName) Then
                         ' The target row is chosen by the entity's Id. All listed fields are
                         ' overwritten, including empty ones.
