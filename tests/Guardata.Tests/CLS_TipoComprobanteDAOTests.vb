@@ -47,6 +47,13 @@ Public Class CLS_TipoComprobanteDAOTests
         Dim oPago As CLS_TipoComprobanteInfo = oDao.GetTipoComprobante(TipoOperacion.Pago)
         Assert.Equal({"Pagos y Complementos CXC", "ReporteFacturas.rpt", ".rpt"}, {oPago.Descripcion, oPago.ReportName, oPago.ReportType})
         Assert.Equal("", oDao.GetTipoComprobanteByDescription("Pagos y Complementos CXP").ReportName)
+
+        ' The CXC kind is there without its report and an earlier default kind is added again: the report still goes to the CXC kind.
+        LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM eFact_OperType WHERE VC001 = 'FacturasRecibidas'", oDao.ConnectionString)
+        LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("UPDATE eFact_OperType SET VC028 = NULL WHERE VC001 = 'Pagos y Complementos CXC'", oDao.ConnectionString)
+        oDao.VerifyDefaultCFDTypes()
+        Assert.Equal("ReporteFacturas.rpt", oDao.GetTipoComprobanteByDescription("Pagos y Complementos CXC").ReportName)
+        Assert.Equal("", oDao.GetTipoComprobanteByDescription("FacturasRecibidas").ReportName)
     End Sub
     <Fact>
     Public Sub GetTipoComprobanteInATransaction_AndGetReciboNet_ReadTheirKind()

@@ -417,10 +417,9 @@ Namespace DataLayer
                 Dim _FileAttachDAO As New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.CLS_FileAttach
                 Dim mFileAttachInfo As New LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.CLS_FileAttachInfo
 
-                ' InsertStatus still holds the id returned by the most recent insert above that
-                ' ran, not necessarily the CXC payment insert. Only when it is still zero is the
-                ' Id of the existing CXC payment row taken instead.
-                If InsertStatus = 0 Then
+                ' InsertStatus holds the id of the CXC payment row inserted above. When that row
+                ' already existed, its Id is taken instead, whatever an earlier insert returned.
+                If FindedPago IsNot Nothing Then
                     InsertStatus = FindedPago.Id
                 End If
                 mFileAttachInfo.ProgramSec = "frmTipoComprobante"
