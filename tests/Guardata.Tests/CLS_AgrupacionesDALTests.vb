@@ -47,6 +47,15 @@ Public Class CLS_AgrupacionesDALTests
     End Sub
 
     <Fact>
+    Public Sub Delete_RemovesTheGroupingAndCountsIt()
+        Dim oDal As New CLS_AgrupacionesDAL
+        Dim iId As Integer = oDal.Insert(New CLS_AgrupacionesInfo With {.Nombre = "Quitar", .Origen = "PRO", .TipoComprobante = "I"})
+        Assert.Equal(1, oDal.Delete(iId))
+        Assert.Null(oDal.GetEntityObjects(iId))
+        Assert.Equal(0, oDal.Delete(iId))
+    End Sub
+
+    <Fact>
     Public Sub DeleteInTransaction_RemovesTheGroupingOnlyForTheUserWhoMadeIt()
         Dim oDal As New CLS_AgrupacionesDAL
         oDal.GetEntityObjects()

@@ -274,7 +274,7 @@ Public Class CLS_AgrupacionesDAL
             iEntityDal.ConnectionString = Me.m_ConnectionString
             m_HeaderTableName = iEntityDal.GetHeaderTableName(BookName)
             If Not String.IsNullOrEmpty(m_HeaderTableName) Then
-                Dim lstrSql As String = String.Format("SELECT {0}.Id FROM dbo.{0} WHERE {0}.Id = {1}",
+                Dim lstrSql As String = String.Format("DELETE {0} FROM dbo.{0} WHERE {0}.Id = {1}; SELECT @@ROWCOUNT",
                       m_HeaderTableName, Id)
                 Return SqlHelper.ExecuteScalar(lstrSql, ConnectionString, 0)
             End If
