@@ -27,9 +27,11 @@ Public Class CLS_GruposComprobantesDALTests
         Assert.Equal(1, oDal.Update(oLiga))
         Assert.Equal("Abril", oDal.GetEntityObjectByGroupId(5).Single.Mes)
 
-        oDal.Delete(11, 5)
+        Assert.Equal(1, oDal.Delete(11, 5))
         Assert.Null(oDal.GetEntityObjectByGroupId(5))
         Assert.NotNull(oDal.GetEntityObjectByGroupId(6))
+        Assert.Equal(1, oDal.Delete(6, oDal.ConnectionString))
+        Assert.Null(oDal.GetEntityObjectByGroupId(6))
     End Sub
     <Fact>
     Public Sub GetDistinctGroup_ListsEachGroupOnce_DeleteByIdRemovesThatLink()

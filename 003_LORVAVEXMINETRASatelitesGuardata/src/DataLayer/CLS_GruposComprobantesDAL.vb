@@ -380,7 +380,7 @@ Namespace DataLayer
                 Dim oMaestra As New CLS_MAESTRA With {.ConnectionString = Me.ConnectionString}
                 Me.m_TableName = oMaestra.GetHeaderTableName(Me.BookName)
                 If Not String.IsNullOrEmpty(Me.m_TableName) Then
-                    Return CInt(SqlHelper.ExecuteScalar(String.Format("DELETE FROM [{0}] WHERE [{3}] = '{1}' AND [{4}] = '{2}'", Me.m_TableName, gMaestraId, GroupNameId, [FieldName].gMaestraId, [FieldName].GruposNombreId), Me.ConnectionString, 0))
+                    Return CInt(SqlHelper.ExecuteScalar(String.Format("DELETE FROM [{0}] WHERE [{3}] = '{1}' AND [{4}] = '{2}'; SELECT @@ROWCOUNT", Me.m_TableName, gMaestraId, GroupNameId, [FieldName].gMaestraId, [FieldName].GruposNombreId), Me.ConnectionString, 0))
                 End If
             Catch
             End Try
@@ -397,7 +397,7 @@ Namespace DataLayer
                 ' The table name is looked up on conn, the same connection the delete runs on.
                 Me.m_TableName = oMaestra.GetHeaderTableName(Me.BookName)
                 If Not String.IsNullOrEmpty(Me.m_TableName) Then
-                    Return CInt(SqlHelper.ExecuteScalar(String.Format("DELETE FROM [{0}] WHERE [{1}] = '{2}'", Me.m_TableName, FieldName.GruposNombreId, GroupNameId), conn, 0))
+                    Return CInt(SqlHelper.ExecuteScalar(String.Format("DELETE FROM [{0}] WHERE [{1}] = '{2}'; SELECT @@ROWCOUNT", Me.m_TableName, FieldName.GruposNombreId, GroupNameId), conn, 0))
                 End If
             Catch
             End Try
