@@ -29,7 +29,9 @@ Public Class CLS_TipoComprobanteDAOTests
         Assert.Equal(TypeCFD.Egreso, oDao.GetTipoComprobanteByDescription("Honorarios y Arrendamiento").TipoCfd)
         Assert.Null(oDao.GetTipoComprobanteByDescription("Honorarios"))
 
-        Assert.Equal({oTipo.Id}, oDao.FindBy(New CLS_TipoComprobanteInfo With {.Descripcion = "Honorarios y Arrendamiento", .TipoCfd = TypeCFD.Egreso}).Select(Function(t) t.Id))
+        Assert.Equal({oTipo.Id}, oDao.FindBy(New CLS_TipoComprobanteInfo With {.Descripcion = "Honorarios y Arrendamiento", .TipoCfd = TypeCFD.Egreso,
+                                                                       .CFDDirection = CLS_ComprobanteInfo.eCFDDirection.FacturasRecibidas}).Select(Function(t) t.Id))
+        Assert.Null(oDao.FindBy(New CLS_TipoComprobanteInfo With {.Descripcion = "Honorarios y Arrendamiento", .CFDDirection = CLS_ComprobanteInfo.eCFDDirection.RecibosEmitidos}))
         Assert.Null(oDao.FindBy(New CLS_TipoComprobanteInfo With {.Descripcion = "Honorarios y Arrendamiento", .TipoCfd = TypeCFD.Traslado}))
         Assert.DoesNotContain(oTipo.Id, oDao.GetTiposComprobanteParaEmision().Select(Function(t) t.Id))
     End Sub

@@ -525,9 +525,9 @@ Namespace DataLayer
                     With TipoComprobante
 
                         If .CFDDirection <> otherData.CFDDirection Then
-                            ' Every direction other than FacturasEmitidas is written as 1, so
-                            ' RecibosEmitidos and FacturasRecibidas both filter as N1101 = 1.
-                            filter.Append(String.Format(" AND {0} = {1}", "N1101", IIf(TipoComprobante.CFDDirection = CLS_ComprobanteInfo.eCFDDirection.FacturasEmitidas, 0, 1)))
+                            ' The direction is stored as its enum value (N1101), so it filters
+                            ' on that value.
+                            filter.Append(String.Format(" AND {0} = {1}", "N1101", Convert.ToInt32(.CFDDirection)))
                         End If
 
                         If String.Compare(.Descripcion.Trim, otherData.Descripcion.Trim, True) <> 0 Then
