@@ -62,7 +62,7 @@ Public Class CLS_gMaestraBALTests
             .Mes = "Marzo", .Año = 2033, .FechaTimbrado = New Date(2033, 3, i, 23, 0, 0)}, oCampos)).ToArray
 
         Assert.Equal({iIds(0), iIds(1)}, oBal.GetEntityObjectsByFechas(New Date(2033, 3, 1), New Date(2033, 3, 2), oCampos).Select(Function(i) i.ID).ToArray)
-        Assert.Equal({iIds(0), iIds(1)}, oBal.GetEntityObjectsByFechas2(New Date(2033, 3, 1), New Date(2033, 3, 3), oCampos).Select(Function(i) i.ID).ToArray)
+        Assert.Equal({iIds(0), iIds(1)}, oBal.GetEntityObjectsByFechas2(New Date(2033, 3, 1), New Date(2033, 3, 2), oCampos).Select(Function(i) i.ID).ToArray)
         LORVAVEX.PROCNASA.GLOBAL.gUsuario = New LORVAVEX.PROCNASA.BusinessLayer.CLS_USUARIO With {.Iniciales = "A"}
         ' the cancelled list's filters name the origin column as a table (Origen.Sucursal, Origen.Folio): it stops there
         Assert.Contains("Origen.Sucursal", Assert.Throws(Of Exception)(Function() oBal.GetCancelledEntityObjectsbyMesAño("4", 2033, False, oCampos, "'Clientes'")).Message)

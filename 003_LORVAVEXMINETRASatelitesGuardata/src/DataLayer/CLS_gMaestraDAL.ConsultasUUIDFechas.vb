@@ -284,10 +284,9 @@ Partial Public Class CLS_gMaestraDAL
                     .AppendLine(String.Format("H.{0}, ", FieldName.FechaIniSAT))
                     .AppendLine(String.Format("H.{0}, ", FieldName.FechaUltSAT))
                     .AppendLine(String.Format("H.{0} ", FieldName.XML))
-                    ' Here FechaTimbrado is compared without a DATE conversion. When the column
-                    ' carries a time of day, the upper bound is midnight at the start of
-                    ' FechaFinal.
-                    .AppendLine(String.Format("FROM {0} H WHERE {1} BETWEEN '{2}' AND '{3}' ", hm, FieldName.FechaTimbrado, FechaInicial.ToString("yyyyMMdd"), FechaFinal.ToString("yyyyMMdd")))
+                    ' FechaTimbrado is compared as a DATE, so BETWEEN includes the whole final
+                    ' day.
+                    .AppendLine(String.Format("FROM {0} H WHERE CONVERT(DATE, H.{1}) BETWEEN '{2}' AND '{3}' ", hm, FieldName.FechaTimbrado, FechaInicial.ToString("yyyyMMdd"), FechaFinal.ToString("yyyyMMdd")))
                     .AppendLine("AND H." & CondicionEn(FieldName.Origen, Origen, "@Origen", Parametros))
                 End With
                 dt = SqlHelper.ExecuteDatatable(query.ToString, ConnectionString, Parametros.ToArray)
