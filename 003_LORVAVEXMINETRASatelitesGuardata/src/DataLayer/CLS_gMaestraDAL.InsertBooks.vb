@@ -135,7 +135,10 @@ Namespace DataLayer
 
                 If IsMisatix Then
                     ' Find returns Nothing when no table has that name, and reading DataContent
-                    ' then throws. Only the DET rows are renumbered here.
+                    ' then throws. The header rows shift by the order base, and so do the DET rows.
+                    For Each Reg As System.Data.DataRow In BooksList.Find(Function(X) X.TableName = "gAddendaOrden").DataContent.Rows
+                        Reg("IdAddendanumOrden") = IdAddendanumOrden + Convert.ToInt32(Reg("IdAddendanumOrden").ToString())
+                    Next
                     If BooksList.Find(Function(X) X.TableName = "gAddendaOrden").DataContent IsNot Nothing AndAlso BooksList.Find(Function(X) X.TableName = "gAddendaOrdenDET").DataContent.Rows.Count() > 0 Then
                         For Each Reg As System.Data.DataRow In BooksList.Find(Function(X) X.TableName = "gAddendaOrdenDET").DataContent.Rows
                             ' A null detail id counts as 0, so that row receives the base itself.
@@ -171,6 +174,7 @@ Namespace DataLayer
 
                 If IsMisatix Then
                     BulkInsG("gAddendaOrden", "gMaestra", BooksList.Find(Function(X) X.TableName = "gAddendaOrden").DataContent)
+                    BulkInsG("gAddendaOrden", "gComprobante", BooksList.Find(Function(X) X.TableName = "gAddendaOrdenDET").DataContent)
                 End If
 
                 ' Voucher tables are written only when the license connection string equals
