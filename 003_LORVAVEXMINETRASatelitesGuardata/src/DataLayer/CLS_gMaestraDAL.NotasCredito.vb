@@ -255,9 +255,8 @@ Namespace DataLayer
         End Function
 
         ''' <summary>
-        ''' The database name is hard-coded, so the batch reads from and writes to that database
-        ''' whatever catalog the connection defaults to. The function has no declared return type,
-        ''' so it returns Object.
+        ''' The batch reads the books of the connection's own database. The function has no
+        ''' declared return type, so it returns Object.
         ''' </summary>
         Public Function GetDtTotalesCalculado(ByRef Connection As SqlClient.SqlConnection)
             Try
@@ -266,9 +265,9 @@ Namespace DataLayer
                 ' the total of the master row that shares its ID (TotalFact).
                 sb.AppendLine(String.Format("SELECT PA.[ID], P.[Total] as 'TotalPol',PM.[Total] as 'TotalFact'"))
                 sb.AppendLine(String.Format("  INTO #tDatos"))
-                sb.AppendLine(String.Format("  FROM [ContaDemo].[dbo].[tGEN_POLIZAS_ACTUALIZAR] PA"))
-                sb.AppendLine(String.Format("  INNER JOIN [ContaDemo].[dbo].tGEN_POLIZAS P ON P.ID = PA.ID "))
-                sb.AppendLine(String.Format("  INNER JOIN [ContaDemo].[dbo].[tEBOOK_MAESTRA] PM ON PM.ID = PA.ID"))
+                sb.AppendLine(String.Format("  FROM [dbo].[tGEN_POLIZAS_ACTUALIZAR] PA"))
+                sb.AppendLine(String.Format("  INNER JOIN [dbo].tGEN_POLIZAS P ON P.ID = PA.ID "))
+                sb.AppendLine(String.Format("  INNER JOIN [dbo].[tEBOOK_MAESTRA] PM ON PM.ID = PA.ID"))
                 sb.AppendLine(String.Format(""))
                 ' Detail and master are inner-joined before the left join to #tDatos. A policy
                 ' with no detail line whose UUID exists in the master still appears, with NULL
@@ -276,17 +275,17 @@ Namespace DataLayer
                 ' and UUID.
                 sb.AppendLine(String.Format("SELECT DISTINCT D.[ID_POLIZA], D.[UUID], TotalPol,pm.[Total] as 'TotalFact'"))
                 sb.AppendLine(String.Format("  INTO #tDatosDetalles"))
-                sb.AppendLine(String.Format("  FROM #tDatos PA Left JOIN [ContaDemo].[dbo].[tGEN_POLIZAS_DETALLE] D"))
-                sb.AppendLine(String.Format("  INNER JOIN [ContaDemo].[dbo].[tEBOOK_MAESTRA] PM ON PM.[UUID] = D.[UUID] ON D.ID_POLIZA = PA.ID"))
+                sb.AppendLine(String.Format("  FROM #tDatos PA Left JOIN [dbo].[tGEN_POLIZAS_DETALLE] D"))
+                sb.AppendLine(String.Format("  INNER JOIN [dbo].[tEBOOK_MAESTRA] PM ON PM.[UUID] = D.[UUID] ON D.ID_POLIZA = PA.ID"))
                 sb.AppendLine(String.Format(""))
                 ' Detail rows whose UUID belongs to a voucher with a payment relation naming a
                 ' related CFDI are dropped. Rows with a NULL UUID are never removed, because NULL
                 ' IN (...) is not true.
                 sb.AppendLine(String.Format("DELETE FROM #tDatosDetalles WHERE [UUID] IN ("))
                 sb.AppendLine(String.Format("SELECT C.UUID"))
-                sb.AppendLine(String.Format("FROM [ContaDemo].[dbo].[tEBOOK_MAESTRA] M"))
-                sb.AppendLine(String.Format("INNER JOIN [ContaDemo].[dbo].[tGEN_COMPROBANTES] C ON C.UUID = M.UUID"))
-                sb.AppendLine(String.Format("INNER JOIN [ContaDemo].[dbo].[tGEN_REL_PAGOS] R ON R.ID_COMPROBANTE = C.ID"))
+                sb.AppendLine(String.Format("FROM [dbo].[tEBOOK_MAESTRA] M"))
+                sb.AppendLine(String.Format("INNER JOIN [dbo].[tGEN_COMPROBANTES] C ON C.UUID = M.UUID"))
+                sb.AppendLine(String.Format("INNER JOIN [dbo].[tGEN_REL_PAGOS] R ON R.ID_COMPROBANTE = C.ID"))
                 sb.AppendLine(String.Format("And R.UUID_CFDI_RELACIONADO IS NOT NULL"))
                 sb.AppendLine(String.Format(")"))
                 sb.AppendLine(String.Format(""))
