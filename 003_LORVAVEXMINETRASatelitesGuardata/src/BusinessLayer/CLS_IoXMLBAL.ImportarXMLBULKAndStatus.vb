@@ -68,7 +68,7 @@ Namespace BusinessLayer
 
                 Dim dtMaestraSchema As DataTable = BookGuardata.GetTableSchemaG(gMaestraDT.BookName, ezConnector.ConnectionString)
                 Dim dtGC As DataTable = BookGuardata.GetTableSchemaG(gComprobanteDT.BookName, ezConnector.ConnectionString)
-                Dim dtGCD As DataTable = BookGuardata.GetTableSchemaG(gComprobanteDT.BookDetailName, ezConnector.ConnectionString)
+                Dim dtGCD As DataTable = BookGuardata.GetTableSchemaG(gComprobanteDT.BookName, "Detalle")
                 Dim dtTax32Schema As DataTable = BookGuardata.GetTableSchemaG("gImpuestos32", ezConnector.ConnectionString)
                 Dim dtDocumentoRelacionadoSchema As DataTable = BookGuardata.GetTableSchemaG("gDocumentoRelacionado", ezConnector.ConnectionString)
                 Dim dtPagoPagoSchema As DataTable = BookGuardata.GetTableSchemaG("gPagoPago", ezConnector.ConnectionString)
