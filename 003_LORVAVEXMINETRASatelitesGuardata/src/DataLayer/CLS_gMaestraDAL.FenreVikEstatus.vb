@@ -154,6 +154,7 @@ Namespace DataLayer
 
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "Script ", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                Throw
             End Try
         End Function
 
