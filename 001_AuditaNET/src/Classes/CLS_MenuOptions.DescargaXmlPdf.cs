@@ -104,9 +104,9 @@ namespace AuditaNET.Classes
             // explicit denial shows the warning.
             if (OPCIONES != null)
             {
-                // The permission array is indexed by the enum's integer value, so reordering
-                // CLS_PERMISOS_Sistema changes which permission is checked.
-                bool canShowReport = OPCIONES[(int)CLS_PERMISOS_Sistema.guardata_ver_recibos_honorarios];
+                // Permission 2 is the payroll receipts one, which performReportRecibosNominasSAT
+                // checks with the same denial message.
+                bool canShowReport = OPCIONES[2];
 
                 if (canShowReport)
                 {
